@@ -1,0 +1,6 @@
+Namespace Updater
+    Public Class Updater
+
+    End Class
+
+End Namespace
