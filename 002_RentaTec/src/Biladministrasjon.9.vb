@@ -379,7 +379,7 @@ Partial Public Class Biladministrasjon
 
 
         ''' <summary>
-        ''' A note with a numeric ID. The text starts as an empty string, so j returns Nothing only
+        ''' A note with a numeric ID. The text starts as an empty string, so Tekst returns Nothing only
         ''' if Nothing is assigned to it. ID starts at 0.
         ''' </summary>
         Public Class Merknad
@@ -389,7 +389,7 @@ Partial Public Class Biladministrasjon
             End Sub
 
             Private m_merknad As String
-            Public Property j() As String
+            Public Property Tekst() As String
                 Get
                     Return m_merknad
                 End Get

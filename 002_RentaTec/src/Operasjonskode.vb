@@ -25,7 +25,7 @@ Public Class Operasjonskode
     Private _kategori As String
     Private _mva As String
 
-    Property p() As String
+    Property Operasjonskode() As String
         Get
             Return _operasjonskode
         End Get
@@ -222,7 +222,7 @@ Public Class Operasjonskode
             Dim selectParam As New iDB2Parameter("operasjonskode", iDB2DbType.iDB2Char)
             selectParam.Direction = ParameterDirection.Input
             ' A code of Nothing is sent as an empty string in the lookup.
-            selectParam.Value = If(Me.p, "")
+            selectParam.Value = If(Me.Operasjonskode, "")
             cm.Parameters.Add(selectParam)
 
             Dim rd As iDB2DataReader = cm.ExecuteReader()
@@ -272,7 +272,7 @@ Public Class Operasjonskode
 
                 Dim param12 As New iDB2Parameter("operasjonskode", iDB2DbType.iDB2Char)
                 param12.Direction = ParameterDirection.Input
-                param12.Value = Me.p
+                param12.Value = Me.Operasjonskode
 
                 Dim param17 As New iDB2Parameter("mva", iDB2DbType.iDB2Char)
                 param17.Direction = ParameterDirection.Input
@@ -299,7 +299,7 @@ Public Class Operasjonskode
 
                 Dim param2 As New iDB2Parameter("operasjonskode", iDB2DbType.iDB2Char)
                 param2.Direction = ParameterDirection.Input
-                param2.Value = Me.p
+                param2.Value = Me.Operasjonskode
 
                 Dim param4 As New iDB2Parameter("tekst", iDB2DbType.iDB2Char)
                 param4.Direction = ParameterDirection.Input

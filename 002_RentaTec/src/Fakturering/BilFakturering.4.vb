@@ -15,6 +15,8 @@ Partial Public Class BilFakturering
             Ordre_ikke_funnet_22 = 22
             Ikke_funnet_51 = 51
             Ikke_tillatt_52 = 52
+            Sluttmeldt_53 = 53
+            Fakturert_54 = 54
             Slettet_55 = 55
             Feil_i_ordrenummer_61 = 61
             Feil_i_kundenr_62 = 62

@@ -224,34 +224,6 @@ Namespace Fakturering
                 Generell_feil_99
             End Enum
 
-            ''' <summary>
-            ''' Integer values follow declaration order (OK_00 = 0, Feil_i_ordrenummer_61 = 6,
-            ''' Generell_feil_99 = 18), not the suffixes. The same suffix means different things
-            ''' across these enums: 52 is Ikke_tillatt here but Finnes in
-            ''' BelopslinjeReturMelding, and 53 is Sluttmeldt here but Ikke_tillatt there. A
-            ''' code must be read with the enum of the operation that returned it.
-            ''' </summary>
-            Public Enum BilOrdreDanningReturMelding
-                OK_00
-                Ikke_funnet_51
-                Ikke_tillatt_52
-                Sluttmeldt_53
-                Fakturert_54
-                Slettet_55
-                Feil_i_ordrenummer_61
-                Feil_i_kundenr_62
-                Feil_i_ordredato_63
-                Feil_i_registreringsnr_64
-                Feil_i_selgernr_65
-                Feil_i_ordretype_66
-                Feil_i_fakturatype_67
-                Feil_i_salgskanal_68
-                Feil_i_mvakode_69
-                Feil_i_betalingsmetode_70
-                Feil_i_salgsted_71
-                Feil_i_innbytteregnr_72
-                Generell_feil_99
-            End Enum
 
             ''' <summary>
             ''' Values follow declaration order (Ordrenr_ikke_angitt_01 = 1, Slettet_55 = 4,

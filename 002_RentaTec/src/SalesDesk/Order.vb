@@ -1,4 +1,3 @@
-Imports IBM
 
 Namespace SalesDesk
 
