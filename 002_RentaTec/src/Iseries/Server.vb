@@ -155,12 +155,12 @@ Namespace Iseries
                             .Open()
                             .Close()
                         End With
-
+                        NewPSWConnection = True
                     End Using
                 Catch ex As Exception
 
                 End Try
-
+                Return (NewPSWConnection)
             End If
 
         End Function
@@ -372,9 +372,9 @@ Namespace Iseries
                 ";DataCompression=True;")
                     ' Connect handles its own errors and raises the failure events. Close then
                     ' releases the connection.
-                    Connect(True)
+                    Dim ok As Boolean = Connect(True)
                     Close()
-                    Return (True)
+                    Return (ok)
                 Catch ex As Exception
                     Return (False)
                 End Try
