@@ -342,7 +342,7 @@ Partial Public Class Biladministrasjon
                 Dim paramInngaendeFakturaDato As IBM.Data.DB2.iSeries.iDB2Parameter
                 paramInngaendeFakturaDato = New IBM.Data.DB2.iSeries.iDB2Parameter("fakturadato_importor", IBM.Data.DB2.iSeries.iDB2DbType.iDB2Char)
                 paramInngaendeFakturaDato.Direction = ParameterDirection.InputOutput
-                paramInngaendeFakturaDato.Value = ls.InngaendeFakturaDato.trim
+                paramInngaendeFakturaDato.Value = ls.InngaendeFakturaDato.ToString.Trim
                 Dim paramAnkommetLagerDato As IBM.Data.DB2.iSeries.iDB2Parameter
                 paramAnkommetLagerDato = New IBM.Data.DB2.iSeries.iDB2Parameter("ankommet_lager_dato", IBM.Data.DB2.iSeries.iDB2DbType.iDB2Char)
                 paramAnkommetLagerDato.Direction = ParameterDirection.InputOutput
@@ -504,7 +504,7 @@ Partial Public Class Biladministrasjon
 
                 ' The result is built from the procedure's feilstatuser output and replaces
                 ' the object created at the start.
-                feilhaandtering = LesFeilkoder(paramFeilstatuser.Value.ToString.Trim)
+                feilhaandtering = LesFeilkoder(paramFeilstatuser.Value.ToString)
 
                 ' FeilFinnes is forced to True whenever the return code is not "00", whatever
                 ' the parsed statuses say. The flag therefore reports failure even when

@@ -203,8 +203,8 @@ Partial Public Class Biladministrasjon
 
                 ' Only "00" fills returVerdi. Any other code leaves every field at its default, so
                 ' a missing sale record comes back as an empty SolgtSekvens, not as Nothing or an
-                ' exception. Trim strips the padding of the fixed-width CHAR outputs. The salgsted
-                ' and feilstatuskoder outputs are not copied into the result.
+                ' exception. Trim strips the padding of the fixed-width CHAR outputs. The
+                ' feilstatuskoder output is not copied into the result.
                 If Return_Kode.Value.ToString.Trim = "00" Then
                     With returVerdi
                         ' Regnr and Sekvens are taken from the procedure's output rather than from
@@ -248,7 +248,8 @@ Partial Public Class Biladministrasjon
                         .Status = In_Statuskode.Value.ToString.Trim
                         .SisteForfall = In_SisteForfall.Value.ToString.Trim
                         .KmstandVedLevering = In_KmstandLevering.Value.ToString.Trim
-                        .Kode = In_Kode.Value.ToString.Trim
+                        .Fakturatype = In_Kode.Value.ToString.Trim
+                        .Salgsted = In_Solgtsted.Value.ToString.Trim
 
                     End With
                 End If
@@ -439,9 +440,6 @@ Partial Public Class Biladministrasjon
 
                 Dim In_Kode As New iBM.Data.DB2.iSeries.iDB2Parameter("fakturalayoutkode", iDB2.iDB2DbType.iDB2Char)
                 In_Kode.Direction = ParameterDirection.InputOutput
-                ' This slot takes ss.Fakturatype, while Hentsolgtdata stores the output of the
-                ' same slot in Kode. A SolgtSekvens obtained from Hentsolgtdata therefore carries
-                ' this value in Kode, not in Fakturatype, when it is passed back here.
                 In_Kode.Value = ss.Fakturatype
 
                 Dim In_Solgtsted As New iBM.Data.DB2.iSeries.iDB2Parameter("salgsted", iDB2.iDB2DbType.iDB2Char)
@@ -504,7 +502,7 @@ Partial Public Class Biladministrasjon
                 ' for any return code other than "00", regardless of what LesSolgtsekvensFeilkoder
                 ' found. Callers should therefore test FeilFinnes rather than only the parsed
                 ' codes.
-                returVerdi = LesSolgtsekvensFeilkoder(In_Feilstatuskoder.Value.ToString.Trim)
+                returVerdi = LesSolgtsekvensFeilkoder(In_Feilstatuskoder.Value.ToString)
                 If Not Return_Kode.Value.ToString.Trim = "00" Then
                     returVerdi.FeilFinnes = True
                 End If
