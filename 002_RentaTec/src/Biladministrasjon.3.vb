@@ -12,7 +12,7 @@ Partial Public Class Biladministrasjon
         Public Shared Function HentFraVegvesenside(ByVal regnr As String) As BilWebInfo
             ' Reads the vehicle page for a registration number and pulls the last approved
             ' periodic inspection and the next deadline out of its HTML by text markers.
-            Dim src = "https://www.vegvesen.no/Kjoretoy/Kjop+og+salg/Kj%C3%B8ret%C3%B8yopplysninger?registreringsnummer=" & regnr
+            Dim src = If(Environment.GetEnvironmentVariable("VEGVESEN_URL"), "https://www.vegvesen.no") & "/Kjoretoy/Kjop+og+salg/Kj%C3%B8ret%C3%B8yopplysninger?registreringsnummer=" & regnr
             Dim srequest As System.Net.HttpWebRequest = System.Net.WebRequest.Create(src)
             srequest.UseDefaultCredentials = True
             srequest.UserAgent = "Mozilla/5.0 (Windows NT 6.3; Trident/7.0; rv:11.0) like Gecko"
@@ -98,7 +98,7 @@ Partial Public Class Biladministrasjon
             Dim result As New BilAPI_Info
             If understellsnr = "" Then Return result
 
-            Dim url As String = "https://www.vegvesen.no/ws/no/vegvesen/kjoretoy/felles/datautlevering/enkeltoppslag/kjoretoydata?understellsnummer=" & understellsnr
+            Dim url As String = If(Environment.GetEnvironmentVariable("VEGVESEN_URL"), "https://www.vegvesen.no") & "/ws/no/vegvesen/kjoretoy/felles/datautlevering/enkeltoppslag/kjoretoydata?understellsnummer=" & understellsnr
             Dim restapi As New RestHelpers("YOUR_API_KEY")
             restapi.svvauth = True
             Dim jsonstring As String = restapi.GetRest(url)
@@ -108,7 +108,7 @@ Partial Public Class Biladministrasjon
                 Dim jObj As JObject = JObject.Parse(jsonstring)
                 ' Only the first vehicle in kjoretoydataListe is used. A missing inspection block
                 ' gives HarData = False, and nothing is written.
-                If jObj.Count = 0 Or jObj("kjoretoydataListe")(0)("periodiskKjoretoyKontroll") Is Nothing Then
+                If jObj.Count = 0 OrElse jObj("kjoretoydataListe")(0)("periodiskKjoretoyKontroll") Is Nothing Then
                     result.HarData = False
                 Else
                     ' A missing date becomes "" rather than Nothing.
@@ -196,7 +196,7 @@ Partial Public Class Biladministrasjon
             If understellsnr = "" Then Return result
             Dim serie = understellsnr
             Dim url As String = "https://hotell.difi.no/api/json/vegvesen/utek?query=" & serie
-            url = "https://hotell.difi.no/api/json/vegvesen/utek?understellsnr=" & serie
+            url = If(Environment.GetEnvironmentVariable("DIFI_URL"), "https://hotell.difi.no") & "/api/json/vegvesen/utek?understellsnr=" & serie
 
             Dim restapi As New RestHelpers("")
             Dim jsonstring As String = restapi.GetRest(url)
@@ -237,7 +237,7 @@ Partial Public Class Biladministrasjon
         ''' and with ¤ for quotes.
         ''' </summary>
         Public Shared Function HentFraRegnrInfoWebside(ByVal regnr As String) As BilWebInfo
-            Dim src = "https://regnr.info/" & regnr
+            Dim src = If(Environment.GetEnvironmentVariable("REGNRINFO_URL"), "https://regnr.info") & "/" & regnr
             Dim srequest As System.Net.HttpWebRequest = System.Net.WebRequest.Create(src)
             srequest.UseDefaultCredentials = True
             srequest.UserAgent = "Mozilla/5.0 (Windows NT 6.3; Trident/7.0; rv:11.0) like Gecko"
@@ -305,7 +305,7 @@ Partial Public Class Biladministrasjon
         ''' return.
         ''' </summary>
         Public Shared Function HentInfoFraWeb(ByVal regnr As String) As BilWebInfo
-            Dim src = "http://www.vegvesen.no/Kjoretoy/Eie+og+vedlikeholde/EU-kontroll/Kontrollfrist?registreringsnummer=" & regnr
+            Dim src = If(Environment.GetEnvironmentVariable("VEGVESEN_URL"), "http://www.vegvesen.no") & "/Kjoretoy/Eie+og+vedlikeholde/EU-kontroll/Kontrollfrist?registreringsnummer=" & regnr
             Dim srequest As System.Net.WebRequest = System.Net.WebRequest.Create(src)
             Dim sresponse As System.Net.WebResponse = srequest.GetResponse()
             Dim bilfilstream As Stream = sresponse.GetResponseStream()
