@@ -69,7 +69,8 @@ Namespace IBM.Data.DB2.iSeries
                         Case "newpwd"
                             _newPassword = val
                         Case "connection timeout"
-                            b.Timeout = Math.Min(CInt(val), 1024)
+                            ' At least 2: Npgsql 4.1 cuts the time left for loading the server's types to whole seconds.
+                            b.Timeout = Math.Min(Math.Max(CInt(val), 2), 1024)
                     End Select
                 Next
                 If b.Host Is Nothing Then b.Host = "127.0.0.1"
