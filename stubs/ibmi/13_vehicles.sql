@@ -139,12 +139,17 @@ create procedure ixnera.dtp8013r(inout chassisnr text, inout sist text, inout ne
 create procedure ixnera.dtp314r(inout regnr text, inout p2 text, inout p3 text, inout p4 text, inout p5 text, inout p6 text,
   inout p7 text, inout p8 text, inout p9 text, inout p10 text, inout p11 text, inout p12 text, inout p13 text, inout p14 text,
   inout p15 text, inout p16 text, inout p17 text, inout returkode text) language plpgsql as $$
+declare r text := regnr; k text := returkode;
 begin
   select rpad(s.regnr, 10), s.siste_kode_gj, s.siste_tekst_gj, s.siste_dato_gj, s.siste_kode, s.siste_tekst, s.siste_dato, s.neste_kode,
     s.neste_tekst, s.neste_dato, s.servicetabell, s.aarsakskode, s.kmstand, s.kmstand_dato, s.beregnet_kmstand, s.aarsservice_tekst,
     s.aarsservice_dato, '00'
   into regnr, p2, p3, p4, p5, p6, p7, p8, p9, p10, p11, p12, p13, p14, p15, p16, p17, returkode
-  from ixnera.servicedata s where s.regnr = dtp314r.regnr;
+  from ixnera.servicedata s where s.regnr = r;
+  if not found then
+    select r, '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', k
+    into regnr, p2, p3, p4, p5, p6, p7, p8, p9, p10, p11, p12, p13, p14, p15, p16, p17, returkode;
+  end if;
 end $$;
 
 -- dbp202R: lays out a new regnr in the register; '00' when it was added, the code as sent when it was there already.
@@ -186,6 +191,7 @@ create procedure ixnera.dbp205r(inout regnr text, inout sekvens text, inout p3 t
 declare s numeric := ixnera.vh_num(sekvens);
 begin
   if returkode = '01' then
+    if not exists (select from qs36f."D.BSLG" x where x.sregfb = regnr and x.sseqfb = s) then return; end if;
     select x.ssasfb, x.ssdtfb, x.sibnfb, x.srgdfb, x.skjkfb, x.sbbkfb, x.sfslfb, x.slldfb, x.sexkfb, x.sfkdfb, x.sktnfb, x.skdtfb,
       x.sfknfb, x.skfnfb, x.smdtfb, x.skokfb, x.sefnfb, x.sedtfb, x.sfakfb, x.sknnfb, x.sndtfb, x.skrkfb, x.sinbfb, x.sskifb, x.ssfffb,
       x.skvlfb, x.sftpfb, x.ssstfb, '00'
