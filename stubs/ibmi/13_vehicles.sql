@@ -82,16 +82,18 @@ create table if not exists ixnera.rutinestatus (rutine char(10) not null default
 create function ixnera.vh_num(v text) returns numeric language sql immutable as
   $$select coalesce(nullif(replace(trim(v), ',', '.'), '')::numeric, 0)$$;
 create function ixnera.vh_flagg(v text[], maske text) returns text language plpgsql immutable as $$
-declare f text := ''; x text;
+declare f text := ''; x text; m text;
 begin
   for i in 1 .. length(maske) loop
     x := trim(coalesce(v[i], ''));
-    f := f || case when substr(maske, i, 1) = 'D' and x not in ('', '0')
-                     and (x !~ '^\d{8}$' or to_char(to_date(x, 'YYYYMMDD'), 'YYYYMMDD') <> x) then 'X'
-                   when substr(maske, i, 1) in ('D', 'N') and x !~ '^-?\d*([.,]\d*)?$' then 'X' else ' ' end;
+    m := substr(maske, i, 1);
+    begin
+      f := f || case when m = 'D' and x not in ('', '0') and (x !~ '^\d{8}$' or to_char(to_date(x, 'YYYYMMDD'), 'YYYYMMDD') <> x) then 'X'
+                     when m in ('D', 'N') and x !~ '^-?\d*([.,]\d*)?$' then 'X' else ' ' end;
+    exception when others then f := f || 'X';
+    end;
   end loop;
   return f;
-exception when others then return repeat('X', length(maske));
 end $$;
 
 -- dtp066r: the service tables, code and name.
