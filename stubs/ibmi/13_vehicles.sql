@@ -184,7 +184,7 @@ begin
 end $$;
 
 -- dbp205R: a sale record. '01' reads it ('00' when found); '21' checks the fields (28 flags, 'X' at a wrong date or number)
--- and saves the record when all are blank ('00'), else answers '99'.
+-- and saves the record when all are blank ('00'), else answers '99'. Other codes are handed back as sent.
 create procedure ixnera.dbp205r(inout regnr text, inout sekvens text, inout p3 text, inout p4 text, inout p5 text, inout p6 text,
   inout p7 text, inout p8 text, inout p9 text, inout p10 text, inout p11 text, inout p12 text, inout p13 text, inout p14 text,
   inout p15 text, inout p16 text, inout p17 text, inout p18 text, inout p19 text, inout p20 text, inout p21 text, inout p22 text,
@@ -200,8 +200,8 @@ begin
     into p3, p4, p5, p6, p7, p8, p9, p10, p11, p12, p13, p14, p15, p16, p17, p18, p19, p20, p21, p22, p23, p24, p25, p26, p27, p28,
       p29, p30, returkode
     from qs36f."D.BSLG" x where x.sregfb = regnr and x.sseqfb = s;
-    return;
   end if;
+  if returkode <> '21' then return; end if;
   feilstatuskoder := ixnera.vh_flagg(array[p3, p4, p5, p6, p7, p8, p9, p10, p11, p12, p13, p14, p15, p16, p17, p18, p19, p20, p21,
     p22, p23, p24, p25, p26, p27, p28, p29, p30], ' D D   D   D  D  D  D   DN  ');
   if trim(feilstatuskoder) <> '' then returkode := '99'; return; end if;
@@ -216,8 +216,9 @@ begin
   returkode := '00';
 end $$;
 
--- dbp204R: saves a stock period after checking its fields (22 flags, 'X' at a wrong date or number; '99' and no save
--- when any is set). The production week comes as wwyyyy, as the readers show it, and is stored as yyyyww.
+-- dbp204R: '21' saves a stock period after checking its fields (22 flags, 'X' at a wrong date or number; '99' and no save
+-- when any is set); other codes are handed back as sent. The production week comes as wwyyyy, as the readers show it,
+-- and is stored as yyyyww.
 create procedure ixnera.dbp204r(inout regnr text, inout sekvens text, inout p3 text, inout p4 text, inout p5 text, inout p6 text,
   inout p7 text, inout p8 text, inout p9 text, inout p10 text, inout p11 text, inout p12 text, inout p13 text, inout p14 text,
   inout p15 text, inout p16 text, inout p17 text, inout p18 text, inout p19 text, inout p20 text, inout p21 text, inout p22 text,
@@ -226,6 +227,7 @@ create procedure ixnera.dbp204r(inout regnr text, inout sekvens text, inout p3 t
 language plpgsql as $$
 declare s numeric := ixnera.vh_num(sekvens);
 begin
+  if returkode <> '21' then return; end if;
   feilstatuser := ixnera.vh_flagg(array[p3, p4, p5, p6, p7, p8, p9, p10, p11, p12, p13, p14, p15, p16, p17, p18, p19, p20, p21,
     p22, p23, p24], '   DND DDD D    NDD DD');
   if trim(feilstatuser) <> '' then returkode := '99'; return; end if;
