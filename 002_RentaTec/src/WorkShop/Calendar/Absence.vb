@@ -154,7 +154,7 @@ Namespace WorkShop.Calendar
 
                 Dim Parmgjentatildato As New iDB2Parameter("gjentatildato", iDB2DbType.iDB2VarChar)
                 Parmgjentatildato.Direction = ParameterDirection.InputOutput
-                If Parmgjentatildato.Value.ToString.Trim = "" Then
+                If RecurringToDate = Date.MinValue Then
                     Parmgjentatildato.Value = "01/01/0001"
                 Else
                     Parmgjentatildato.Value = Formats.DateFormats.GetDateStr(RecurringToDate)
@@ -239,7 +239,7 @@ Namespace WorkShop.Calendar
 
                 Dim Parmgjentatildato As New iDB2Parameter("gjentatildato", iDB2DbType.iDB2VarChar)
                 Parmgjentatildato.Direction = ParameterDirection.InputOutput
-                If Parmgjentatildato.Value.ToString.Trim = "" Then
+                If RecurringToDate = Date.MinValue Then
                     Parmgjentatildato.Value = "01/01/0001"
                 Else
                     Parmgjentatildato.Value = Formats.DateFormats.GetDateStr(RecurringToDate)
