@@ -18,6 +18,8 @@ Namespace WorkShop.Calendar
             _worklist = calendarDayWorklist
 
             GetDayMinutes(calendarDaySetting)
+            GetDayWorkMinutes()
+            GetDaySpareMinutes()
         End Sub
 
         ''' <summary>
@@ -40,12 +42,17 @@ Namespace WorkShop.Calendar
         End Sub
 
 
+        ''' <summary>
+        ''' The minutes of the worklist's orders on this day.
+        ''' </summary>
         Private Sub GetDayWorkMinutes()
-
+            For Each o As Order In _worklist
+                If CDate(o.OrderDate).Date = _dayDate.Date Then _totalWorkMinutes += o.MinuteRange
+            Next
         End Sub
 
         Private Sub GetDaySpareMinutes()
-
+            _totalSpareMinutes = _totalAvailableMinutes - _totalWorkMinutes
         End Sub
 
         Public ReadOnly Property TotalAvailableMinutes() As Integer
