@@ -2797,7 +2797,7 @@ Public Class OrderJournal
             ' The job list is rebuilt from WorkDescriptionList even when the return code is not
             ' "00".
             JobList.Clear()
-            Dim waList As New WorkDescriptionList(Id, server, "")
+            Dim waList As New WorkDescriptionList(Id, server, offerPar)
             For Each a As WorkDescription In waList
                 JobList.Add(New JobbListItem(a.Text, a.Code))
             Next
