@@ -3348,6 +3348,7 @@ Public Class OrderJournal
                 pol.FkInndato = paraFkInndato.Value.ToString.Trim
                 pol.FkInnKl = paraFkInnKl.Value.ToString.Trim
                 pol.FkKlardato = paraFkKlardato.Value.ToString.Trim
+                pol.FkKlarKl = paraFkKlarKl.Value.ToString.Trim
                 pol.FkKmstand = paraFkKmstand.Value.ToString.Trim
                 pol.FkKunderef = paraFkKunderef.Value.ToString.Trim
                 pol.FkLagerplass = paraFkLagerplass.Value.ToString.Trim

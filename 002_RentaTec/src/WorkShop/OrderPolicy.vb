@@ -89,6 +89,14 @@ Namespace WorkShop
                 _fk_klardato = value
             End Set
         End Property
+        Public Property FkKlarKl() As String
+            Get
+                Return _fk_klarkl
+            End Get
+            Set(ByVal value As String)
+                _fk_klarkl = value
+            End Set
+        End Property
         Public Property FkSelgernr() As String
             Get
                 Return _fk_selgernr
