@@ -229,13 +229,24 @@ Public Class OrderJournal
         Return ts
     End Function
     Public Shared Function HentTakstinfo(oj As OrderJournal, server As Iseries.Server) As TakstInfo
-        Dim ts As New TakstInfo
-
-        Return ts
+        Return oj.HentTakstinfo(server)
     End Function
+    ''' <summary>
+    ''' The same DSIT001 fields for the journal of an order number.
+    ''' </summary>
     Public Shared Function HentTakstinfo(ordrenr As String, server As Iseries.Server) As TakstInfo
         Dim ts As New TakstInfo
-
+        Using sc As New iDB2Command()
+            sc.Connection = server.Connection
+            sc.CommandText = "select TDNRFS,TON2FS,TTANFS,TTABFS from " & SystemSettings.Sql_Dagv_Lib & ".DSIT001 where TON2FS=?"
+            sc.Parameters.Add(New iDB2Parameter("ordrenr", ordrenr))
+            Dim read As iDB2DataReader = sc.ExecuteReader
+            If read.Read = True Then
+                ts.Takstnr = read("TTANFS").ToString.Trim
+                ts.Takstbelop = read("TTABFS").ToString.Trim
+            End If
+            read.Close()
+        End Using
         Return ts
     End Function
     Public Shared Function OppdaterVarlingTid(ordrenr As String, server As Iseries.Server) As String
