@@ -844,7 +844,8 @@ Namespace IBM.Data.DB2.iSeries
             Tuple.Create(New Regex("\bBLOB\s*\(\s*\d+\s*\)", RegexOptions.IgnoreCase), "bytea"),
             Tuple.Create(New Regex("\bCURRENT\s+(DATE|TIME|TIMESTAMP)\b", RegexOptions.IgnoreCase), "CURRENT_$1"),
             Tuple.Create(New Regex("'(\d\d)\.(\d\d)\.(\d{4})'"), "'$3-$2-$1'"),
-            Tuple.Create(New Regex("'(\d\d)\.(\d\d)\.(\d\d)'"), "'$1:$2:$3'")
+            Tuple.Create(New Regex("'(\d\d)\.(\d\d)\.(\d\d)'"), "'$1:$2:$3'"),
+            Tuple.Create(New Regex("([=<>]\s*-?\d+),(\d)"), "$1.$2")
         }
 
         ' Nothing for a statement that has no PostgreSQL counterpart and changes no data (LABEL ON).
