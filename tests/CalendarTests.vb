@@ -160,7 +160,7 @@ Public Class CalendarTests
     <Fact>
     Public Sub WJ_J9_ListMechanicsAndLookUpAName()
         Dim server = Staff(Connect())
-        Dim ours = Function(l As List(Of Mechanic)) l.Where(Function(m) m.Id Like "90#").Select(Function(m) m.Id & " " & m.Name.Trim & " " & m.Department).ToArray
+        Dim ours = Function(l As List(Of Mechanic)) l.Where(Function(m) m.Id Like "90[1-4]").Select(Function(m) m.Id & " " & m.Name.Trim & " " & m.Department).ToArray
         Assert.Equal({"901 Ola Mekaniker 005", "902 Kari Mekaniker 012"}, ours(New Mechanics(server)))
         Assert.Equal({"901 Ola Mekaniker 005"}, ours(New Mechanics(server, "5")))
         Assert.Equal({"901 Ola Mekaniker 005", "902 Kari Mekaniker 012", "903 Per Sluttet 005", "904 Lise Kontor 901"}, ours(New MechanicsAll(server)))

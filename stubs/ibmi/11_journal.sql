@@ -322,7 +322,7 @@ begin
     '' telefonprivat, '' telefonarbeid, coalesce(r.rtl3fr::text, '') telefonmobil, '' faxpriv, '' faxarb,
     '' bankgironr, '0' personnr, '' kundekategori, '' samlefaktura, '' enkeltfaktura, p3 regnr,
     coalesce(b.bmrkfb::text, '') merke, coalesce(b.bmkdfb::text, '') modellkod, '' modellbet, '' fargekutvendig,
-    '' fargekinnvend, '' utstyrfraimp, '0' arsmod, '0' vekt, '' forsteregd, '' kilometerstand, '' tekniskmmodellk,
+    '' fargekinnvend, '' utstyrfraimp, '0' arsmod, '0' vekt, '' forsteregd, '0' kilometerstand, '' tekniskmmodellk,
     '' chassisnummer, '' internnummer, '' biltype, '' bilkode, '' klassifkode, '' serviceavtale, '' servicadato,
     '' typegodkjennelse, '0' motorvolum, '' dekkdimensjon, '' drivhjul, '' nokkelnummer
   from (select 1) x
@@ -350,7 +350,7 @@ do $$ begin
   if to_regprocedure('ixnera.dtp016r(text,text)') is null then
     create function ixnera.dtp016r(dagboknr text, tilbud text) returns table (kode text, tekst text)
     language sql as 'select l.kode, l.tekst from ixnera.dagbok_linje l
-      where l.nr = ixnera.dtp_nr(dagboknr) and l.tilbud = coalesce(trim(tilbud), '''') order by l.seq';
+      where l.nr = ixnera.dtp_nr(dagboknr) and l.tilbud = coalesce(trim(dtp016r.tilbud), '''') order by l.seq';
   end if;
 end $$;
 
@@ -436,7 +436,7 @@ begin
   select v[1], v[2], v[3], v[4], v[5], v[6], v[7], v[8], v[9], v[10], v[11], v[12], v[13], v[14], v[15], v[16],
     v[17], v[18], v[19]
   into p3, p4, p5, p6, p7, p8, p9, p10, p11, p12, p13, p14, p15, p16, p17, p18, p19, p20, p21
-  from (select f.verdier v from ixnera.fakturapolicy f where f.fakturatype = trim(fakturatype)) x;
+  from (select f.verdier v from ixnera.fakturapolicy f where f.fakturatype = trim(dtp255r.fakturatype)) x;
   retur := case when found then '00' else '51' end;
 end $$;
 
