@@ -67,6 +67,20 @@ Public Class JournalTests
         Assert.NotEqual("", oj.OrderId)
         Assert.Equal(id, oj.JournalId)
         Assert.Equal({"K2 Bytt hjul", "K3 Vask"}, Lines(server, id))
+        Dim orderId = oj.OrderId
+        oj.JobList.Add(New JobbListItem("Polering", "K4"))
+        Assert.True(oj.SaveWithAction(server, "21"))
+        Assert.Equal({id, orderId}, {oj.JournalId, oj.OrderId})
+        Assert.Equal(3, Lines(server, id).Length)
+        ' Before version 01930 the journal goes out without utskriftkode.
+        SystemSettings.i5_wg_version = "01920"
+        Try
+            Dim older = Journal("Gammel")
+            Assert.True(older.Save(server))
+            Assert.Equal({"K1 Gammel"}, Lines(server, older.JournalId))
+        Finally
+            SystemSettings.i5_wg_version = "01950"
+        End Try
         server.Close()
     End Sub
 

@@ -15,8 +15,8 @@ create or replace function ixnera.dtp_tid(s text) returns time language sql immu
 create or replace function ixnera.dtp_nr(s text) returns numeric language sql immutable as $$
   select case when trim(coalesce(s, '')) ~ '^-?\d+([.,]\d+)?$' then replace(trim(s), ',', '.')::numeric else 0 end $$;
 
--- A program of another area that these jobs call, made here only when that area has not made it:
--- it hands its n parameters back as sent.
+-- A program whose reply these jobs take as sent (several belong to other areas), made here only when
+-- no file before this one has made it: it hands its n parameters back as sent.
 create or replace procedure ixnera.dtp_gjennom(navn text, n int) language plpgsql as $$
 begin
   if not exists (select from pg_proc p join pg_namespace s on s.oid = p.pronamespace
@@ -459,12 +459,16 @@ create function ixnera.dtp030r(fra text, til text) returns table (dagboknr numer
   select d.nr, d.f[1], d.f[2], d.f[3], d.f[5], d.f[13], d.sendt from ixnera.dagbok d
   where ixnera.dtp_dato(d.f[3]) between ixnera.dtp_dato(fra) and ixnera.dtp_dato(til) order by d.nr $$;
 
--- dtp234r: the journal of an order number: "00" with it in p2, or "51".
-create procedure ixnera.dtp234r(inout ordrenr text, inout dagboknr text, inout retur text) language plpgsql as $$
-begin
-  select d.nr::text into dagboknr from ixnera.dagbok d
-  where ixnera.dtp_nr(d.f[13]) = ixnera.dtp_nr(ordrenr) and ixnera.dtp_nr(ordrenr) <> 0;
-  retur := case when found then '00' else '51' end;
+-- dtp234r (also workshop orders'): the journal of an order number (DSIT001): "00" with it in p2, or "51".
+do $$ begin
+  if to_regprocedure('ixnera.dtp234r(text,text,text)') is null then
+    create procedure ixnera.dtp234r(inout ordrenr text, inout dagboknr text, inout retur text) language plpgsql as $b$
+    begin
+      select s.tdnrfs::text into dagboknr from dagvdta.dsit001 s
+      where s.ton2fs = ixnera.dtp_nr(ordrenr) and s.ton2fs <> 0 limit 1;
+      retur := case when found then '00' else '51' end;
+    end $b$;
+  end if;
 end $$;
 
 -- dtp042r: the journals as created, newest first (journal, customer, regnr, date, time, status);
