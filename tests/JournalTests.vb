@@ -12,7 +12,7 @@ Public Class JournalTests
         Exec(server, "delete from qs36f.""D.BREG"" where bregfb = 'JT99042'")
         Exec(server, "insert into qs36f.""D.BREG"" (bregfb, bmrkfb, bmkdfb) values ('JT99042', 'TOYOTA', 'COROLLA')")
         Exec(server, "delete from tidrdta.dtia001 where aansft::text in ('905','906','907')")
-        Exec(server, "insert into tidrdta.dtia001 (aansft, anvnft, aavdft, akodft, aaonft) values (905, 'Jon Mekaniker', 5, '', 0), (906, 'Siv Mekaniker', 5, '', 990024), (907, 'Tor Sluttet', 5, 'U', 990024)")
+        Exec(server, "insert into tidrdta.dtia001 (aansft, anvnft, aavdft, akodft, aaonft) values ('905', 'Jon Mekaniker', 5, '', 0), ('906', 'Siv Mekaniker', 5, '', 990024), ('907', 'Tor Sluttet', 5, 'U', 990024)")
         Exec(server, "delete from tidrdta.dtiq001 where qansft between 905 and 907")
         Return server
     End Function

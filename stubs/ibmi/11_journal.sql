@@ -52,7 +52,7 @@ alter table dagvdta.dsin001 add column if not exists nseqfs numeric(4) not null 
   add column if not exists ntkdfs char(2) not null default '', add column if not exists ntxtfs char(105) not null default '';
 create table if not exists dagvdta.dsio001 (odnrfs numeric(7) not null default 0);
 alter table dagvdta.dsio001 add column if not exists ostsfs char(1) not null default '';
-create table if not exists tidrdta.dtia001 (aansft numeric(5) not null default 0);
+create table if not exists tidrdta.dtia001 (aansft char(5) not null default '');
 alter table tidrdta.dtia001 add column if not exists anvnft char(30) not null default '',
   add column if not exists aavdft numeric(3) not null default 0, add column if not exists akodft char(1) not null default '',
   add column if not exists aaonft numeric(7) not null default 0;
