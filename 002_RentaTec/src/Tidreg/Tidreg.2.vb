@@ -1279,7 +1279,7 @@ Namespace Tidreg
 
                 cmd.Parameters.Add("ansatt", iDB2DbType.iDB2Char)
                 cmd.Parameters("ansatt").Direction = ParameterDirection.InputOutput
-                cmd.Parameters("ansatt").Value = ansattnr
+                cmd.Parameters("ansatt").Value = nrToUse
 
                 Dim rdr As iDB2DataReader = cmd.ExecuteReader
 
@@ -1357,14 +1357,14 @@ Namespace Tidreg
 
 
                             ' A row is the running clocking when item 6 or 7 reads "løper". It
-                            ' replaces LopendeStempling with empty billing code and job type, and
-                            ' is not added to the list.
+                            ' replaces LopendeStempling with an empty job type, and is not added to
+                            ' the list.
                             Dim hasStempling As Boolean
 
                             'Sjekker om stemplingen er lopende
                             If items(7).Trim = "løper" Or items(6).Trim = "løper" Then
                                 'Oppretter stemplingen som løpende stempling
-                                _lopendeStempling = New Stempling(ordre, avdeling, startDato, startKlokke, sluttDato, sluttKlokke, "", "", CStr(longLinjenr))
+                                _lopendeStempling = New Stempling(ordre, ordre, ansattnr, "", startDato, startKlokke, sluttKlokke, "", CStr(longLinjenr))
                             Else
                                 ' The first row read, counting skipped rows, is left out of the
                                 ' list when LopendeStempling is still Nothing. A running clocking
@@ -1377,7 +1377,7 @@ Namespace Tidreg
                                 If hasStempling Then
 
                                     'Legger stemplingen til i listen over stemplinger som skal hentes
-                                    Dim stempling As New Stempling(ordre, avdeling, startDato, startKlokke, sluttDato, sluttKlokke, fakturakode, jobbtype, CStr(longLinjenr))
+                                    Dim stempling As New Stempling(ordre, ordre, ansattnr, jobbtype, startDato, startKlokke, sluttKlokke, "", CStr(longLinjenr))
                                     resultat.Add(stempling)
 
                                 End If
