@@ -116,17 +116,12 @@ create procedure ixnera.dbp219r(inout mkd text, inout mbt text, inout chn text, 
   select mkd, mbt, chn, mar, frg, fku, mrk, btp, vkt, tgk, vol, gum, gar, ath, '00';
 $$;
 
--- dbp220r: runs the AutoSys data generation (routine DBP505R) for the system's data library; dap002r reports the run.
+-- dbp220r: runs the AutoSys data generation (routine DBP505R) for the system's data library; dap002r (07_crm.sql) reports the run.
 create procedure ixnera.dbp220r(inout kode text) language sql as $$
   delete from ixnera.rutinestatus where rutine = 'DBP505R' and (bibliotek, prefiks) = (select lib_qs36f, prefix_qs36f from ixnera.sysrec);
   insert into ixnera.rutinestatus select 'DBP505R', lib_qs36f, prefix_qs36f, 'Generer AutoSys-data', current_date, localtime(0),
     current_date, localtime(0), upper(current_user), 'Fullført' from ixnera.sysrec;
   select '00';
-$$;
-create function ixnera.dap002r(prg text, bibl text, prfx text, kode text) returns table(rutine char(10), tekst char(50),
-  datostartet date, klokkenstartet time, datoferdig date, klokkenferdig time, brukerid char(10), status varchar(20)) language sql as $$
-  select r.rutine, r.tekst, r.datostartet, r.klokkenstartet, r.datoferdig, r.klokkenferdig, r.brukerid, r.status from ixnera.rutinestatus r
-  where r.rutine = prg and (bibl = '' or r.bibliotek = bibl) and (prfx = '' or r.prefiks = prfx)
 $$;
 
 -- dtp2081r: the AutoSys technical data of a regnr.
