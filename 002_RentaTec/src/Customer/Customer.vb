@@ -1740,6 +1740,14 @@ Namespace Customer
             If Me.Name = "" Then
                 Throw New Exception("Property Name can not be blank.")
             End If
+            ' A customer taken from a search list holds only the list's fields. The rest of the
+            ' record is loaded first, so that it is not sent blank; the name and address that the
+            ' list gave, or that the caller has set since, are kept.
+            If PartialRendered Then
+                Dim n = _name, a1 = _address1, a2 = _address2, z = _zipcode, c = _city
+                RenderPartial()
+                _name = n : _address1 = a1 : _address2 = a2 : _zipcode = z : _city = c
+            End If
 
             Dim str As String = ""
             Select Case Len(_id.ToString.Trim)
@@ -1824,13 +1832,14 @@ Namespace Customer
                 cmd.Parameters(24).Value = Me.SamlefakturaKode
                 cmd.Parameters(25).Value = Me.Enkeltfakturakode
 
-                LagreForsendelse(server)
                 cmd.ExecuteNonQuery()
 
                 If Not par_returncode.Value.ToString.Trim = "00" Then
                     Throw New Exception("Feilkode " & par_returncode.Value.ToString.Trim & " oppstod. Kunde ble ikke lagret.")
                 End If
 
+                _id = cmd.Parameters(0).Value.ToString.Trim
+                LagreForsendelse(server)
                 Load(cmd.Parameters(0).Value, server)
             End Using
         End Sub
@@ -1949,6 +1958,14 @@ Namespace Customer
             If Me.Name = "" Then
                 Throw New Exception("Property Name can not be blank.")
             End If
+            ' A customer taken from a search list holds only the list's fields. The rest of the
+            ' record is loaded first, so that it is not sent blank; the name and address that the
+            ' list gave, or that the caller has set since, are kept.
+            If PartialRendered Then
+                Dim n = _name, a1 = _address1, a2 = _address2, z = _zipcode, c = _city
+                RenderPartial()
+                _name = n : _address1 = a1 : _address2 = a2 : _zipcode = z : _city = c
+            End If
 
             ' Pads the id with leading zeros to six characters: "42" becomes "000042", and
             ' "123456" stays as it is. An id of zero length or longer than six characters matches
@@ -2003,7 +2020,7 @@ Namespace Customer
                 cmd.Parameters(5).Value = _zipcode.Replace("'", "")
                 cmd.Parameters(6).Value = _city.Replace("'", "")
                 cmd.Parameters(7).Value = _countrycode.Replace("'", "")
-                ' These are fields, not properties, so saving never triggers RenderPartial.
+                ' These are fields, not properties: a partial customer was completed above.
                 cmd.Parameters(8).Value = _phoneHome.Replace("'", "")
                 cmd.Parameters(9).Value = _phoneWork.Replace("'", "")
                 cmd.Parameters(10).Value = _cellPhone.Replace("'", "")
@@ -2051,11 +2068,6 @@ Namespace Customer
                 cmd.Parameters(31).Value = Me.Lev_Poststed
                 cmd.Parameters(32).Value = Me.Lev_Land
 
-                ' The shipping choice is written to RESKT before dtp2042cl runs and before its
-                ' return code is checked. It therefore stays stored even when the customer save
-                ' then throws. It is keyed on Me.ID as it stands, not on the zero-padded str.
-                LagreForsendelse(server)
-
                 cmd.ExecuteNonQuery()
 
                 ' Any code other than 00 throws, with the code in the message. The reload below
@@ -2064,9 +2076,12 @@ Namespace Customer
                     Throw New Exception("Feilkode " & par_returncode.Value.ToString.Trim & " oppstod. Kunde ble ikke lagret.")
                 End If
 
-                ' The reload uses the id the program hands back in parameter 0, which is
-                ' InputOutput. The object ends up holding the record as the program returned it,
-                ' including zone, reservation and shipping.
+                ' The shipping choice is written to RESKT under the id the program hands back in
+                ' parameter 0, which is InputOutput, so a new customer gets its own row. The reload
+                ' uses the same id. The object ends up holding the record as the program returned
+                ' it, including zone, reservation and shipping.
+                _id = cmd.Parameters(0).Value.ToString.Trim
+                LagreForsendelse(server)
                 Load(cmd.Parameters(0).Value, server)
             End Using
         End Sub

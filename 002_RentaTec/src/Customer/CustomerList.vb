@@ -397,6 +397,10 @@ Namespace Customer
 
             params = New iDB2Parameter() {P1, P2, P3, P4, P5}
             DoSearch(params, server)
+
+            If extendList Then
+                ExtendAutosearchList(server)
+            End If
         End Sub
 
         Public Sub New(ByVal searchName As String, ByVal searchAddress As String, ByVal searchAddress2 As String, ByVal searchZipcode As String, ByVal server As RentaTec.Iseries.Server, Optional ByVal custClass As String = "D", Optional extendList As Boolean = False)
@@ -427,6 +431,10 @@ Namespace Customer
 
             params = New iDB2Parameter() {P1, P2, P3, P4, P5}
             DoSearch(params, server)
+
+            If extendList Then
+                ExtendAutosearchList(server)
+            End If
         End Sub
 
         ''' <summary>

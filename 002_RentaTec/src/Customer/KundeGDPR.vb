@@ -135,9 +135,9 @@ Public Class KundeGDPR
     End Function
 
     ''' <summary>
-    ''' Sends the nine consent fields of kv for kv.KundeNr and refreshes kv in place from the
-    ''' procedure's output. The same instance is returned. server.Connection is not opened here, so
-    ''' it must already be open. Errors from the call are not caught.
+    ''' Sends the nine consent fields and the web fetch date and time of kv for kv.KundeNr and
+    ''' refreshes kv in place from the procedure's output. The same instance is returned.
+    ''' server.Connection is not opened here, so it must already be open. Errors from the call are not caught.
     ''' </summary>
     Public Shared Function OppdaterKontaktValg(kv As KontaktValg, server As RentaTec.Iseries.Server) As KontaktValg
         With kv
@@ -184,9 +184,8 @@ Public Class KundeGDPR
                    .Direction = ParameterDirection.InputOutput,
                    .Value = kv.SosialeMedierTillatt
                    }
-                ' The audit fields from here on are always sent empty, whatever kv holds. They are
-                ' then overwritten from the procedure's output, so only the consent fields above
-                ' carry data in.
+                ' The audit fields from here on are sent empty, whatever kv holds, except the web
+                ' fetch date and time. They are then overwritten from the procedure's output.
                 Dim pOpprettetDato As New IBM.Data.DB2.iSeries.iDB2Parameter("OpprettetDato", 7) With {
                    .Direction = ParameterDirection.InputOutput,
                    .Value = ""
@@ -213,11 +212,11 @@ Public Class KundeGDPR
                    }
                 Dim pHentetFraWebDato As New IBM.Data.DB2.iSeries.iDB2Parameter("HentetFraWebDato", 7) With {
                    .Direction = ParameterDirection.InputOutput,
-                   .Value = ""
+                   .Value = kv.HentetFraWebDato
                    }
                 Dim pHentetFraWebKl As New IBM.Data.DB2.iSeries.iDB2Parameter("HentetFraWebKl", 7) With {
                    .Direction = ParameterDirection.InputOutput,
-                   .Value = ""
+                   .Value = kv.HentetFraWebKl
                    }
                 Dim pForrigeEndretAvBruker As New IBM.Data.DB2.iSeries.iDB2Parameter("ForrigeEndretAvBruker", 7) With {
                    .Direction = ParameterDirection.InputOutput,
