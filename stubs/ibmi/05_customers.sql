@@ -26,6 +26,11 @@ alter table dagvdta.dsit001 add column if not exists tknrfs numeric(6) not null 
   add column if not exists ton2fs numeric(7) not null default 0;
 create table if not exists dagvdta.dsio001 (odnrfs numeric(7) not null default 0);
 alter table dagvdta.dsio001 add column if not exists ostsfs char(1) not null default '';
+create table if not exists dagvdta.dsin001 (ntnrfs numeric(7) not null default 0);
+alter table dagvdta.dsin001 add column if not exists nseqfs numeric(4) not null default 0,
+  add column if not exists ntxtfs char(105) not null default '';
+create table if not exists qs36f."D.BREG" (bregfb char(10) not null default '');
+alter table qs36f."D.BREG" add column if not exists bskdfb char(1) not null default '';
 
 -- This stand-in's own keeping: a customer's 33 dtp2042cl fields (f[1] the number .. f[33] delivery
 -- land) and what the other customer programs keep for it.
@@ -271,6 +276,21 @@ create or replace function ixnera.dtp020r(text, text) returns table (dagboknr nu
   from dagvdta.dsit001 t left join dagvdta.dsio001 o on o.odnrfs = t.tdnrfs
   where t.tknrfs = ixnera.kunde_nr($1) order by t.tdnrfs $$;
 
+-- dtp049r(kundenr, blank for all): the open journals (not invoiced) that have an order number: order
+-- number, customer number and name, registration number, the first note line, the vehicle's status
+-- (BREG, S sold), journal number; the statuses and order type this stand-in does not keep are blank.
+create or replace function ixnera.dtp049r(text) returns table (ordrenr numeric(7), kundenr numeric(6), navn char(30),
+  regnr char(10), notat text, bilstatus char(1), dagboknr numeric(7), anmstatus text, anmbruker text, ankommet text,
+  ordretype text) language sql as $$
+  select t.ton2fs, t.tknrfs, coalesce(r.rnvnfr, ''), t.tregfs,
+    coalesce((select trim(n.ntxtfs) from dagvdta.dsin001 n where n.ntnrfs = t.tdnrfs order by n.nseqfs limit 1), ''),
+    coalesce(b.bskdfb, ''), t.tdnrfs, '', '', '', ''
+  from dagvdta.dsit001 t left join qs36f."D.RESK" r on r.rktofr = t.tknrfs
+    left join qs36f."D.BREG" b on b.bregfb = t.tregfs and t.tregfs <> ''
+    left join dagvdta.dsio001 o on o.odnrfs = t.tdnrfs
+  where t.ton2fs <> 0 and coalesce(o.ostsfs, '') <> 'F' and (trim($1) = '' or t.tknrfs = ixnera.kunde_nr($1))
+  order by t.ton2fs $$;
+
 -- dtp041r(nummer): the messages queued for a phone number or e-mail address, newest first: number,
 -- e-mail, planned date and time, sent date and time, text, message number, status.
 create or replace function ixnera.dtp041r(text) returns table (nummer char(15), epost char(60), planlagt_dato char(8),
@@ -289,3 +309,30 @@ end $$;
 -- dtp068r(kode): the lines of the fixed message text with that code (DSIE001), in sequence order.
 create or replace function ixnera.dtp068r(text) returns table (tekst char(70)) language sql as $$
   select e.etxtfs from dagvdta.dsie001 e where e.emkdfs = trim($1) order by e.eseqfs $$;
+
+-- Remarks on a registration number, a customer number or both (dtp050r, dtp253cl): the same as
+-- issue 8's stand-in, which also keeps dtp252r.
+create table if not exists ixnera.merknad (regnr char(10) not null default '', kundenr char(10) not null default '',
+  sekvens char(3) not null default '', kunpaordre char(1) not null default '', tekst char(70) not null default '');
+create or replace function ixnera.dtp050r(p_regnr text, p_kundenr text)
+  returns table (regnr char(10), kundenr char(10), sekvens char(3), kunpaordre char(1), tekst char(70))
+  language sql as $$
+  select m.regnr, m.kundenr, m.sekvens, m.kunpaordre, m.tekst from ixnera.merknad m
+  where (trim(p_regnr) <> '' and m.regnr = trim(p_regnr)) or (trim(p_kundenr) <> '' and m.kundenr = trim(p_kundenr))
+  order by m.sekvens $$;
+-- returkode 22 adds (and hands back the new sequence), 21 changes text and display code, 23 deletes.
+create or replace procedure ixnera.dtp253cl(inout p_regnr text, inout p_kundenr text, inout p_tekst text,
+  inout p_kunpaordre text, inout p_sekvens text, inout returkode text) language plpgsql as $$
+begin
+  if returkode = '22' then
+    select lpad((coalesce(max(sekvens::int), 0) + 1)::text, 3, '0') into p_sekvens from ixnera.merknad
+      where regnr = coalesce(trim(p_regnr), '') and kundenr = coalesce(trim(p_kundenr), '');
+    insert into ixnera.merknad values (coalesce(p_regnr, ''), coalesce(p_kundenr, ''), p_sekvens, coalesce(p_kunpaordre, ''), coalesce(p_tekst, ''));
+  elsif returkode = '21' then
+    update ixnera.merknad set tekst = coalesce(p_tekst, ''), kunpaordre = coalesce(p_kunpaordre, '')
+      where regnr = coalesce(trim(p_regnr), '') and kundenr = coalesce(trim(p_kundenr), '') and sekvens = trim(p_sekvens);
+  elsif returkode = '23' then
+    delete from ixnera.merknad
+      where regnr = coalesce(trim(p_regnr), '') and kundenr = coalesce(trim(p_kundenr), '') and sekvens = trim(p_sekvens);
+  end if;
+end $$;
