@@ -4,8 +4,8 @@ Module defaultvars
 
     ''' <summary>
     ''' Connection string for LordeVanFelles; its timeout of 1 makes an unreachable server fail within
-    ''' a second.
+    ''' a second. The appSetting flexifellesconnstr, where given, takes its place.
     ''' </summary>
-    Public flexifellesconnstr As String = "Server=203.0.113.10;Database=LordeVanFelles;Uid=flexifelles;Pwd=YOUR_PASSWORD;Connection Timeout=1;"
+    Public flexifellesconnstr As String = If(Configuration.ConfigurationManager.AppSettings("flexifellesconnstr"), "Server=203.0.113.10;Database=LordeVanFelles;Uid=flexifelles;Pwd=YOUR_PASSWORD;Connection Timeout=1;")
 
 End Module

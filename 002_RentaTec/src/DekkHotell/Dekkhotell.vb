@@ -200,8 +200,8 @@ Public Class DekkhotellData
             cmd.Parameters.AddWithValue("@vd_lokr", "" & Vinterdekk.LokasjonReol)
             cmd.Parameters.AddWithValue("@vd_lokh", "" & Vinterdekk.LokasjonHylle)
             cmd.Parameters.AddWithValue("@vd_pigf", vd)
-            ' CStr of a Boolean writes the text "True" or "False", never a blank.
-            cmd.Parameters.AddWithValue("@tosettm", CStr(ToSettMutter))
+            ' Written as "X" or blank, the two values that HentDekkhotellData reads back as True and False.
+            cmd.Parameters.AddWithValue("@tosettm", If(ToSettMutter, "X", ""))
             cmd.Parameters.AddWithValue("@komment", "" & Kommentar)
             cmd.Parameters.AddWithValue("@vd_mdyb", "" & Vinterdekk.MonsterdybdeBak)
             cmd.Parameters.AddWithValue("@sd_mdyb", "" & Sommerdekk.MonsterdybdeBak)

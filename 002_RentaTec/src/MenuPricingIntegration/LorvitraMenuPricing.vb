@@ -23,8 +23,6 @@ Public Class LorvitraMenuPricing
         Dim counterStarted As Boolean = False
 
         For i As Integer = 0 To lines.Length - 1
-            ' Lines under 22 characters after trimming are skipped, blank ones included.
-            If lines(i).Trim.Length < 22 Then Continue For
             'kaster bort alt etter MENU PRICING er STOPP
             '-------------------------------------------
             If lines(i).Trim.ToUpper = startEndSign.ToUpper Then
@@ -33,10 +31,13 @@ Public Class LorvitraMenuPricing
                     Exit For
                 Else
                     counterStarted = True
+                    Continue For
                 End If
             End If
+            ' Lines under 22 characters after trimming are skipped, blank ones included.
+            If lines(i).Trim.Length < 22 Then Continue For
 
-            If i > 0 Then
+            If counterStarted Then
                 Dim lineString As String = lines(i)
                 If lineString.Trim = "" Then Continue For
                 Dim item As New MenuPriceItem

@@ -12,12 +12,13 @@ Namespace RestAPI
 
         ''' <summary>
         ''' The POST and GET consent endpoints share one base URL. GetConsent appends
-        ''' "/account/customer" to it.
+        ''' "/account/customer" to it. The service's address is the appSetting Consent.base_url.
         ''' </summary>
-        Const post_consentAPI As String = "https://consent.example/api/v1/consents"
-        Const get_consentAPI As String = "https://consent.example/api/v1/consents"
-        Const get_accountAPI As String = "https://consent.example/api/v1/accounts/"
-        Const post_createaccountAPI As String = "https://consent.example/api/v1/accounts"
+        Shared ReadOnly consentAPI As String = If(Configuration.ConfigurationManager.AppSettings("Consent.base_url"), "https://consent.example/api/v1")
+        Shared ReadOnly post_consentAPI As String = consentAPI & "/consents"
+        Shared ReadOnly get_consentAPI As String = consentAPI & "/consents"
+        Shared ReadOnly get_accountAPI As String = consentAPI & "/accounts/"
+        Shared ReadOnly post_createaccountAPI As String = consentAPI & "/accounts"
 
 
         Public Class ConsentOptions
@@ -163,7 +164,10 @@ Namespace RestAPI
             Try
                 Dim helper As New RestApi.RestHelpers(token)
 
-                Dim accountform As String = "namespace=&name=&vat=&email=&phone=&body=&privacy_url=&terms_url="
+                Dim f = Function(v As String) Uri.EscapeDataString(If(v, ""))
+                Dim accountform As String = "namespace=" & f(account.UrlNamespace) & "&name=" & f(account.FirmaNavn) &
+                    "&vat=" & f(account.OrgNr) & "&email=" & f(account.Epost) & "&phone=" & f(account.Telefon) &
+                    "&body=" & f(account.SkjemaTekst) & "&privacy_url=" & f(account.PersonvernUrl) & "&terms_url=" & f(account.VilkaarUrl)
 
                 result = helper.PostRest(post_createaccountAPI, accountform)
 
