@@ -17,7 +17,7 @@ create or replace function ixnera.dtp050r(p_regnr text, p_kundenr text)
   language sql as $$
   select m.regnr, m.kundenr, m.sekvens, m.kunpaordre, m.tekst from ixnera.merknad m
   where (trim(p_regnr) <> '' and m.regnr = trim(p_regnr)) or (trim(p_kundenr) <> '' and m.kundenr = trim(p_kundenr))
-  order by m.sekvens $$;
+  order by m.regnr, m.kundenr, m.sekvens $$;
 
 -- Reply code: 81 remarks on both, 82 on the regnr, 83 on the customer, 51 none, 99 no key given.
 create or replace procedure ixnera.dtp252r(inout p_regnr text, inout p_kundenr text, inout returkode text)

@@ -50,6 +50,7 @@ Namespace RestAPI
             Dim stream As System.IO.Stream = response.GetResponseStream()
             Dim reader As New StreamReader(stream, encoding)
             Dim readResult As String = reader.ReadToEnd()
+            response.Close()
 
             responseText = readResult
 
