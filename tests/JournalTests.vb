@@ -36,7 +36,7 @@ Public Class JournalTests
     End Function
 
     Private Shared Function Lines(server As Server, id As String, Optional offer As String = "") As String()
-        Return New Services.WorkDescriptionList(id, server, offer).Select(Function(w) w.Code & " " & w.Text).ToArray
+        Return New Services.WorkDescriptionList(id, server, offer).Select(Function(w) w.Code.Trim & " " & w.Text.Trim).ToArray
     End Function
 
     <Fact>

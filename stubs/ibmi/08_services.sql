@@ -55,16 +55,10 @@ begin
   p_apikey := coalesce(p_apikey, '');
 end $$;
 
--- dtp015r: the service codes; dtp016r: a journal's job lines (dagboknr, tilbud) as dtp211cl keeps them.
+-- dtp015r: the service codes (dtp016r, a journal's job lines, is in 11_journal.sql beside dtp211cl).
 create table if not exists ixnera.servicekode (kode char(3) not null default '', tekst char(40) not null default '');
 create or replace function ixnera.dtp015r() returns table (kode char(3), tekst char(40)) language sql as $$
   select kode, tekst from ixnera.servicekode order by kode $$;
-create table if not exists ixnera.dagbokjobb (dagboknr numeric(9) not null default 0, sekvens char(4) not null default '',
-  kode char(10) not null default '', tekst char(60) not null default '', tilbud char(1) not null default '');
-create or replace function ixnera.dtp016r(p_dagboknr text, p_tilbud text) returns table (kode char(10), tekst char(60))
-  language sql as $$
-  select kode, tekst from ixnera.dagbokjobb
-  where dagboknr = nullif(trim(p_dagboknr), '')::numeric and tilbud = coalesce(trim(p_tilbud), '') order by sekvens $$;
 
 -- Dealer logins (the dealer-login IBM i's user profile is the one its connection string names) and
 -- the parts they share.

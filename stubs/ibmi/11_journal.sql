@@ -346,13 +346,9 @@ begin
 end $$;
 
 -- dtp016r (work descriptions): the journal's job lines (code, text) for the journal or its offer.
-do $$ begin
-  if to_regprocedure('ixnera.dtp016r(text,text)') is null then
-    create function ixnera.dtp016r(dagboknr text, tilbud text) returns table (kode text, tekst text)
-    language sql as 'select l.kode, l.tekst from ixnera.dagbok_linje l
-      where l.nr = ixnera.dtp_nr(dagboknr) and l.tilbud = coalesce(trim(dtp016r.tilbud), '''') order by l.seq';
-  end if;
-end $$;
+create or replace function ixnera.dtp016r(dagboknr text, tilbud text) returns table (kode bpchar, tekst bpchar)
+language sql as 'select l.kode::char(10), l.tekst::char(60) from ixnera.dagbok_linje l
+  where l.nr = ixnera.dtp_nr(dagboknr) and l.tilbud = coalesce(trim(dtp016r.tilbud), '''') order by l.seq';
 
 -- dtp241R: deletes the journal ("24") or the offer ("25"): "00", "51" no such journal or offer,
 -- "52" the journal has a workshop order.
