@@ -311,29 +311,4 @@ end $$;
 create or replace function ixnera.dtp068r(text) returns table (tekst char(70)) language sql as $$
   select e.etxtfs from dagvdta.dsie001 e where e.emkdfs = trim($1) order by e.eseqfs $$;
 
--- Remarks on a registration number, a customer number or both (dtp050r, dtp253cl): the same as
--- issue 8's stand-in, which also keeps dtp252r.
-create table if not exists ixnera.merknad (regnr char(10) not null default '', kundenr char(10) not null default '',
-  sekvens char(3) not null default '', kunpaordre char(1) not null default '', tekst char(70) not null default '');
-create or replace function ixnera.dtp050r(p_regnr text, p_kundenr text)
-  returns table (regnr char(10), kundenr char(10), sekvens char(3), kunpaordre char(1), tekst char(70))
-  language sql as $$
-  select m.regnr, m.kundenr, m.sekvens, m.kunpaordre, m.tekst from ixnera.merknad m
-  where (trim(p_regnr) <> '' and m.regnr = trim(p_regnr)) or (trim(p_kundenr) <> '' and m.kundenr = trim(p_kundenr))
-  order by m.sekvens $$;
--- returkode 22 adds (and hands back the new sequence), 21 changes text and display code, 23 deletes.
-create or replace procedure ixnera.dtp253cl(inout p_regnr text, inout p_kundenr text, inout p_tekst text,
-  inout p_kunpaordre text, inout p_sekvens text, inout returkode text) language plpgsql as $$
-begin
-  if returkode = '22' then
-    select lpad((coalesce(max(sekvens::int), 0) + 1)::text, 3, '0') into p_sekvens from ixnera.merknad
-      where regnr = coalesce(trim(p_regnr), '') and kundenr = coalesce(trim(p_kundenr), '');
-    insert into ixnera.merknad values (coalesce(p_regnr, ''), coalesce(p_kundenr, ''), p_sekvens, coalesce(p_kunpaordre, ''), coalesce(p_tekst, ''));
-  elsif returkode = '21' then
-    update ixnera.merknad set tekst = coalesce(p_tekst, ''), kunpaordre = coalesce(p_kunpaordre, '')
-      where regnr = coalesce(trim(p_regnr), '') and kundenr = coalesce(trim(p_kundenr), '') and sekvens = trim(p_sekvens);
-  elsif returkode = '23' then
-    delete from ixnera.merknad
-      where regnr = coalesce(trim(p_regnr), '') and kundenr = coalesce(trim(p_kundenr), '') and sekvens = trim(p_sekvens);
-  end if;
-end $$;
+-- Remarks (dtp050r, dtp253cl) are in 08_services.sql.
