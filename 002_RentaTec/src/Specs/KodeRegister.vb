@@ -17,6 +17,13 @@ Namespace Specs
 
             sql = "select * from " & SystemSettings.Sql_Read_Lib & ".""" & SystemSettings.Sql_Read_Lib_Prefix & ".BKOD"""
 
+            Usercodes = New Specs.Usercodes(server)
+            Sections = New Specs.Sections(server)
+            SalesChannels = New Specs.SalesChannels(server)
+            Jobtypes = New Specs.Jobtypes(server)
+            Invoicelayouts = New Specs.InvoiceLayouts(server)
+            Invoicetypes = New Specs.InvoiceTypes(server)
+
         End Sub
 
     End Class
