@@ -839,6 +839,7 @@ Namespace IBM.Data.DB2.iSeries
     ' DB2 for i SQL that PostgreSQL does not take as the code writes it, put into PostgreSQL's form.
     Friend Module Db2Sql
         Private ReadOnly Rewrites As Tuple(Of Regex, String)() = {
+            Tuple.Create(New Regex("\bTRIM\s*\(\s*([A-Za-z_][\w$#@]*(?:\.[A-Za-z_][\w$#@]*)?)\s*\)", RegexOptions.IgnoreCase), "TRIM(CAST($1 AS TEXT))"),
             Tuple.Create(New Regex("\s+CCSID\s+\d+", RegexOptions.IgnoreCase), ""),
             Tuple.Create(New Regex("\bNO\s+ORDER\b", RegexOptions.IgnoreCase), ""),
             Tuple.Create(New Regex("\bBLOB\s*\(\s*\d+\s*\)", RegexOptions.IgnoreCase), "bytea"),

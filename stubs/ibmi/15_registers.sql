@@ -1,8 +1,7 @@
 -- Stand-in for the IBM i's code registers, employees, operation codes, company data and car-admin settings (issue 15, SP-J1 to SP-J33): tables and programs.
 set client_min_messages = warning;
 
--- DB2 for i turns a number into text where TRIM or LIKE takes one, and compares a number with text as numbers.
-create or replace function public.btrim(numeric) returns text language sql immutable as 'select $1::text';
+-- DB2 for i turns a number into text where LIKE takes one, and compares a number with text as numbers.
 create or replace function public.db2_num_like(numeric, text) returns boolean language sql immutable as 'select $1::text like $2';
 create or replace function public.db2_num_eq(numeric, text) returns boolean language sql immutable as 'select $1 = trim($2)::numeric';
 do $$ begin
