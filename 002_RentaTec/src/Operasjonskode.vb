@@ -198,8 +198,9 @@ Public Class Operasjonskode
 
     ''' <summary>
     ''' Saves the code as a row with no brand or model. It updates when a matching row with a
-    ''' blank okodfg exists and inserts otherwise. Database errors propagate, and "1" is
-    ''' returned only after the statement has run.
+    ''' blank okodfg exists, returns "2" without writing when the matching row is marked (okodfg
+    ''' not blank), and inserts otherwise. Database errors propagate, and "1" is returned only
+    ''' after the statement has run.
     ''' </summary>
     Public Function Lagre(ByVal server As Server) As String
 
@@ -241,6 +242,7 @@ Public Class Operasjonskode
             ' positional markers.
             rd.Close()
             rd = Nothing
+            If result = "2" Then Return result
             cm.Parameters.Clear()
 
 
