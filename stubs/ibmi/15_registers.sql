@@ -202,7 +202,7 @@ begin
     f.selskapsformtekst, f.foretaksnummerledetekst, f.foretaksnummer, f.hovedkontorledetekst, f.hovedkontornavn,
     f.hovedkontoradresse1, f.hovedkontoradresse2, f.hovedkontorpostadresse, f.underavvikling
   into p1, p2, p3, p4, p5, p6, p7, p8, p9, p10, p11, p12, p13, p14, p15, p16, p17, p18, p19, p20, p21
-  from ixnera.firmaopplysning f where f.prefiks = trim(prefiks);
+  from ixnera.firmaopplysning f where f.prefiks = trim(dap2021r.prefiks);
   kode := case when found then '00' else '51' end;
 end $$;
 create or replace procedure ixnera.dap202r(inout p1 text, inout p2 text, inout p3 text, inout p4 text, inout p5 text,
@@ -217,7 +217,7 @@ end $$;
 -- dtp329r: a customer's VAT code (51 when it has none).
 create or replace procedure ixnera.dtp329r(inout kundenr text, inout vatkode text, inout kode text) language plpgsql as $$
 begin
-  select k.vatkode into vatkode from ixnera.kundemva k where k.kundenr = ixnera.reg_nr(kundenr);
+  select k.vatkode into vatkode from ixnera.kundemva k where k.kundenr = ixnera.reg_nr(dtp329r.kundenr);
   kode := case when found then '00' else '51' end;
 end $$;
 
