@@ -11,7 +11,7 @@ Partial Public Class Biladministrasjon
             Dim OmregAvg As Integer = 0
             Dim dbLib As String = SystemSettings.Sql_Dagv_Lib
             Using cmd As New iDB2.iDB2Command
-                Dim sql As String = "select * from " & dbLib & ".OMREGGRP where aarfra >= " & regaar & " and aartil <= " & regaar
+                Dim sql As String = "select * from " & dbLib & ".OMREGGRP where aarfra <= " & regaar & " and aartil >= " & regaar
                 cmd.CommandText = sql
                 cmd.Connection = server.Connection
                 Dim reader As iDB2.iDB2DataReader
