@@ -704,7 +704,7 @@ Public Class FirmaOpplysninger
     End Function
 
     Public Shared Function HentFakturakopierInnbytte(ByVal server As iseries.Server) As String
-
+        Return HentMasterregisterBiladmin(server).AntallKopierInnbytte
     End Function
     
     Public Shared Function HentXImage(ByVal bildenavn As String, ByVal server As iseries.Server) As System.Drawing.Image
