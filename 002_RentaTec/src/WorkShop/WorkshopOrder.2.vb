@@ -225,7 +225,7 @@ Partial Public Class WorkshopOrder
 
     ''' <summary>
     ''' Statuscode "1" with the same version split as the received list. This mapping reads columns
-    ''' 0 to 8, 11, 13 and 14, and does not set AnmBruker or Fakturatype.
+    ''' 0 to 7, 9, 11, 13 and 14, and does not set AnmBruker or Fakturatype.
     ''' </summary>
     Function HentDeleleveringsListe_ubehandlet(lagernr As String, server As Server) As List(Of OrdreStatusListe)
         Dim listitem As New List(Of OrdreStatusListe)
@@ -266,7 +266,7 @@ Partial Public Class WorkshopOrder
                     .Kundenr = r(5).ToString.Trim
                     .Delestatus = r(6).ToString.Trim
                     .Anmstatus = r(7).ToString.Trim
-                    .Ankomstatus = r(8).ToString.Trim
+                    .Ankomstatus = r(9).ToString.Trim
                     .Kundenavn = r(11).ToString.Trim
                     '12 er dato
                     .Utdato = r(13).ToString.Trim
@@ -296,6 +296,30 @@ Partial Public Class WorkshopOrder
             cmd.Parameters.Add(Parameter2)
 
             cmd.Connection = server.Connection
+            Dim r As iDB2DataReader = cmd.ExecuteReader
+            While r.Read
+                Dim item As New OrdreStatusListe
+                With item
+                    .Ordrenr = r(0).ToString.Trim
+                    .Regnr = r(1).ToString.Trim
+                    .Inndato = r(2).ToString.Trim
+                    .Innkl = r(3).ToString.Trim
+                    .Status = r(4).ToString.Trim
+                    .Kundenr = r(5).ToString.Trim
+                    .Delestatus = r(6).ToString.Trim
+                    .Anmstatus = r(7).ToString.Trim
+                    .AnmBruker = r(8).ToString.Trim
+                    .Ankomstatus = r(9).ToString.Trim
+                    .Fakturatype = r(10).ToString.Trim
+                    .Kundenavn = r(11).ToString.Trim
+                    '12 er dato
+                    .Utdato = r(13).ToString.Trim
+                    .Utkl = r(14).ToString.Trim
+                End With
+                listitem.Add(item)
+            End While
+            r.Close()
+            r = Nothing
         End Using
         Return listitem
     End Function
