@@ -21,7 +21,7 @@ Partial Public Class WorkshopOrder
                 PartretCode = PartReturnCode.NotAllowed_53
             Case "54"
                 PartretCode = PartReturnCode.InvalidLinetype_54
-            Case "55"
+            Case "56"
                 PartretCode = PartReturnCode.Deleted_56
             Case "61"
                 PartretCode = PartReturnCode.DisplayOptionError_61

@@ -222,7 +222,7 @@ Partial Public Class WorkshopOrder
                 ' are trimmed.
                 returnTextRequest.text = paramtekst67.Value.ToString
                 returnTextRequest.replacetxt = paramerstattTxt.Value.ToString.Trim
-                returnTextRequest.returnedstatus = parambehkode.Value.ToString.Trim
+                returnTextRequest.returnedstatus = paramreturkode.Value.ToString.Trim
                 returnTextRequest.opnr = parQParamopnr.Value.ToString.Trim
 
             End With
@@ -306,7 +306,7 @@ Partial Public Class WorkshopOrder
                 returnTextRequest.onlyinvoice = params218kunfaktura.Value.ToString.Trim
                 returnTextRequest.text = paramtekst67.Value.ToString
                 returnTextRequest.replacetxt = paramerstattTxt.Value.ToString.Trim
-                returnTextRequest.returnedstatus = parambehkode.Value.ToString.Trim
+                returnTextRequest.returnedstatus = paramreturkode.Value.ToString.Trim
                 returnTextRequest.opnr = parQParamopnr.Value.ToString.Trim
 
             End With

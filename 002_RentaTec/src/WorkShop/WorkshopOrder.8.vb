@@ -454,6 +454,12 @@ Partial Public Class WorkshopOrder
         Select Case code.Trim
             Case "00"
                 ret = PriceReturnCode.Success_00
+            Case "31"
+                ret = PriceReturnCode.NyLinjeIkkeTillattForBruker_31
+            Case "32"
+                ret = PriceReturnCode.EndringIkkeTillattForBruker_32
+            Case "33"
+                ret = PriceReturnCode.SlettingIkkeTillattForBruker_33
             Case "51"
                 ret = PriceReturnCode.NotFound_51
             Case "52"
