@@ -19,12 +19,12 @@ Friend Module WorkshopOrderRows
         If sett <> "" Then Exec(s, "update ixnera.ordre set " & sett & " where ordrenr = " & ordrenr, verdier)
     End Sub
 
-    ''' <summary>A line at sequence = data line number.</summary>
+    ''' <summary>A line at sequence 10 x its data line number.</summary>
     Sub Linje(s As Iseries.Server, ordrenr As Integer, dl As Integer, type As String, tekst As String, Optional delenr As String = "",
               Optional antall As Decimal = 1, Optional pris As Decimal = 0, Optional mva As String = "", Optional skaffe As String = "",
               Optional rest As Decimal = 0, Optional tilbud As String = "")
         Exec(s, "insert into ixnera.ordrelinje (ordrenr, tilbud, datalinjenr, sekvensnr, linjetype, tekst, delenr, antall, pris, mvakode, skaffekode, antallrestnotert) values (?,?,?,?,?,?,?,?,?,?,?,?)",
-             ordrenr, tilbud, dl, dl, type, tekst, delenr, antall, pris, mva, skaffe, rest)
+             ordrenr, tilbud, dl, dl * 10, type, tekst, delenr, antall, pris, mva, skaffe, rest)
     End Sub
 End Module
 
