@@ -340,6 +340,7 @@ Public Class WorkshopOrderTests
         Assert.Contains(GetOffersAll(s), Function(o) o.Tilbudsnr = "903301")
         Assert.Equal({"TXT Tilbud på service", "DLD Bremseklosser"}, GetOfferPrint("903301", s))
         Assert.Equal({"TXT Tilbud på service"}, GetOfferPrint("903301", s, False))
+        Assert.Empty(GetOffersByCustomer("909999", s))
         s.Close()
     End Sub
 End Class
