@@ -1,6 +1,6 @@
 -- Stand-in for the IBM i programs of workshop orders: order lists and status, order lines (part, price, text, time lines), header operations and offers.
 -- Host tables the code names are declared additively (GHEAD, DSIT001, RESK, BREG). ixnera.ordre, ordrelinje, tidlinje,
--- tilbud, ordrelas, linjesperre, miljoavgift, deloperasjon and pkk are this stand-in's own keeping for what the programs store.
+-- tilbud, ordrelas, linjesperre, miljoavgift and deloperasjon are this stand-in's own keeping for what the programs store.
 -- Values come as text: numbers with a decimal comma or point (blank = 0), dates as dd/mm/yyyy, d.m.yyyy, yyyy-mm-dd or
 -- yyyymmdd; amounts go back with two decimals and a comma, dates as dd/mm/yyyy.
 
@@ -31,7 +31,7 @@ create table if not exists qs36f."D.RESK" (rktofr numeric(6) not null default 0)
 alter table qs36f."D.RESK" add column if not exists rnvnfr char(30) not null default '';
 create table if not exists qs36f."D.BREG" (bregfb char(10) not null default '');
 alter table qs36f."D.BREG" add column if not exists bmrkfb char(15) not null default '',
-  add column if not exists bmkdfb char(15) not null default '';
+  add column if not exists bmkdfb char(15) not null default '', add column if not exists bchnfb char(20) not null default '';
 
 -- An order (status A open, F invoiced). Order numbers end in a two-digit sub-order part.
 create table ixnera.ordre (ordrenr numeric(7) primary key, kundenr numeric(6) not null default 0,
@@ -46,7 +46,7 @@ create table ixnera.ordre (ordrenr numeric(7) primary key, kundenr numeric(6) no
   forfallsdato date, forfallstid text not null default '', fakturanr numeric(7) not null default 0,
   kreditnota numeric(7) not null default 0, nyordre numeric(7) not null default 0, km text not null default '',
   salgskanal text not null default '', selgernr text not null default '', lagernr text not null default '',
-  smsbelop text not null default '', sms text not null default '', pkk_utfort text not null default '');
+  smsbelop text not null default '', sms text not null default '');
 -- The lines of an order (tilbud '') or of an offer (tilbud 'A', ordrenr = offer number). A deleted line stays, marked.
 create table ixnera.ordrelinje (ordrenr numeric(7) not null, tilbud text not null default '', datalinjenr int not null,
   sekvensnr int not null default 0, linjetype text not null default '', kunpaafaktura text not null default '',
@@ -73,7 +73,9 @@ create table ixnera.linjesperre (brukerid text, behkode text, primary key (bruke
 create table ixnera.miljoavgift (delenr text primary key, avgiftdelenr text not null);
 create table ixnera.deloperasjon (opkode text, delkode text, modellkode text not null default '', tekst text not null default '',
   primary key (opkode, delkode, modellkode));
-create table ixnera.pkk (regnr text primary key, siste date, neste date);
+-- PKK dates of a chassis number and the orders on which the PKK was done (as the vehicles' stand-in keeps them).
+create table if not exists ixnera.pkkdato (chassisnr char(20) primary key, sist date, neste date);
+create table if not exists ixnera.pkkordre (regnr char(10) not null, ordrenr char(10) not null, primary key (regnr, ordrenr));
 
 -- Whether the order (or with tilbud 'A' the offer) exists.
 create or replace function ixnera.wo_finnes(o numeric, t text) returns boolean language sql stable as $$
@@ -533,17 +535,21 @@ begin
   smsbelop := h.smsbelop; sms := h.sms; returcode := '00';
 end $$;
 
--- dtp229cl ("01"): the PKK dates of the order's vehicle (ixnera.pkk) and whether the control was done on this order:
--- "52" done, "00" the next control is due within two months (or overdue), "51" otherwise.
+-- dtp229cl ("01"): the PKK dates of a regnr (its chassis number's in ixnera.pkkdato) into siste/neste; behkode "52" when
+-- the PKK is marked done on this order (ixnera.pkkordre), "00" when the next PKK is less than two months away or past.
 create or replace procedure ixnera.dtp229cl(inout regnr text, inout ordrenr text, inout siste text, inout neste text,
   inout kontrollutfort text, inout behkode text) language plpgsql as $$
 #variable_conflict use_variable
-declare p ixnera.pkk; u text; r text;
+declare p record;
 begin
-  select x.pkk_utfort, x.regnr into u, r from ixnera.ordre x where x.ordrenr = ixnera.wo_nr(ordrenr);
-  select * into p from ixnera.pkk x where x.regnr = coalesce(nullif(trim(regnr), ''), r);
-  siste := ixnera.wo_dag(p.siste); neste := ixnera.wo_dag(p.neste); kontrollutfort := coalesce(u, '');
-  behkode := case when coalesce(u, '') <> '' then '52' when p.neste <= current_date + interval '2 months' then '00' else '51' end;
+  select k.sist, k.neste into p from qs36f."D.BREG" b join ixnera.pkkdato k on k.chassisnr = b.bchnfb
+  where b.bregfb = trim(regnr) and b.bchnfb <> '';
+  siste := rpad(ixnera.wo_dag(p.sist), 10); neste := rpad(ixnera.wo_dag(p.neste), 10);
+  if exists (select from ixnera.pkkordre o where o.regnr = trim(regnr) and o.ordrenr = trim(ordrenr)) then
+    behkode := '52';
+  elsif p.neste <= current_date + interval '2 months' then
+    behkode := '00';
+  end if;
 end $$;
 
 -- dtp074r: the order's text lines.
