@@ -1,0 +1,4 @@
+Option Strict On
+Public Class SetUser
+
+End Class
