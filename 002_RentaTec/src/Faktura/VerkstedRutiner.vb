@@ -15,9 +15,9 @@ Namespace Faktura
 
 
         ''' <summary>
-        ''' Runs dtp316r for one order and turns its two-character return code into flags. Only the
-        ''' return code is read back. At most one specific flag is set, and HarFeil is True whenever
-        ''' one is.
+        ''' Runs dtp316r for one order and turns its two-character return code into flags, with the
+        ''' faulty line's number, text and code as the program returns them. At most one specific flag
+        ''' is set, and HarFeil is True whenever one is.
         ''' </summary>
         Public Shared Function FeilsjekkSalgskanal(ordrenr As String, server As Server) As FeilsjekkSalgskanalResult
             Dim res = New FeilsjekkSalgskanalResult
@@ -63,6 +63,9 @@ Namespace Faktura
                 ' Trimmed before comparison, so padding from the CHAR parameter does not stop "00"
                 ' from matching.
                 Dim returKode = prReturkode.Value.ToString.Trim
+                res.LinjenrMedFeil = prLinjenr.Value.ToString.Trim
+                res.LinjetekstMedFeil = prLinjetekst.Value.ToString.Trim
+                res.Feilkoder = prFeilkode.Value.ToString.Trim
 
                 ' Codes not listed below, including an unchanged "01", set no flag, so the result
                 ' then reads as no error.
@@ -693,7 +696,10 @@ Namespace Faktura
             Dim custIdUser As String = ""
             Dim CustomerUser As String = ""
             Dim custRefFax As String = ""
-            car.GetCustomerRefs(custRef, custIdUser, custRefFax, CustomerUser, server, "")
+            ' An order without a known vehicle leaves RegNr blank, and GetCustomerRefs throws for that.
+            If car.RegNr <> "" Then
+                car.GetCustomerRefs(custRef, custIdUser, custRefFax, CustomerUser, server, "")
+            End If
 
 
             result.Bil = car
@@ -1062,14 +1068,7 @@ Namespace Faktura
                         .OverfortMvaBelop = prOverfortMvaBelop.Value.ToString().Trim()
                         .KodeOverfortMva = prKodeOverfortMva.Value.ToString().Trim()
                         'Omkalkulering av sumbeløp dersom mva er flyttet
-                        If .KodeOverfortMva = "H" Then
-                            Dim overfortMvaBelop, sumMva As Double
-                            ' CDbl throws on an empty or non-numeric text, so a blank amount with
-                            ' code "H" makes the whole call fail.
-                            overfortMvaBelop = CDbl(.OverfortMvaBelop.Replace(".", ""))
-                            sumMva = CDbl(.SumMva.Replace(".", ""))
-                            .SumMva = CStr(sumMva + overfortMvaBelop)
-                        End If
+                        OmkalkulerFlyttetMva(result)
                         .SumArbeid = prSumArbeid.Value.ToString().Trim()
                         .SumDeler = prSumDeler.Value.ToString().Trim()
                         .Firmanavn = prFirmanavn.Value.ToString().Trim()
@@ -1232,6 +1231,43 @@ Namespace Faktura
                 cmd.ExecuteNonQuery()
             End Using
 
+        End Sub
+
+        ''' <summary>
+        ''' Adds the VAT moved to this order (code "H") to SumMva and SumTotal, or takes the VAT
+        ''' moved from it (code "F") off them, and formats both. GenererFaktura and HentFakturaKopi
+        ''' share it, so an invoice and its copy show the same totals. CDbl throws on an empty or
+        ''' non-numeric amount with either code.
+        ''' </summary>
+        Private Shared Sub OmkalkulerFlyttetMva(faktura As Verkstedfaktura)
+            With faktura
+                If .KodeOverfortMva = "H" Then
+                    Dim overfortMvaBelop, sumMva, sumTotal As Double
+                    overfortMvaBelop = CDbl(.OverfortMvaBelop.Replace(".", ""))
+                    sumMva = CDbl(.SumMva.Replace(".", ""))
+                    sumTotal = CDbl(.SumTotal.Replace(".", ""))
+                    .SumMva = CStr(sumMva + overfortMvaBelop)
+                    sumTotal += overfortMvaBelop
+                    ' FormatCurrency uses the current culture's currency format, and every
+                    ' ordinary space in its output is then turned into a dot. The stored text
+                    ' therefore depends on the culture the process runs under.
+                    .SumMva = FormatCurrency(.SumMva)
+                    .SumMva = .SumMva.ToString.Replace(" ", ".")
+                    .SumTotal = FormatCurrency(sumTotal)
+                    .SumTotal = .SumTotal.ToString.Replace(" ", ".")
+                ElseIf .KodeOverfortMva = "F" Then
+                    Dim overfortMvaBelop, sumMva, sumTotal As Double
+                    overfortMvaBelop = CDbl(.OverfortMvaBelop.Replace(".", ""))
+                    sumMva = CDbl(.SumMva.Replace(".", ""))
+                    sumTotal = CDbl(.SumTotal.Replace(".", ""))
+                    .SumMva = CStr(sumMva - overfortMvaBelop)
+                    sumTotal = sumTotal - overfortMvaBelop
+                    .SumMva = FormatCurrency(.SumMva)
+                    .SumMva = CStr(.SumMva.Replace(" ", "."))
+                    .SumTotal = FormatCurrency(sumTotal)
+                    .SumTotal = CStr(.SumTotal.Replace(" ", "."))
+                End If
+            End With
         End Sub
 
         Public Shared Function LagEhfFaktura(ordrenr As String, server As Server) As Xml.XmlDocument
@@ -1612,32 +1648,7 @@ Namespace Faktura
                     .OverfortMvaBelop = prOverfortMvaBelop.Value.ToString().Trim()
                     .KodeOverfortMva = prKodeOverfortMva.Value.ToString().Trim()
                     'Omkalkulering av sumbeløp dersom mva er flyttet
-                    If .KodeOverfortMva = "H" Then
-                        Dim overfortMvaBelop, sumMva, sumTotal As Double
-                        overfortMvaBelop = CDbl(.OverfortMvaBelop.Replace(".", ""))
-                        sumMva = CDbl(.SumMva.Replace(".", ""))
-                        sumTotal = CDbl(.SumTotal.Replace(".", ""))
-                        .SumMva = CStr(sumMva + overfortMvaBelop)
-                        sumTotal += overfortMvaBelop
-                        ' FormatCurrency uses the current culture's currency format, and every
-                        ' ordinary space in its output is then turned into a dot. The stored text
-                        ' therefore depends on the culture the process runs under.
-                        .SumMva = FormatCurrency(.SumMva)
-                        .SumMva = .SumMva.ToString.Replace(" ", ".")
-                        .SumTotal = FormatCurrency(sumTotal)
-                        .SumTotal = .SumTotal.ToString.Replace(" ", ".")
-                    ElseIf .KodeOverfortMva = "F" Then
-                        Dim overfortMvaBelop, sumMva, sumTotal As Double
-                        overfortMvaBelop = CDbl(.OverfortMvaBelop.Replace(".", ""))
-                        sumMva = CDbl(.SumMva.Replace(".", ""))
-                        sumTotal = CDbl(.SumTotal.Replace(".", ""))
-                        .SumMva = CStr(sumMva - overfortMvaBelop)
-                        sumTotal = sumTotal - overfortMvaBelop
-                        .SumMva = FormatCurrency(.SumMva)
-                        .SumMva = CStr(.SumMva.Replace(" ", "."))
-                        .SumTotal = FormatCurrency(sumTotal)
-                        .SumTotal = CStr(.SumTotal.Replace(" ", "."))
-                    End If
+                    OmkalkulerFlyttetMva(result)
                     .SumArbeid = prSumArbeid.Value.ToString().Trim()
                     .SumDeler = prSumDeler.Value.ToString().Trim()
                     .Firmanavn = prFirmanavn.Value.ToString().Trim()
