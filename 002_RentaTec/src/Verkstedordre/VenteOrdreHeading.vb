@@ -72,9 +72,25 @@ Public Class VerkstedordreHeading
             m_ordrenr = value
         End Set
     End Property
+    ''' <summary>
+    ''' Returns the DSIT001 journals of regnr that have an order, newest TSD1FS first, as
+    ''' HentTilbudHistorikkRegnr does for the offers in DSIT002. No match gives an empty list.
+    ''' </summary>
     Public Shared Function HentOrdreliste(regnr As String, server As Server) As List(Of VerkstedordreHeading)
         Dim orderL As New List(Of VerkstedordreHeading)
-
+        Using objCmd As New iDB2Command
+            objCmd.Connection = server.Connection
+            objCmd.CommandText = "select TDNRFS,TKNRFS,TREGFS,TSN1FS,TSD1FS,TSD3FS,TON2FS from " & SystemSettings.Sql_Dagv_Lib & _
+                ".DSIT001 where TREGFS=? and TON2FS <> 0 order by TSD1FS desc"
+            objCmd.Parameters.Add(New iDB2Parameter("regnr", regnr))
+            Dim ds As iDB2DataReader = objCmd.ExecuteReader
+            While ds.Read
+                orderL.Add(New VerkstedordreHeading With {.Dagboknr = ds("TDNRFS").ToString.Trim, .Kundenr = ds("TKNRFS").ToString.Trim,
+                    .Regnr = ds("TREGFS").ToString.Trim, .Selgernr = ds("TSN1FS").ToString.Trim, .Opprettetdato = ds("TSD1FS").ToString.Trim,
+                    .Inndato = ds("TSD3FS").ToString.Trim, .Ordrenr = ds("TON2FS").ToString.Trim})
+            End While
+            ds.Close()
+        End Using
         Return orderL
 
     End Function
