@@ -187,7 +187,7 @@ Public Class Kampanje
 
     Public Shared Function HentPkkFrist(server As Server, regnr As String) As Date
         Dim bildato As Date = New Date(1901, 1, 1)
-        Dim [lib] As String = SystemSettings.LibPath & ".A_GPKK"
+        Dim [lib] As String = SystemSettings.Sql_Read_Lib & ".A_GPKK"
         Using cmd As New DB2.iSeries.iDB2Command
             Dim datostr As String = ""
             ' Characters 39 to 46 of SFTXWG hold the deadline as yyyymmdd, so "20240315" becomes
@@ -691,7 +691,7 @@ Public Class Kampanje
         Dim kmpreg As String = SystemSettings.LibPath & ".GKMP"""
         Dim list As New List(Of Kampanje)
         Dim sql As String = "select distinct(JKKDFG),jkfdfg,jktdfg from " & kmpreg _
-            & " where jkfdfg >= " & fradato & " and jktdfg <= " & fradato & " order by jkfdfg,jktdfg desc"
+            & " where jkfdfg <= " & fradato & " and jktdfg >= " & fradato & " order by jkfdfg,jktdfg desc"
         Using cmd As New DB2.iSeries.iDB2Command
             cmd.CommandText = sql
             cmd.Connection = server.Connection
