@@ -872,7 +872,28 @@ Public Class Part
 
             Dim reader As iDB2DataReader = da.ExecuteReader
             While reader.Read
-
+                ' The right join also brings customers without a back order; they give no line.
+                If IsDBNull(reader("varenummer")) Then Continue While
+                Dim linje As New RestBestillingLinje
+                With linje
+                    .Varenummer = reader("varenummer").ToString.Trim
+                    .Kundenr = reader("kundenr").ToString.Trim
+                    .Ordrenr = reader("ordrenr").ToString.Trim
+                    .Bestillingskode = reader("bestkode").ToString.Trim
+                    .AntallBestilt = reader("bestant")
+                    .AntallLevert = reader("levant")
+                    .Dato = reader("dato")
+                    .Selgernr = reader("selgernr").ToString.Trim
+                    .RabattProsent = reader("rabattprosent")
+                    .Enhetspris = reader("enhetspris")
+                    .Ordretype = reader("ordretype").ToString.Trim
+                    .Rekvisisjonsnr = reader("rekvnr").ToString.Trim
+                    .Fakturatype = reader("fakturatype").ToString.Trim
+                    .ForventetLeveringsdato = reader("forventetdato")
+                    .Bekreftet = reader("bekreftet").ToString.Trim
+                    .AntallRest = reader("restant")
+                End With
+                restBestillingsListe.Add(linje)
             End While
             reader.Close()
             reader = Nothing
