@@ -1,6 +1,6 @@
 Namespace WorkShop
     ''' <summary>
-    ''' One fixed-price row from GOPR; the fixed price itself is held in property l.
+    ''' One fixed-price row from GOPR; the fixed price itself is held in property Fastpris.
     ''' </summary>
     Public Class Fastpris
         Private _merke As String
@@ -76,7 +76,7 @@ Namespace WorkShop
             End Set
         End Property
 
-        Public Property l() As Double
+        Public Property Fastpris() As Double
             Get
                 Return Me._fastpris
             End Get
@@ -163,7 +163,7 @@ Namespace WorkShop
                         Else
                             .HarVarer = True
                         End If
-                        .l = rdr.Item(7)
+                        .Fastpris = rdr.Item(7)
                         .Timepris = rdr.Item(8)
 
                     End With

@@ -17,15 +17,15 @@ Public Class Rapport
 
                 ' Each in/out parameter starts blank so the procedure fills it in; only returkode
                 ' carries a value in.
-                Dim fradato As New iDB2Parameter("fradato", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
-                Dim tildato As New iDB2Parameter("tildato", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
-                Dim a_deler As New iDB2Parameter("a_deler", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
-                Dim kostpriskode As New iDB2Parameter("kostpriskode", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
-                Dim sortering_selger As New iDB2Parameter("sortering_selger", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
-                Dim sortering_fakturatype As New iDB2Parameter("sortering_fakturatype", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
-                Dim sortering_avdeling As New iDB2Parameter("sortering_avdeling", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
-                Dim sortering_bilmerke As New iDB2Parameter("sortering_bilmerke", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
-                Dim returkode As New iDB2Parameter("returkode", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput, .Value = "01"}
+                Dim fradato As New iDB2Parameter("fradato", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
+                Dim tildato As New iDB2Parameter("tildato", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
+                Dim a_deler As New iDB2Parameter("a_deler", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
+                Dim kostpriskode As New iDB2Parameter("kostpriskode", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
+                Dim sortering_selger As New iDB2Parameter("sortering_selger", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
+                Dim sortering_fakturatype As New iDB2Parameter("sortering_fakturatype", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
+                Dim sortering_avdeling As New iDB2Parameter("sortering_avdeling", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
+                Dim sortering_bilmerke As New iDB2Parameter("sortering_bilmerke", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = ""}
+                Dim returkode As New iDB2Parameter("returkode", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = "01"}
 
                 ' The call uses positional markers, so this Add order must match the procedure's
                 ' parameter order; the names do not bind the values.
@@ -64,31 +64,31 @@ Public Class Rapport
         ''' Runs the report with return code "06" and returns column 0 of each row as text. If no
         ''' rows come back, the list is empty.
         ''' </summary>
-        Public Shared Function i(ByVal server As Iseries.Server, ByVal fradato As String, ByVal tildato As String, ByVal a_deler As Boolean, ByVal kostpris As Boolean, ByVal sortering As String) As List(Of String)
+        Public Shared Function HentRapport(ByVal server As Iseries.Server, ByVal fradato As String, ByVal tildato As String, ByVal a_deler As Boolean, ByVal kostpris As Boolean, ByVal sortering As String) As List(Of String)
             Dim returnList As New List(Of String)
             Using cmd As New iDB2Command
                 cmd.CommandText = "call ixneRa.dtp401r(?,?,?,?,?,?,?,?,?)"
                 cmd.Connection = server.Connection
 
-                Dim dk_fradato As New iDB2Parameter("fradato", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput, .Value = fradato}
-                Dim dk_tildato As New iDB2Parameter("tildato", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput, .Value = tildato}
-                Dim dk_a_deler As New iDB2Parameter("a_deler", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput}
+                Dim dk_fradato As New iDB2Parameter("fradato", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = fradato}
+                Dim dk_tildato As New iDB2Parameter("tildato", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = tildato}
+                Dim dk_a_deler As New iDB2Parameter("a_deler", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput}
                 ' The procedure takes "J" or "N" for a_deler and "K" or "S" for kostpriskode, not
                 ' booleans.
                 If a_deler = True Then dk_a_deler.Value = "J" Else dk_a_deler.Value = "N"
-                Dim dk_kostpriskode As New iDB2Parameter("kostpriskode", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput}
+                Dim dk_kostpriskode As New iDB2Parameter("kostpriskode", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput}
                 If kostpris = True Then dk_kostpriskode.Value = "K" Else dk_kostpriskode.Value = "S"
-                Dim dk_sortering_selger As New iDB2Parameter("sortering_selger", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput}
+                Dim dk_sortering_selger As New iDB2Parameter("sortering_selger", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput}
                 ' Sortering must be exactly "s", "f", "a" or "b", matched case-sensitively. Any
                 ' other value, including Nothing, leaves all four flags blank.
                 If sortering = "s" Then dk_sortering_selger.Value = "X" Else dk_sortering_selger.Value = ""
-                Dim dk_sortering_fakturatype As New iDB2Parameter("sortering_fakturatype", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput}
+                Dim dk_sortering_fakturatype As New iDB2Parameter("sortering_fakturatype", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput}
                 If sortering = "f" Then dk_sortering_fakturatype.Value = "X" Else dk_sortering_fakturatype.Value = ""
-                Dim dk_sortering_avdeling As New iDB2Parameter("sortering_avdeling", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput}
+                Dim dk_sortering_avdeling As New iDB2Parameter("sortering_avdeling", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput}
                 If sortering = "a" Then dk_sortering_avdeling.Value = "X" Else dk_sortering_avdeling.Value = ""
-                Dim dk_sortering_bilmerke As New iDB2Parameter("sortering_bilmerke", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput}
+                Dim dk_sortering_bilmerke As New iDB2Parameter("sortering_bilmerke", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput}
                 If sortering = "b" Then dk_sortering_bilmerke.Value = "X" Else dk_sortering_bilmerke.Value = ""
-                Dim dk_returkode As New iDB2Parameter("returkode", iDB2DbType.iDB2Date) With {.Direction = ParameterDirection.InputOutput, .Value = "06"}
+                Dim dk_returkode As New iDB2Parameter("returkode", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = "06"}
 
                 ' Same positional order as in HentInnmelding; both methods must stay in step with
                 ' the procedure.
