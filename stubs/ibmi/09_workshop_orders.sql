@@ -604,7 +604,8 @@ begin
   ordredato := (select ixnera.wo_dag(x.ordredato) from ixnera.ordre x where x.ordrenr = o); returkode := '00';
 end $$;
 -- dtp225cl "01": an order's invoice details ("51" no order); the form, copies and printer values go back as sent.
--- Other codes (printing) hand the parameters back.
+-- "06" prints the order's invoice (and logs the copy form and printer for later copies, 12_journal_parts.sql), "07"
+-- prints it as a test: "00", or "51" when the order is not in GHEAD. Other codes hand the parameters back.
 create or replace procedure ixnera.dtp225cl(inout ordrenr text, inout ordredato text, inout belop text,
   inout ordrestatus text, inout fakturatype text, inout formular_faktura text, inout kopier text, inout formular_kopi text,
   inout skriverid text, inout fakturadato text, inout forfallsdato text, inout forfallstid text, inout regnr text,
@@ -612,6 +613,18 @@ create or replace procedure ixnera.dtp225cl(inout ordrenr text, inout ordredato 
 #variable_conflict use_variable
 declare h ixnera.ordre;
 begin
+  if trim(coalesce(returkode, '')) in ('06', '07') then
+    if not exists (select from qs36f."D.GHEAD" g where g.pon2fg = ixnera.dtp_nr(ordrenr) and g.pkodfg = '') then
+      returkode := '51';
+      return;
+    end if;
+    if trim(returkode) = '06' then
+      insert into ixnera.fakturautskrift (ordrenr, formular, skriver, skuff)
+      values (ixnera.dtp_nr(ordrenr), coalesce(trim(formular_kopi), ''), coalesce(trim(skriverid), ''), '');
+    end if;
+    returkode := '00';
+    return;
+  end if;
   if trim(coalesce(returkode, '')) <> '01' then return; end if;
   select * into h from ixnera.ordre x where x.ordrenr = ixnera.wo_nr(ordrenr);
   if not found then returkode := '51'; return; end if;

@@ -75,7 +75,8 @@ alter table qs36f."D.BESTR" add column if not exists okodfv char(1) not null def
 create table ixnera.kampanje (kode text primary key, fra numeric(8) not null, til numeric(8) not null, tekst text not null);
 create table ixnera.fakturautskrift (id serial primary key, ordrenr numeric(7) not null, formular text not null,
   skriver text not null, skuff text not null);
-create table ixnera.rapportvalg (program text primary key, verdier text[] not null);
+create table if not exists ixnera.rapportvalg (program text, brukerid text, verdier text[] not null,
+  primary key (program, brukerid));
 create table ixnera.henvisning (fra text primary key, til text not null);
 create table ixnera.leverandorlager (prefiks char(1) not null, firma text not null, merke text not null, delenr text not null,
   antall numeric not null);
@@ -138,33 +139,7 @@ create function ixnera.dtp0521r(klass text, kampanje text) returns table (regnr 
   join qs36f."D.RESK" r on r.rktofr = b.bbnrfb and r.rkodfr = '' left join qs36f.a_gpkk p on p.sregfg = g.jregfg
   where g.jkkdfg = trim(kampanje) and (trim(klass) = '' or b.bklkfb = trim(klass)) order by g.jregfg $$;
 
--- dtp225cl: "06" prints a workshop order's invoice (and logs the copy form and printer for later copies), "07" prints
--- it as a test; "00", or "51" when the order is not in GHEAD. Other codes go to the program another area made, if any.
-do $$ begin
-  if to_regprocedure('ixnera.dtp225cl(' || repeat('text,', 16) || 'text)') is not null then
-    execute 'alter procedure ixnera.dtp225cl(' || repeat('text,', 16) || 'text) rename to dtp225cl_andre';
-  end if;
-end $$;
-create procedure ixnera.dtp225cl(inout ordrenr text, inout ordredato text, inout belop text, inout ordrestatus text,
-  inout fakturatype text, inout formular_faktura text, inout kopier text, inout formular_kopi text, inout skriverid text,
-  inout fakturadato text, inout forfallsdato text, inout forfallstid text, inout regnr text, inout regnrbeskrivelse text,
-  inout betalerskundenr text, inout betalersnavn text, inout retur text) language plpgsql as $$
-begin
-  if retur in ('06', '07') then
-    if not exists (select from qs36f."D.GHEAD" h where h.pon2fg = ixnera.dtp_nr(ordrenr) and h.pkodfg = '') then
-      retur := '51';
-      return;
-    end if;
-    if retur = '06' then
-      insert into ixnera.fakturautskrift (ordrenr, formular, skriver, skuff)
-      values (ixnera.dtp_nr(ordrenr), coalesce(trim(formular_kopi), ''), coalesce(trim(skriverid), ''), '');
-    end if;
-    retur := '00';
-  elsif to_regprocedure('ixnera.dtp225cl_andre(' || repeat('text,', 16) || 'text)') is not null then
-    call ixnera.dtp225cl_andre(ordrenr, ordredato, belop, ordrestatus, fakturatype, formular_faktura, kopier, formular_kopi,
-      skriverid, fakturadato, forfallsdato, forfallstid, regnr, regnrbeskrivelse, betalerskundenr, betalersnavn, retur);
-  end if;
-end $$;
+-- dtp225cl ("06" prints an order's invoice, "07" as a test) is in 09_workshop_orders.sql.
 
 -- dtp254cl: "01" reads the copy form, printer and drawer last used for the order ("00", or "51" when it was never
 -- printed); "06" prints a copy with those sent and logs them ("00", or "51" when the order is not in GHEAD).
@@ -198,7 +173,7 @@ language plpgsql as $$
 declare v text[];
 begin
   if retur = '06' then
-    insert into ixnera.rapportvalg values ('dtp401r', array[fradato, tildato, a_deler, kostpris, selger, fakturatype,
+    insert into ixnera.rapportvalg values ('dtp401r', upper(current_user), array[fradato, tildato, a_deler, kostpris, selger, fakturatype,
       avdeling, bilmerke]) on conflict on constraint rapportvalg_pkey do update set verdier = excluded.verdier;
     drop table if exists reply;
     create temp table reply as
@@ -210,7 +185,7 @@ begin
     order by case when trim(selger) = 'X' then h.psnrfg end, case when trim(fakturatype) = 'X' then h.pitpfg end,
       case when trim(bilmerke) = 'X' then b.bmrkfb end, h.pon2fg;
   else
-    select r.verdier into v from ixnera.rapportvalg r where r.program = 'dtp401r';
+    select r.verdier into v from ixnera.rapportvalg r where r.program = 'dtp401r' and r.brukerid = upper(current_user);
     if found then
       fradato := v[1]; tildato := v[2]; a_deler := v[3]; kostpris := v[4];
       selger := v[5]; fakturatype := v[6]; avdeling := v[7]; bilmerke := v[8];
