@@ -229,18 +229,10 @@ Public Class CustomerTests
         Assert.Equal({"05.03.2024", "01.04.2024"}, orders.Select(Function(o) o.CreatedDate))
         Assert.Equal({"", "Fakturert"}, orders.Select(Function(o) o.Status))
         Assert.Empty(New Customer.Customer With {.ID = "999994"}.GetOrders(server))
-        ' Open orders: the invoiced journal and the order on a sold vehicle are left out. The
-        ' orders go where dtp049r reads them: issue 9's order table where it is loaded.
+        ' Open orders: the order on a sold vehicle is left out.
         Dim n = CInt(c.ID)
-        Exec(server, "delete from qs36f.""D.BREG"" where bregfb in ('CT5SOLGT', 'CD67890')")
-        Exec(server, "insert into qs36f.""D.BREG"" (bregfb, bskdfb) values ('CT5SOLGT', 'S'), ('CD67890', '')")
-        Exec(server, "do $x$ begin if to_regclass('ixnera.ordre') is null then " &
-             "delete from dagvdta.dsit001 where tdnrfs in (9100503, 9100504); " &
-             "insert into dagvdta.dsit001 (tdnrfs, tknrfs, tregfs, ton2fs) values (9100503, " & n & ", 'CT5SOLGT', 7700503), (9100504, " & n & ", 'CD67890', 7700504); " &
-             "update dagvdta.dsit001 set ton2fs = 7700502 where tdnrfs = 9100502; else " &
-             "execute 'delete from ixnera.ordre where ordrenr in (7700503, 7700504) or kundenr = " & n & "'; " &
-             "execute 'insert into ixnera.ordre (ordrenr, kundenr, regnr, eiendom) values (7700503, " & n & ", ''CT5SOLGT'', ''S''), (7700504, " & n & ", ''CD67890'', '''')'; " &
-             "end if; end $x$")
+        Exec(server, "delete from ixnera.ordre where ordrenr in (7700503, 7700504) or kundenr = ?", n)
+        Exec(server, "insert into ixnera.ordre (ordrenr, kundenr, regnr, eiendom) values (7700503, ?, 'CT5SOLGT', 'S'), (7700504, ?, 'CD67890', '')", n, n)
         Dim open = Customer.Customer.GetOpenOrders(c, server)
         Assert.Equal({"7700504", c.ID, "Lie Ordre", "", ""}, open.Single.Select(Function(v) v.Trim))
         server.Close()

@@ -276,21 +276,7 @@ create or replace function ixnera.dtp020r(text, text) returns table (dagboknr nu
   from dagvdta.dsit001 t left join dagvdta.dsio001 o on o.odnrfs = t.tdnrfs
   where t.tknrfs = ixnera.kunde_nr($1) order by t.tdnrfs $$;
 
--- dtp049r(kundenr, blank for all): the open journals (not invoiced) that have an order number: order
--- number, customer number and name, registration number, the first note line, the vehicle's status
--- (BREG, S sold), journal date; the statuses and order type this stand-in does not keep are blank.
--- Its columns are those of issue 9's stand-in, which reads its own order table and replaces this one.
-create or replace function ixnera.dtp049r(kundeid text) returns table (ordrenr text, kundenr text, navn text, regnr text,
-  beskrivelse text, eiendom text, ordredato text, anmstatus text, anmbruker text, ankstatus text, intern text)
-  language sql as $$
-  select t.ton2fs::text, t.tknrfs::text, coalesce(r.rnvnfr, ''), t.tregfs,
-    coalesce((select trim(n.ntxtfs) from dagvdta.dsin001 n where n.ntnrfs = t.tdnrfs order by n.nseqfs limit 1), ''),
-    coalesce(b.bskdfb, ''), to_char(t.tsd3fs, 'DD.MM.YYYY'), '', '', '', ''
-  from dagvdta.dsit001 t left join qs36f."D.RESK" r on r.rktofr = t.tknrfs
-    left join qs36f."D.BREG" b on b.bregfb = t.tregfs and t.tregfs <> ''
-    left join dagvdta.dsio001 o on o.odnrfs = t.tdnrfs
-  where t.ton2fs <> 0 and coalesce(o.ostsfs, '') <> 'F' and (trim($1) = '' or t.tknrfs = ixnera.kunde_nr($1))
-  order by t.ton2fs $$;
+-- dtp049r (a customer's open orders) is in 09_workshop_orders.sql.
 
 -- dtp041r(nummer): the messages queued for a phone number or e-mail address, newest first: number,
 -- e-mail, planned date and time, sent date and time, text, message number, status.

@@ -183,18 +183,10 @@ begin
   where qansft = ixnera.dtp_nr(framek) and qdnrft = ixnera.dtp_nr(dagboknr);
 end $$;
 
--- dtp001r: the mechanics at work (departments 0-899, not code U); dtp0011r: every employee
--- (id, name, department, code, sort key).
+-- dtp001r: the mechanics at work (departments 0-899, not code U); dtp0011r (every employee) is in 15_registers.sql.
 create function ixnera.dtp001r() returns table (id text, navn text, avdeling text) language sql as $$
   select trim(aansft::text), anvnft::text, aavdft::text from tidrdta.dtia001
   where aavdft between 0 and 899 and trim(akodft) <> 'U' order by 1 $$;
-do $$ begin
-  if to_regprocedure('ixnera.dtp0011r()') is null then
-    create function ixnera.dtp0011r() returns table (id text, navn text, avdeling text, kode text, sortering text)
-    language sql as 'select trim(aansft::text), anvnft::text, aavdft::text, akodft::text, anvnft::text
-      from tidrdta.dtia001 order by 1';
-  end if;
-end $$;
 
 -- dtp002r: a mechanic's booked slots in a period, with the journal they belong to.
 create function ixnera.dtp002r(mek text, fra text, til text)
@@ -455,17 +447,7 @@ create function ixnera.dtp030r(fra text, til text) returns table (dagboknr numer
   select d.nr, d.f[1], d.f[2], d.f[3], d.f[5], d.f[13], d.sendt from ixnera.dagbok d
   where ixnera.dtp_dato(d.f[3]) between ixnera.dtp_dato(fra) and ixnera.dtp_dato(til) order by d.nr $$;
 
--- dtp234r (also workshop orders'): the journal of an order number (DSIT001): "00" with it in p2, or "51".
-do $$ begin
-  if to_regprocedure('ixnera.dtp234r(text,text,text)') is null then
-    create procedure ixnera.dtp234r(inout ordrenr text, inout dagboknr text, inout retur text) language plpgsql as $b$
-    begin
-      select s.tdnrfs::text into dagboknr from dagvdta.dsit001 s
-      where s.ton2fs = ixnera.dtp_nr(ordrenr) and s.ton2fs <> 0 limit 1;
-      retur := case when found then '00' else '51' end;
-    end $b$;
-  end if;
-end $$;
+-- dtp234r (the journal of an order number) is in 09_workshop_orders.sql.
 
 -- dtp042r: the journals as created, newest first (journal, customer, regnr, date, time, status);
 -- dtp0421r: those of one regnr and/or customer (a blank one matches any).

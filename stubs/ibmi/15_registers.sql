@@ -104,8 +104,6 @@ create or replace function ixnera.dtp014r() returns table (kode char(10), tekst 
   $$select xkeyft, xtxtft from tidrdta.dtix001 where xtypft = '02' order by xkeyft$$;
 create or replace function ixnera.dtp013r() returns table (kode char(2), tekst char(30)) language sql as
   $$select kode, tekst from ixnera.jobbtype order by kode$$;
-create or replace function ixnera.dtp015r() returns table (kode char(3), tekst char(40)) language sql as $$
-  select kode, tekst from ixnera.servicekode order by kode $$;
 create or replace function ixnera.dtp012r() returns table (kode char(2), tekst char(30), mva char(1), fakttype char(2))
   language sql as $$select kode, tekst, mva, fakttype from ixnera.salgskanal order by kode$$;
 create or replace function ixnera.dtp011r() returns table (kode char(2), tekst char(30)) language sql as
@@ -120,8 +118,6 @@ create or replace function ixnera.dlp017r() returns table (nr numeric, navn char
   $$select nr, navn from ixnera.leverandor order by nr$$;
 create or replace function ixnera.dlp011r() returns table (merke char(15)) language sql as
   $$select xkeyfb from qs36f."D.BKOD" where xtypfb = 'J' order by xkeyfb$$;
-create or replace function ixnera.dtp066r() returns table(kode char(3), navn char(30)) language sql as
-  $$select s.kode, s.navn from ixnera.servicetabell s order by s.kode$$;
 
 -- dtp275r: the invoice layout's sales channel and VAT code; the reply code (00, 51 no such layout) in p4.
 create or replace procedure ixnera.dtp275r(inout layout text, inout salgskanal text, inout momskode text, inout retur text)
