@@ -211,7 +211,6 @@ Partial Public Class BilFakturering
                 Else
                     .Ordretype = "F"
                 End If
-                .Ordretype = Ordretype
                 .Registreringsnr = Regnr
                 .Salgskanal = Salgskanal
                 .SalgskanalEngangsavgift = ""

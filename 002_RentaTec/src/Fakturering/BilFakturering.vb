@@ -121,7 +121,7 @@ Partial Public Class BilFakturering
 
 
     ''' <summary>
-    ''' Writes back only lidtfb, linpfb and laslfb. The other properties are ignored. A key that
+    ''' Writes back lidtfb, linpfb, lb02fb and laslfb. The other properties are ignored. A key that
     ''' matches no row changes nothing and raises no error.
     ''' </summary>
     Public Shared Sub OppdaterInnbytteKjoretoyInfo(ByVal innbytteKjoretoyInfo As InnbytteKjoretoyInfo, ByVal server As RentaTec.Iseries.Server)
@@ -145,7 +145,7 @@ Partial Public Class BilFakturering
         Dim strSekvens As String = innbytteKjoretoyInfo.Sekvens
 
         Dim strSQL As String = "update " & strBLAG & " set lidtfb=@lagerdato,linpfb=" & _
-        "@innpris,laslfb=@selgernr where lregfb=@regnr and lseqfb=@sekvens"
+        "@innpris,lb02fb=@takstpris,laslfb=@selgernr where lregfb=@regnr and lseqfb=@sekvens"
 
 
         Using iDB2Command = New iDB2Command
@@ -153,6 +153,7 @@ Partial Public Class BilFakturering
             iDB2Command.Connection = server.Connection
             iDB2Command.Parameters.AddWithValue("@lagerdato", intLagerdato)
             iDB2Command.Parameters.AddWithValue("@innpris", strInnpris.Trim)
+            iDB2Command.Parameters.AddWithValue("@takstpris", strTakstpris.Trim)
             iDB2Command.Parameters.AddWithValue("@selgernr", strSelgernr.Trim)
             ' The key values are passed untrimmed, so they must match the stored values exactly as
             ' the reader returned them.
@@ -331,6 +332,7 @@ Partial Public Class BilFakturering
                     .Pris10 = objItemReader.Item("bf10").ToString.Trim
                     .FakturertKode = objItemReader.Item("faktstatus").ToString.Trim
                     .BetalingKode = objItemReader.Item("betkode").ToString.Trim
+                    .Internkode = objItemReader.Item("internkode").ToString.Trim
                 End With
             End If
 
