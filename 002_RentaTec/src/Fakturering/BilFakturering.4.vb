@@ -39,7 +39,7 @@ Partial Public Class BilFakturering
 
         ''' <summary>
         ''' Calls the order procedure and copies its output fields back into this object. Maps the
-        ''' return code, then inserts or updates the order's row in BILFAKTINF. Database errors
+        ''' return code, then, for a saved order, inserts or updates the order's row in BILFAKTINF. Database errors
         ''' surface as exceptions; the result only reflects the procedure's return code.
         ''' </summary>
         Public Function Lagre(ByVal server As Server) As BilOrdreDanningReturMelding
@@ -193,11 +193,13 @@ Partial Public Class BilFakturering
                         result = BilOrdreDanningReturMelding.Generell_feil_99
                 End Select
 
+                ' The info row belongs to a saved order, so a refused order writes none and
+                ' returns its code.
+                If result <> BilOrdreDanningReturMelding.OK_00 Then Return result
                 ' The table is qualified with the write library from SystemSettings.
                 BilsalgsordreInfofilen = SystemSettings.Sql_Write_Lib & ".BILFAKTINF"
                 ' CInt converts the returned order number, so "00123" is looked up and stored as
-                ' 123. An empty or non-numeric value throws here, before anything is written to
-                ' the info table.
+                ' 123.
                 readCmd = "select * from " & BilsalgsordreInfofilen & " where bfonr='" & CInt(Bilsalgsordrenr) & "'"
                 cmd.CommandText = readCmd
                 Dim rs As iDB2DataReader = cmd.ExecuteReader()
