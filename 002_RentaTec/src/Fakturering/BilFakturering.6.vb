@@ -329,8 +329,9 @@ Namespace Fakturering
                     Kommando.ExecuteNonQuery()
 
 
-                    ' Here the order number is sent as given. Hent and KansellerOrdre compare
-                    ' bfonr with the CInt of it instead, which drops leading zeros.
+                    ' bfonr holds the order number as CInt gives it, as Hent and KansellerOrdre
+                    ' compare it, without leading zeros.
+                    Kommando.Parameters("ordrenr").Value = CStr(CInt(Bilsalgsordrenr))
                     sqlstmt_belopfakta_cancel = "delete from " & belopfakta & " where bfonr=?"
                     Kommando.CommandText = sqlstmt_belopfakta_cancel
                     Kommando.ExecuteNonQuery()
