@@ -137,6 +137,8 @@ Partial Public Class BilFakturering
                     .BetalersKundenr = bkn.Value.ToString.Trim
                     .BetalersNavn = bnv.Value.ToString.Trim
                     .Returstatus = rtr.Value.ToString.Trim
+                    ' dbp214cl has no invoice number slot; an invoiced order's invoice has it.
+                    .Fakturanr = FinnFakturenr(Bilsalgsordrenr, server)
                 End With
 
             End Using

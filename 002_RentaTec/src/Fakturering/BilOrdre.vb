@@ -412,6 +412,8 @@ Partial Public Class BilFakturering
                     ' call raises no error for a rejected invoice unless ExecuteNonQuery itself
                     ' throws.
                     .Returstatus = parRetur.Value.ToString.Trim
+                    ' dbp214cl has no invoice number slot; the invoice it wrote has it.
+                    .Fakturanr = FinnFakturenr(Bilsalgsordrenr, server)
                 End With
             End Using
             Return r
