@@ -714,7 +714,7 @@ Namespace SalesDesk
                         "pffkfv forfallskode, " &
                         "pfftfv forfallstid, " &
                         "pffdfv forfallsdato" &
-                        " from qs36ftest.""A.DHEAD"" where PSTSFV='S'"
+                        " from " & SystemSettings.LibPath & ".DHEAD"" where PSTSFV='S'"
 
             Using c As New Data.DB2.iSeries.iDB2Command
 
@@ -729,8 +729,14 @@ Namespace SalesDesk
                     Dim item As New OrderListItem2
 
                     With item
-                        .ordrenr = ""
+                        .ordrenr = dr.Item("ordrenr").ToString.Trim
+                        .kundenr = dr.Item("kundenr").ToString.Trim
+                        .dato = dr.Item("ordredato").ToString.Trim
+                        .ordresum = dr.Item("sum").ToString.Trim
+                        .status = dr.Item("statuskdoe").ToString.Trim
+                        .regnr = dr.Item("regnr").ToString.Trim
                     End With
+                    lstOrders.Add(item)
                 End While
 
 
@@ -738,7 +744,7 @@ Namespace SalesDesk
                 dr = Nothing
             End Using
 
-            Return Nothing
+            Return lstOrders
         End Function
 
         ''' <summary>
@@ -2282,7 +2288,6 @@ Namespace SalesDesk
                 End With
 
                 c.ExecuteNonQuery()
-                c.ExecuteNonQuery()
 
                 With orderline
                     .Ordernr = p_ordrenr.Value.ToString.Trim
@@ -2709,6 +2714,17 @@ Namespace SalesDesk
         Public Function FakturaLinjer(ByVal fakturanr As Integer, ByVal server As Iseries.Server) As List(Of OrderLine)
 
             Dim lOrderLinjer As New List(Of OrderLine)
+            ' The lines of every order on the invoice, order by order.
+            Using c As New Data.DB2.iSeries.iDB2Command
+                c.CommandText = "select ponrfv from " & SystemSettings.LibPath & ".DHHD"" where pfnrfv = ? order by ponrfv"
+                c.Connection = server.Connection
+                c.Parameters.Add(New Data.DB2.iSeries.iDB2Parameter("fakturanr", fakturanr))
+                Dim dr As Data.DB2.iSeries.iDB2DataReader = c.ExecuteReader
+                While dr.Read
+                    lOrderLinjer.AddRange(OrderAllLines(dr.Item("ponrfv").ToString.Trim, server))
+                End While
+                dr.Close()
+            End Using
             Return lOrderLinjer
         End Function
 
@@ -2721,8 +2737,7 @@ Namespace SalesDesk
         Public Function OrderAllLines(ByVal ordrenr As String, ByVal server As Iseries.Server) As List(Of OrderLine)
 
             ' The suffix closes a quoted identifier. SystemSettings.LibPath must therefore end
-            ' inside an opened double quote, in the same form as the qs36ftest."A.DHEAD" literal
-            ' in ListOrders.
+            ' inside an opened double quote.
             Dim Tablibpath As String = SystemSettings.LibPath & ".DHDT"""
             Dim lOrderLinjer As New List(Of OrderLine)
 
@@ -2853,28 +2868,28 @@ Namespace SalesDesk
                                 End If
                             End If
 
-                            If .Text.Trim.Length > 16 Then
+                            If Not lFakturagebyr AndAlso .Text.Trim.Length > 16 Then
                                 lFritekst = .Text.Trim.Substring(0, 17)
                                 If lFritekst.Trim.ToLower = "faktureringsgebyr" Then
                                     lFakturagebyr = True
                                 End If
                             End If
 
-                            If .Text.Trim.Length > 18 Then
+                            If Not lFakturagebyr AndAlso .Text.Trim.Length > 18 Then
                                 lFritekst = .Text.Trim.Substring(0, 19)
                                 If lFritekst.Trim.ToLower = "fakturaomkostninger" Then
                                     lFakturagebyr = True
                                 End If
                             End If
 
-                            If .Text.Trim.Length > 23 Then
+                            If Not lFakturagebyr AndAlso .Text.Trim.Length > 23 Then
                                 lFritekst = .Text.Trim.Substring(0, 24)
                                 If lFritekst.Trim.ToLower = "faktureringsomkostninger" Then
                                     lFakturagebyr = True
                                 End If
                             End If
 
-                            If .Text.Trim.Length > 19 Then
+                            If Not lFakturagebyr AndAlso .Text.Trim.Length > 19 Then
                                 lFritekst = .Text.Trim.Substring(0, 20)
                                 If lFritekst.Trim.ToLower = "administrasjonsgebyr" Then
                                     lFakturagebyr = True
@@ -3029,7 +3044,8 @@ Namespace SalesDesk
 
         ''' <summary>
         ''' Same program and parameter list as OppdaterNettoprisOgVaregruppe, with returkode preset
-        ''' to "01" instead of "21". The caller's current nettopris and varegruppe go in as inputs.
+        ''' to "01" instead of "21". The caller's current nettopris and varegruppe go in as inputs,
+        ''' and the program's values come back in them.
         ''' </summary>
         Public Shared Sub HentNettoprisOgVaregruppe(ByVal ordrenr As String, ByVal datalinjenr As String, ByRef nettopris As String, ByRef varegruppe As String, ByVal server As Iseries.Server)
             Using c As New Data.DB2.iSeries.iDB2Command
@@ -3066,6 +3082,8 @@ Namespace SalesDesk
                 End With
 
                 c.ExecuteNonQuery()
+                nettopris = p_nettopris.Value.ToString.Trim
+                varegruppe = p_varegruppe.Value.ToString.Trim
             End Using
         End Sub
 
@@ -3084,7 +3102,7 @@ Namespace SalesDesk
 
                 Dim p1 As New Data.DB2.iSeries.iDB2Parameter("ordernr", Data.DB2.iSeries.iDB2DbType.iDB2Char)
                 p1.Direction = Data.ParameterDirection.InputOutput
-                p1.Value = OrderNr
+                p1.Value = ordrenr
                 c.Parameters.Add(p1)
 
                 Dim dr As Data.DB2.iSeries.iDB2DataReader
@@ -3751,7 +3769,7 @@ Namespace SalesDesk
                         .Linjesum = qlsmfv
                         .Nettopris = qntifv
                         .OrderLineNr = qlinfv
-                        .Ordernr = ordrenr
+                        .Ordernr = lOrdrenr
                         .Partnr = qvnrfv
                         .Price = qsprfv
                         .Restkode = qrdkfv
@@ -3774,28 +3792,28 @@ Namespace SalesDesk
                                 End If
                             End If
 
-                            If .Text.Trim.Length > 16 Then
+                            If Not lFakturagebyr AndAlso .Text.Trim.Length > 16 Then
                                 lFritekst = .Text.Trim.Substring(0, 17)
                                 If lFritekst.Trim.ToLower = "faktureringsgebyr" Then
                                     lFakturagebyr = True
                                 End If
                             End If
 
-                            If .Text.Trim.Length > 18 Then
+                            If Not lFakturagebyr AndAlso .Text.Trim.Length > 18 Then
                                 lFritekst = .Text.Trim.Substring(0, 19)
                                 If lFritekst.Trim.ToLower = "fakturaomkostninger" Then
                                     lFakturagebyr = True
                                 End If
                             End If
 
-                            If .Text.Trim.Length > 23 Then
+                            If Not lFakturagebyr AndAlso .Text.Trim.Length > 23 Then
                                 lFritekst = .Text.Trim.Substring(0, 24)
                                 If lFritekst.Trim.ToLower = "faktureringsomkostninger" Then
                                     lFakturagebyr = True
                                 End If
                             End If
 
-                            If .Text.Trim.Length > 19 Then
+                            If Not lFakturagebyr AndAlso .Text.Trim.Length > 19 Then
                                 lFritekst = .Text.Trim.Substring(0, 20)
                                 If lFritekst.Trim.ToLower = "administrasjonsgebyr" Then
                                     lFakturagebyr = True

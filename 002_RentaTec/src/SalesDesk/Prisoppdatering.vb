@@ -12,6 +12,7 @@ Public Class Prisoppdatering
             With cmd
                 .Connection = server.Connection
                 .CommandText = "Call ixnera_m.DLP263CL"
+                .ExecuteNonQuery()
             End With
         End Using
 

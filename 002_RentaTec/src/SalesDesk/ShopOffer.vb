@@ -41,7 +41,7 @@ Namespace SalesDesk
                 'Customerid
                 Dim customerid As New iDB2Parameter("kundenr", CType(7, iDB2DbType))
                 customerid.Direction = ParameterDirection.InputOutput
-                customerid.Value = ""
+                customerid.Value = If(customer Is Nothing, "", customer.ID)
                 'Offerdate
                 Dim offerdate As New iDB2Parameter("ordredato", CType(7, iDB2DbType))
                 offerdate.Direction = ParameterDirection.InputOutput
@@ -54,23 +54,23 @@ Namespace SalesDesk
                 'Customername
                 Dim customername As New iDB2Parameter("kundenavn", CType(7, iDB2DbType))
                 customername.Direction = ParameterDirection.InputOutput
-                customername.Value = ""
+                customername.Value = If(customer Is Nothing, "", customer.Name)
                 'Customeraddress1
                 Dim customeraddress1 As New iDB2Parameter("kundeadresse1", CType(7, iDB2DbType))
                 customeraddress1.Direction = ParameterDirection.InputOutput
-                customeraddress1.Value = ""
+                customeraddress1.Value = If(customer Is Nothing, "", customer.Address1)
                 'Customeraddress2
                 Dim customeraddress2 As New iDB2Parameter("kundeadresse2", CType(7, iDB2DbType))
                 customeraddress2.Direction = ParameterDirection.InputOutput
-                customeraddress2.Value = ""
+                customeraddress2.Value = If(customer Is Nothing, "", customer.Address2)
                 'Customerpostalcode
                 Dim customerpostalcode As New iDB2Parameter("kundepostnr", CType(7, iDB2DbType))
                 customerpostalcode.Direction = ParameterDirection.InputOutput
-                customerpostalcode.Value = ""
+                customerpostalcode.Value = If(customer Is Nothing, "", customer.ZipCode)
                 'Customercity
                 Dim customercity As New iDB2Parameter("kundepoststed", CType(7, iDB2DbType))
                 customercity.Direction = ParameterDirection.InputOutput
-                customercity.Value = ""
+                customercity.Value = If(customer Is Nothing, "", customer.City)
                 'Customercountry
                 Dim customercountry As New iDB2Parameter("kundeland", CType(7, iDB2DbType))
                 customercountry.Direction = ParameterDirection.InputOutput
