@@ -14,12 +14,13 @@ begin
       case when typ like 'numeric%' then '0' else '' end);
   end loop;
 end $$;
--- Makes program ixnera.<navn> (n INOUT text parameters) that hands array a of its values to expr and takes back the array it gives.
+-- Makes program <navn> (n INOUT text parameters) that hands array a of its values (NULL as blank) to expr and takes back the array it gives.
 create function pg_temp.sd_program(navn text, n int, expr text) returns void language plpgsql as $$
 declare p text := (select string_agg('p' || i, ',') from generate_series(1, n) i);
 begin
   execute format('create or replace procedure %s(%s) language plpgsql as $b$ declare a text[] := array[%s]; begin a := %s; select %s into %s; end $b$',
-    navn, (select string_agg('inout p' || i || ' text', ',') from generate_series(1, n) i), p, expr,
+    navn, (select string_agg('inout p' || i || ' text', ',') from generate_series(1, n) i),
+    (select string_agg('coalesce(p' || i || ', '''')', ',') from generate_series(1, n) i), expr,
     (select string_agg('a[' || i || ']', ',') from generate_series(1, n) i), p);
 end $$;
 
@@ -381,7 +382,8 @@ select pg_temp.sd_program('ixnera.dlp220r', 8, 'ixnera.sd_bunt(a, true)'), pg_te
 create function ixnera.sd_delepris(a text[]) returns text[] language plpgsql as $$
 begin
   a[12] := '51';
-  select a[1:3] || array[ixnera.sd_tall(v.vsprff), v.vtxtff] || a[6:11] || array['00'] into a from qs36f."D.VARE" v where v.vvnrff = upper(trim(a[2]));
+  a := coalesce((select a[1:3] || array[ixnera.sd_tall(v.vsprff), v.vtxtff] || a[6:11] || array['00'] from qs36f."D.VARE" v
+    where v.vvnrff = upper(trim(a[2]))), a);
   a[8] := coalesce((select b.lagernr from ixnera.brukere b where b.brukerid = upper(current_user)), '');
   return array[rpad(a[1], 6), rpad(a[2], 20), rpad(a[3], 5), rpad(a[4], 11), rpad(a[5], 30), rpad(a[6], 2), rpad(a[7], 3), rpad(a[8], 2),
     rpad(a[9], 10), rpad(a[10], 10), a[11], a[12]];
