@@ -6,7 +6,10 @@ Public Class IntegrationsTests
 
     ''' <summary>Points the part's service settings at the stand-in: under the test runner there is no
     ''' entry assembly, and Mono then reads no applicationSettings for the library.</summary>
+    ''' The test assembly's appSettings are read first: once Mono's settings provider has run without
+    ''' an entry assembly, ConfigurationManager no longer reads them for the tests that follow.
     Shared Sub New()
+        Dim appSettings = Configuration.ConfigurationManager.AppSettings.Count
         Dim settings = GetType(ValretroShop).Assembly.GetType("Integrations.My.MySettings").GetProperty("Default").GetValue(Nothing)
         settings("Integrations_valretro_ExternalAccessService_ExternalAccessService") = "http://127.0.0.1:8104/ExternalAccessService.asmx"
         settings("Integrations_se_valretro_catalog1_ShoppingService") = "http://127.0.0.1:8104/ShoppingService.asmx"

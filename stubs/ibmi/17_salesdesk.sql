@@ -135,7 +135,8 @@ create function ixnera.dlp0022r(kundenr text, regnr text) returns table (ordrenr
   ordresum numeric, status text, regnr text) language sql as $$
   select h.ponrfv, h.pknrfv, o.f[5], ixnera.sd_dato(h.podtfv), h.potofv, h.pstsfv, h.pregfv
   from qs36f."D.DHEAD" h left join ixnera.sd_ordre o on o.ordrenr = h.ponrfv
-  where h.pkodfv = '' and (trim(kundenr) = '' or h.pknrfv = ixnera.dtp_nr(kundenr)) and (trim(regnr) = '' or h.pregfv = trim(regnr))
+  where h.pkodfv = '' and (trim(kundenr) = '' or trim(kundenr) ~ '^[0-9]+$' and h.pknrfv = trim(kundenr)::numeric)
+    and (trim(regnr) = '' or h.pregfv = trim(regnr))
   order by h.ponrfv $$;
 -- dlp009R: invoiced orders by customer and/or invoice number (ordrenr, kundenr, navn, fakturadato, sum, fakturanr).
 create function ixnera.dlp009r(kundenr text, fakturanr text) returns table (ordrenr numeric, kundenr numeric, navn text, dato text,
