@@ -5,9 +5,9 @@ Imports Integrations.Integrations.Shops.Valretro
 Public Class IntegrationsTests
 
     ''' <summary>Points the part's service settings at the stand-in: under the test runner there is no
-    ''' entry assembly, and Mono then reads no applicationSettings for the library.</summary>
-    ''' The test assembly's appSettings are read first: once Mono's settings provider has run without
-    ''' an entry assembly, ConfigurationManager no longer reads them for the tests that follow.
+    ''' entry assembly, and Mono then reads no applicationSettings for the library. The test assembly's
+    ''' appSettings are read first: once Mono's settings provider has run without an entry assembly,
+    ''' ConfigurationManager no longer reads them for the tests that follow.</summary>
     Shared Sub New()
         Dim appSettings = Configuration.ConfigurationManager.AppSettings.Count
         Dim settings = GetType(ValretroShop).Assembly.GetType("Integrations.My.MySettings").GetProperty("Default").GetValue(Nothing)
