@@ -839,6 +839,7 @@ Namespace IBM.Data.DB2.iSeries
 
     ' DB2 for i SQL that PostgreSQL does not take as the code writes it, put into PostgreSQL's form.
     Friend Module Db2Sql
+        ' The last: FROM A, B JOIN C ON <a column of A>. DB2's ON sees A, PostgreSQL's once the comma is a CROSS JOIN.
         Private ReadOnly Rewrites As Tuple(Of Regex, String)() = {
             Tuple.Create(New Regex("\bTRIM\s*\(\s*([A-Za-z_][\w$#@]*(?:\.[A-Za-z_][\w$#@]*)?)\s*\)", RegexOptions.IgnoreCase), "TRIM(CAST($1 AS TEXT))"),
             Tuple.Create(New Regex("\s+CCSID\s+\d+", RegexOptions.IgnoreCase), ""),
@@ -847,7 +848,8 @@ Namespace IBM.Data.DB2.iSeries
             Tuple.Create(New Regex("\bCURRENT\s+(DATE|TIME|TIMESTAMP)\b", RegexOptions.IgnoreCase), "CURRENT_$1"),
             Tuple.Create(New Regex("'(\d\d)\.(\d\d)\.(\d{4})'"), "'$3-$2-$1'"),
             Tuple.Create(New Regex("'(\d\d)\.(\d\d)\.(\d\d)'"), "'$1:$2:$3'"),
-            Tuple.Create(New Regex("([=<>]\s*-?\d+),(\d)"), "$1.$2")
+            Tuple.Create(New Regex("([=<>]\s*-?\d+),(\d)"), "$1.$2"),
+            Tuple.Create(New Regex("(\bFROM\s+[\w$#@.""]+(?:\s+(?!(?:LEFT|RIGHT|INNER|FULL|JOIN|WHERE)\b)\w+)?)\s*,\s*([\w$#@.""]+(?:\s+(?!(?:LEFT|RIGHT|INNER|FULL|JOIN|WHERE)\b)\w+)?\s+(?:LEFT|RIGHT|INNER|FULL|JOIN)\b)", RegexOptions.IgnoreCase), "$1 CROSS JOIN $2")
         }
 
         ' Nothing for a statement that has no PostgreSQL counterpart and changes no data (LABEL ON).
