@@ -211,8 +211,8 @@ begin
   returkode := '00';
 end $$;
 
--- dbp204R: '21' saves a stock period after checking its fields (22 flags, 'X' at a wrong date or number; '99' and no save
--- when any is set); other codes are handed back as sent. The production week comes as wwyyyy, as the readers show it,
+-- dbp204R: '01' reads a stock period ('00' when found); '21' saves one after checking its fields (22 flags, 'X' at a wrong
+-- date or number; '99' and no save when any is set); other codes are handed back as sent. The production week comes as wwyyyy, as the readers show it,
 -- and is stored as yyyyww.
 create procedure ixnera.dbp204r(inout regnr text, inout sekvens text, inout p3 text, inout p4 text, inout p5 text, inout p6 text,
   inout p7 text, inout p8 text, inout p9 text, inout p10 text, inout p11 text, inout p12 text, inout p13 text, inout p14 text,
@@ -222,6 +222,15 @@ create procedure ixnera.dbp204r(inout regnr text, inout sekvens text, inout p3 t
 language plpgsql as $$
 declare s numeric := ixnera.vh_num(sekvens);
 begin
+  if returkode = '01' and exists (select from qs36f."D.BLAG" x where x.lregfb = regnr and x.lseqfb = s) then
+    select x.llstfb, x.laslfb, x.lbfifb, x.lbdifb, case when x.lfpufb > 0 then right(x.lfpufb::text, 2) || left(x.lfpufb::text, 4) else '' end,
+      x.lflifb, x.lfnifb, x.lfidfb, x.lidtfb, x.ltdtfb, x.ltntfb, x.lrtdfb, x.lrasfb, x.lskifb, x.lkkdfb, x.llokfb, x.lfprfb, x.lsmdfb,
+      x.ladtfb, x.lafnfb, x.labdfb, x.lpdtfb, x.linpfb, x.linbfb, x.lb01fb, x.lb02fb, x.lb03fb, x.lb04fb, x.lb05fb, x.lb06fb, x.lb07fb,
+      x.lb08fb, x.lb09fb, '00'
+    into p3, p4, p5, p6, p7, p8, p9, p10, p11, p12, p13, p14, p15, p16, p17, p18, p19, p20, p21, p22, p23, p24, p25, p26, p27, p28,
+      p29, p30, p31, p32, p33, p34, p35, returkode
+    from qs36f."D.BLAG" x where x.lregfb = regnr and x.lseqfb = s;
+  end if;
   if returkode <> '21' then return; end if;
   feilstatuser := ixnera.vh_flagg(array[p3, p4, p5, p6, p7, p8, p9, p10, p11, p12, p13, p14, p15, p16, p17, p18, p19, p20, p21,
     p22, p23, p24], '   DND DDD D    NDD DD');

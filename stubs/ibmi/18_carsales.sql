@@ -1,0 +1,140 @@
+-- Stand-in for the IBM i's car-sales stock and sold-car files, the sold-car statistics library, the supplier register and the programs dbp201R, dbp2031R/dbp203R (read), dtp018R and dap207r (SL-J23 to SL-J36).
+set client_min_messages = warning;
+\o /dev/null
+
+-- The vehicle register's columns that the stock lists and the master-data program read (types as in the vehicles' part 2).
+select pg_temp.vh_cols('qs36f."D.BREG"', 'numeric(6,0)', 'benrfb bdnrfb bbnrfb bcnrfb'),
+  pg_temp.vh_cols('qs36f."D.BREG"', 'numeric(7,0)', 'bkmsfb'), pg_temp.vh_cols('qs36f."D.BREG"', 'numeric(8,0)', 'bsvbfb bavufb bldufb'),
+  pg_temp.vh_cols('qs36f."D.BREG"', 'numeric(11,2)', 'bgkvfb bpkofb bpkufb'),
+  pg_temp.vh_cols('qs36f."D.BREG"', 'char(1)', 'bbkdfb bsakfb bklbfb bskdfb'), pg_temp.vh_cols('qs36f."D.BREG"', 'char(2)', 'bklkfb bvkdfb'),
+  pg_temp.vh_cols('qs36f."D.BREG"', 'char(3)', 'bfkifb bkvtfb bklsfb bbk1fb bbk2fb bbk3fb bbk4fb bbk5fb'),
+  pg_temp.vh_cols('qs36f."D.BREG"', 'char(10)', 'bnnrfb binrfb'), pg_temp.vh_cols('qs36f."D.BREG"', 'char(15)', 'bmk2fb'),
+  pg_temp.vh_cols('qs36f."D.BREG"', 'char(20)', 'bmnrfb'), pg_temp.vh_cols('qs36f."D.BREG"', 'char(30)', 'befifb bmb2fb');
+select pg_temp.vh_cols('qs36f."D.BKOD"', 'char(1)', 'xkodfb');
+-- Notes on a vehicle (counted by dbp201R).
+create table if not exists qs36f."D.BMRK" (mregfb char(10) not null default '');
+select pg_temp.vh_cols('qs36f."D.BMRK"', 'char(1)', 'mkodfb'), pg_temp.vh_cols('qs36f."D.BMRK"', 'numeric(3,0)', 'mseqfb'),
+  pg_temp.vh_cols('qs36f."D.BMRK"', 'char(60)', 'manmfb');
+-- Car-sales order heads and lines not yet invoiced (same layout as BHHD/BHDT).
+create table if not exists qs36f."D.BHEAD" (ponrfb numeric(7,0) not null default 0);
+select pg_temp.vh_cols('qs36f."D.BHEAD"', 'numeric(3,0)', 'psqtfb'), pg_temp.vh_cols('qs36f."D.BHEAD"', 'numeric(8,0)', 'podtfb pffdfb'),
+  pg_temp.vh_cols('qs36f."D.BHEAD"', 'numeric(6,0)', 'pknrfb'), pg_temp.vh_cols('qs36f."D.BHEAD"', 'char(10)', 'pregfb pibnfb'),
+  pg_temp.vh_cols('qs36f."D.BHEAD"', 'char(1)', 'ptypfb'), pg_temp.vh_cols('qs36f."D.BHEAD"', 'char(2)', 'pftpfb'),
+  pg_temp.vh_cols('qs36f."D.BHEAD"', 'char(3)', 'pkodfb psnrfb psknfb pstsfb psstfb pbkdfb');
+create table if not exists qs36f."D.BDET" (qonrfb numeric(7,0) not null default 0);
+select pg_temp.vh_cols('qs36f."D.BDET"', 'numeric(3,0)', 'qseqfb'), pg_temp.vh_cols('qs36f."D.BDET"', 'numeric(11,2)', 'qtotfb');
+-- The accounts' customer extension (Z): e-mail text, zseqfr 1 the first.
+create table if not exists qs36f."R01.Z" (zktofr numeric(6,0) not null default 0, zseqfr numeric(3,0) not null default 0,
+  ztxtfr char(60) not null default '');
+-- The supplier register.
+create table if not exists qs36f."D.RESKL" (rktofrl numeric(6,0) not null default 0);
+select pg_temp.vh_cols('qs36f."D.RESKL"', 'char(30)', 'rnvnfrl radrfrl rad2frl'), pg_temp.vh_cols('qs36f."D.RESKL"', 'char(25)', 'rpadfrl'),
+  pg_temp.vh_cols('qs36f."D.RESKL"', 'char(15)', 'rtlffrl rtl2frl rtl3frl rtl4frl rfaxfrl'),
+  pg_temp.vh_cols('qs36f."D.RESKL"', 'char(60)', 'readfrl'), pg_temp.vh_cols('qs36f."D.RESKL"', 'char(1)', 'rkodfrl');
+-- The sold-car statistics library: cars, car invoices and customers.
+create table if not exists bilsalg.biler2 (bregfs char(10) not null default '');
+select pg_temp.vh_cols('bilsalg.biler2', 'char(15)', 'merke modellnavn bmrkfs bmdkfs'), pg_temp.vh_cols('bilsalg.biler2', 'char(30)', 'bmdtfs');
+create table if not exists bilsalg.bilfakt (pregfb char(10) not null default '', pknrfb numeric(6,0) not null default 0,
+  ptypfb char(1) not null default '');
+create table if not exists bilsalg.kunder (rktofr numeric(6,0) not null default 0);
+select pg_temp.vh_cols('bilsalg.kunder', 'char(30)', 'rnvnfr rad1fr'), pg_temp.vh_cols('bilsalg.kunder', 'char(4)', 'rpnrfr'),
+  pg_temp.vh_cols('bilsalg.kunder', 'char(25)', 'rpstfr'), pg_temp.vh_cols('bilsalg.kunder', 'char(15)', 'rtl3fr'),
+  pg_temp.vh_cols('bilsalg.kunder', 'char(60)', 'ztxtfr');
+
+-- DB2 compares a number with a character column by the number the characters hold (RKTOFR=SFAKFB, PFNRFB=SEFNFB, SEFNFB > 0).
+create function public.db2_num_eq(numeric, bpchar) returns boolean language sql immutable as 'select $1 = ixnera.vh_num($2)';
+create function public.db2_num_eq(bpchar, numeric) returns boolean language sql immutable as 'select ixnera.vh_num($1) = $2';
+create function public.db2_num_gt(bpchar, numeric) returns boolean language sql immutable as 'select ixnera.vh_num($1) > $2';
+create operator public.= (leftarg = numeric, rightarg = bpchar, function = public.db2_num_eq);
+create operator public.= (leftarg = bpchar, rightarg = numeric, function = public.db2_num_eq);
+create operator public.> (leftarg = bpchar, rightarg = numeric, function = public.db2_num_gt);
+
+-- dbp201R: a car's stock status: regnr, bilstatus, lagersekvens, solgtsekvens, number of notes, number of control codes
+-- (handed back: nothing here keeps them), returkode. '00' for a registered car, else the code as sent.
+create procedure ixnera.dbp201r(inout regnr text, inout bilstatus text, inout lagersekvens text, inout solgtsekvens text,
+  inout antallanmerkninger text, inout antallstyrskoder text, inout returkode text) language plpgsql as $$
+declare b record;
+begin
+  select x.*, (select count(*) from qs36f."D.BMRK" m where m.mregfb = x.bregfb and m.mkodfb <> 'U') anm into b
+  from qs36f."D.BREG" x where x.bregfb = dbp201r.regnr and x.bkodfb <> 'U';
+  if not found then return; end if;
+  select b.bskdfb, b.bslsfb, b.bsssfb, b.anm, '00' into bilstatus, lagersekvens, solgtsekvens, antallanmerkninger, returkode;
+end $$;
+
+-- dbp2031R (47 fields, the last the leasing value code) and dbp203R (46): '01' reads a registered car's master data
+-- ('00'; an unknown regnr keeps the code and fields sent). Other codes go to the save that the vehicles' stand-in
+-- (14_vehicles.sql) makes under this name, which is kept as dbp2031r_lagre; without it they are handed back.
+select format('alter procedure %s rename to dbp2031r_lagre', p) from (select to_regprocedure('ixnera.dbp2031r('
+  || rtrim(repeat('text,', 48), ',') || ')') p) x where p is not null \gexec
+create procedure ixnera.dbp2031r(inout regnr text, inout f2 text, inout f3 text, inout f4 text, inout f5 text, inout f6 text,
+  inout f7 text, inout f8 text, inout f9 text, inout f10 text, inout f11 text, inout f12 text, inout f13 text, inout f14 text,
+  inout f15 text, inout f16 text, inout f17 text, inout f18 text, inout f19 text, inout f20 text, inout f21 text, inout f22 text,
+  inout f23 text, inout f24 text, inout f25 text, inout f26 text, inout f27 text, inout f28 text, inout f29 text, inout f30 text,
+  inout f31 text, inout f32 text, inout f33 text, inout f34 text, inout f35 text, inout f36 text, inout f37 text, inout f38 text,
+  inout f39 text, inout f40 text, inout f41 text, inout f42 text, inout f43 text, inout f44 text, inout f45 text,
+  inout leasingverdikode text, inout returkode text, inout feilstatuskoder text) language plpgsql as $$
+declare b record;
+begin
+  if returkode = '01' then
+    select * into b from qs36f."D.BREG" x where x.bregfb = dbp2031r.regnr and x.bkodfb <> 'U';
+    if not found then return; end if;
+    select b.benrfb, b.bdnrfb, b.bbnrfb, b.bcnrfb, b.bvolfb, b.bmnrfb, b.bgarfb, b.bathfb, b.bbtpfb, b.bbkdfb, b.befifb, b.bchnfb,
+      b.bmkdfb, b.bmk2fb, b.bmbtfb, b.bmb2fb, b.bkmsfb, b.bgumfb, b.bfrgfb, b.bmarfb, b.bnnrfb, b.bsvbfb, b.bsakfb, b.bklbfb, b.bavufb,
+      b.binrfb, b.bfkufb, b.bfkifb, b.btgkfb, b.bmrkfb, b.bfslfb, b.bbk1fb, b.bbk2fb, b.bbk3fb, b.bbk4fb, b.bbk5fb, b.bvktfb, b.bkvtfb,
+      b.bldufb, b.bgkvfb, b.bpkofb, b.bpkufb, b.bklkfb, b.bklsfb, b.bvkdfb, '00'
+    into f2, f3, f4, f5, f6, f7, f8, f9, f10, f11, f12, f13, f14, f15, f16, f17, f18, f19, f20, f21, f22, f23, f24, f25, f26, f27,
+      f28, f29, f30, f31, f32, f33, f34, f35, f36, f37, f38, f39, f40, f41, f42, f43, f44, f45, leasingverdikode, returkode;
+  elsif to_regproc('ixnera.dbp2031r_lagre') is not null then
+    call ixnera.dbp2031r_lagre(regnr, f2, f3, f4, f5, f6, f7, f8, f9, f10, f11, f12, f13, f14, f15, f16, f17, f18, f19, f20, f21,
+      f22, f23, f24, f25, f26, f27, f28, f29, f30, f31, f32, f33, f34, f35, f36, f37, f38, f39, f40, f41, f42, f43, f44, f45,
+      leasingverdikode, returkode, feilstatuskoder);
+  end if;
+end $$;
+select format('create procedure ixnera.dbp203r(inout regnr text, %s, inout returkode text, inout feilstatuskoder text) '
+  || 'language plpgsql as $b$declare l text; begin call ixnera.dbp2031r(regnr, %s, l, returkode, feilstatuskoder); end$b$',
+  string_agg('inout f' || i || ' text', ', '), string_agg('f' || i, ', '))
+from generate_series(2, 45) i where to_regprocedure('ixnera.dbp203r(' || rtrim(repeat('text,', 47), ',') || ')') is null
+having count(*) > 0 \gexec
+
+-- dtp018R: the printout of a workshop order (ordrenr, visAlleLinjer), one text line a row: head, lines (operations marked
+-- '* Operasjon') and, unless visAlleLinjer is 'N', each line's registered time under its marker line. No rows for an
+-- unknown order.
+create function ixnera.dtp018r(ordrenr text, visallelinjer text) returns table(linje text) language plpgsql stable as $$
+declare o record; l record; t record; strek text := repeat('-', 50);
+begin
+  select x.*, coalesce(r.rnvnfr, '') navn into o from ixnera.ordre x left join qs36f."D.RESK" r on r.rktofr = x.kundenr
+  where x.ordrenr = ixnera.wo_nr(dtp018r.ordrenr);
+  if not found then return; end if;
+  return query values ('Arbeidsordre ' || o.ordrenr), ('Kunde: ' || o.kundenr || ' ' || trim(o.navn)),
+    ('Regnr: ' || o.regnr || ' ' || o.regnrbeskrivelse), (''), (o.beskrivelse), (''), (strek);
+  for l in select * from ixnera.ordrelinje x where x.ordrenr = o.ordrenr and x.tilbud = '' and not x.slettet
+           order by x.sekvensnr, x.datalinjenr loop
+    if l.opkode <> '' then linje := '* Operasjon'; return next; end if;
+    linje := rpad(l.tekst, 40) || case when l.linjetype like 'T%' then ''
+      else ixnera.wo_tall(l.antall) || ' x ' || ixnera.wo_tall(l.pris) end;
+    return next;
+    if coalesce(visallelinjer, '') <> 'N' and exists (select from ixnera.tidlinje x where x.ordrenr = o.ordrenr and x.datalinjenr = l.datalinjenr) then
+      linje := '  Tid fra tidregistrering..: QTID'; return next;
+      for t in select * from ixnera.tidlinje x where x.ordrenr = o.ordrenr and x.datalinjenr = l.datalinjenr order by x.sekvensnr loop
+        linje := '  ' || t.mekanikernr || ' ' || ixnera.wo_tall(t.timer_effektiv) || ' t'; return next;
+      end loop;
+    end if;
+  end loop;
+  return query values (strek), ('');
+end $$;
+
+-- dap207r (firmakode, kundenr, fakturanr, KID, returkode): the KID (customer and invoice number with a mod-10 digit) of a
+-- car invoice of that customer, '00'; '51' without one. The sales desk's stand-in makes the same program for part
+-- invoices as well; it is made here only where that one is not.
+select $d$create procedure ixnera.dap207r(inout firmakode text, inout kundenr text, inout fakturanr text, inout kid text,
+  inout returkode text) language plpgsql as $b$
+declare s text := lpad(ixnera.vh_num(kundenr)::text, 6, '0') || lpad(ixnera.vh_num(fakturanr)::text, 7, '0');
+begin
+  returkode := '51';
+  if exists (select from qs36f."D.BHHD" where pfnrfb = ixnera.vh_num(fakturanr) and pknrfb = ixnera.vh_num(kundenr)) then
+    kid := s || (10 - (select sum(case when i % 2 = 0 then d when d * 2 > 9 then d * 2 - 9 else d * 2 end)
+      from (select i, substr(reverse(s), i, 1)::int d from generate_series(1, 13) i) x) % 10) % 10;
+    returkode := '00';
+  end if;
+end $b$$d$ where to_regprocedure('ixnera.dap207r(text,text,text,text,text)') is null \gexec
+\o
