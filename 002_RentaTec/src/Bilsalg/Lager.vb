@@ -141,7 +141,7 @@ Public Class Lager
         Dim lagfil As String = ""
 
         ' Every BLAG row of a car is joined, so a car with several sequences appears once per row.
-        Dim sql As String = "select BREGFB,BMRKFB,BMBTFB,BMÅRFB,BSKDFB,LFLIFB,LIDTFB from " & SystemSettings.Sql_Read_Lib & ".""" & SystemSettings.Sql_Read_Lib_Prefix & ".BREG"", " & SystemSettings.Sql_Read_Lib & ".""" & SystemSettings.Sql_Read_Lib_Prefix & ".BLAG"" where (BSKDFB='L' or BSKDFB='F') and LREGFB=BREGFB FETCH FIRST 1000 ROWS ONLY"
+        Dim sql As String = "select BREGFB,BMRKFB,BMBTFB,BMARFB,BSKDFB,LFLIFB,LIDTFB from " & SystemSettings.Sql_Read_Lib & ".""" & SystemSettings.Sql_Read_Lib_Prefix & ".BREG"", " & SystemSettings.Sql_Read_Lib & ".""" & SystemSettings.Sql_Read_Lib_Prefix & ".BLAG"" where (BSKDFB='L' or BSKDFB='F') and LREGFB=BREGFB FETCH FIRST 1000 ROWS ONLY"
         Using comm As New IBM.Data.DB2.iSeries.iDB2Command
             comm.CommandText = sql
             comm.Connection = server.Connection
@@ -154,7 +154,7 @@ Public Class Lager
                     .regnr = reader("BREGFB").ToString
                     .merke = reader("BMRKFB").ToString
                     .modell = reader("BMBTFB").ToString
-                    .aarsmodell = reader("BMÅRFB").ToString
+                    .aarsmodell = reader("BMARFB").ToString
                     ' Values are not trimmed, and regdato is always empty.
                     .regdato = ""
                     .status = reader("BSKDFB").ToString

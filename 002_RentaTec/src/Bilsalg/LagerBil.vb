@@ -1063,8 +1063,35 @@ Public Class LagerBil
 
         Me.Salgsopplysninger = New Salgsopplysninger
 
-        With Me.Salgsopplysninger
-        End With
+        ' dbp205R reads the sale record with returkode "01": regnr, salgsekvens, the sale fields in the order held here and
+        ' the rest of its 32 parameters, returkode (31st) and feilstatuskoder. The fields are filled only on "00".
+        Using cmd As New iDB2Command
+            cmd.CommandText = "call ixneRa.dbp205R(?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
+            cmd.Connection = server.Connection
+            Dim p(31) As iDB2Parameter
+            For i As Integer = 0 To 31
+                p(i) = New iDB2Parameter("p" & i, iDB2DbType.iDB2Char)
+                p(i).Direction = ParameterDirection.InputOutput
+                p(i).Value = ""
+                cmd.Parameters.Add(p(i))
+            Next
+            p(0).Value = Regnr
+            p(1).Value = salgekvens
+            p(30).Value = "01"
+            cmd.ExecuteNonQuery()
+            If p(30).Value.ToString.Trim = "00" Then
+                With Me.Salgsopplysninger
+                    .Regnr = p(0).Value.ToString.Trim
+                    .Salgssekvens = p(1).Value.ToString.Trim
+                    .Solgt_av_selgernr = p(2).Value.ToString.Trim
+                    .Solgt_dato = p(3).Value.ToString.Trim
+                    .Innbytte_regnr = p(4).Value.ToString.Trim
+                    .Registrerings_dato = p(5).Value.ToString.Trim
+                    .Kjoperkode = p(6).Value.ToString.Trim
+                    .Betalingsmåtekode = p(7).Value.ToString.Trim
+                End With
+            End If
+        End Using
 
     End Sub
 

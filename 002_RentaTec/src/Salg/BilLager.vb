@@ -1018,6 +1018,8 @@ Public Class BilLager
             Dim dataReader As iDB2DataReader = cmd.ExecuteReader
             While dataReader.read
                 Dim item As New BilmodellListeItem
+                item.Modelltekst = DirectCast(dataReader("BMBTFB"), Object).ToString.Trim
+                item.Modellkorttekst = item.Modelltekst
                 toreturn.Add(item)
             End While
             dataReader.close
@@ -1148,8 +1150,11 @@ Public Class BilLager
     End Function
 
     Public Function HentSolgtNavneliste(server As Iseries.Server) As List(Of String)
-        Dim toreturn As List(Of String)
-
+        Dim toreturn As New List(Of String)
+        For Each solgt As SolgtEnhet In HentSolgtListe(server)
+            toreturn.Add(solgt.KundenavnSolgtTil)
+        Next
+        Return toreturn
     End Function
     ''' <summary>
     ''' Lists cars with BSKDFB 'L' or 'F', BBKDFB B, N, U or L, and BKODFB not 'U'. Each car is
@@ -1876,7 +1881,7 @@ Public Class BilLager
                     dag = "0" & dag
                 End If
                 dato = CInt(aar & maaned & dag)
-                cmd.CommandText = cmd.CommandText & " and PFDTFB <= " & dato
+                cmd.CommandText = cmd.CommandText & " and PFDTFB >= " & dato
             End If
             If IsDate(salgsdatoTil) Then
                 Dim aarsmodell, manedsmodell, dagsmodell As String
@@ -1892,7 +1897,7 @@ Public Class BilLager
                 End If
                 datomodell = CInt(aarsmodell & manedsmodell & dagsmodell)
 
-                cmd.CommandText = cmd.CommandText & " and PFDTFB >= " & datomodell
+                cmd.CommandText = cmd.CommandText & " and PFDTFB <= " & datomodell
             End If
 
             ' This tail ends every variant of the statement. Every filter above must therefore
