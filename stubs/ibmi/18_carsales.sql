@@ -31,20 +31,20 @@ create table if not exists qs36f."D.RESKL" (rktofrl numeric(6,0) not null defaul
 select pg_temp.vh_cols('qs36f."D.RESKL"', 'char(30)', 'rnvnfrl radrfrl rad2frl'), pg_temp.vh_cols('qs36f."D.RESKL"', 'char(25)', 'rpadfrl'),
   pg_temp.vh_cols('qs36f."D.RESKL"', 'char(15)', 'rtlffrl rtl2frl rtl3frl rtl4frl rfaxfrl'),
   pg_temp.vh_cols('qs36f."D.RESKL"', 'char(60)', 'readfrl'), pg_temp.vh_cols('qs36f."D.RESKL"', 'char(1)', 'rkodfrl');
--- The sold-car statistics library: cars, car invoices and customers.
-create table if not exists bilsalg.biler2 (bregfs char(10) not null default '');
-select pg_temp.vh_cols('bilsalg.biler2', 'char(15)', 'merke modellnavn bmrkfs bmdkfs'), pg_temp.vh_cols('bilsalg.biler2', 'char(30)', 'bmdtfs');
-create table if not exists bilsalg.bilfakt (pregfb char(10) not null default '', pknrfb numeric(6,0) not null default 0,
-  ptypfb char(1) not null default '');
+-- The sold-car statistics library (SQL tables, read untrimmed): cars, car invoices and customers.
+create table if not exists bilsalg.biler2 (bregfs varchar(10) not null default '');
+select pg_temp.vh_cols('bilsalg.biler2', 'varchar(30)', 'merke modellnavn bmrkfs bmdkfs bmdtfs');
+create table if not exists bilsalg.bilfakt (pregfb varchar(10) not null default '', pknrfb numeric(6,0) not null default 0,
+  ptypfb varchar(1) not null default '');
 create table if not exists bilsalg.kunder (rktofr numeric(6,0) not null default 0);
-select pg_temp.vh_cols('bilsalg.kunder', 'char(30)', 'rnvnfr rad1fr'), pg_temp.vh_cols('bilsalg.kunder', 'char(4)', 'rpnrfr'),
-  pg_temp.vh_cols('bilsalg.kunder', 'char(25)', 'rpstfr'), pg_temp.vh_cols('bilsalg.kunder', 'char(15)', 'rtl3fr'),
-  pg_temp.vh_cols('bilsalg.kunder', 'char(60)', 'ztxtfr');
+select pg_temp.vh_cols('bilsalg.kunder', 'varchar(60)', 'rnvnfr rad1fr rpnrfr rpstfr rtl3fr ztxtfr');
 
 -- DB2 compares a number with a character column by the number the characters hold (RKTOFR=SFAKFB, PFNRFB=SEFNFB, SEFNFB > 0).
-create function public.db2_num_eq(numeric, bpchar) returns boolean language sql immutable as 'select $1 = ixnera.vh_num($2)';
-create function public.db2_num_eq(bpchar, numeric) returns boolean language sql immutable as 'select ixnera.vh_num($1) = $2';
-create function public.db2_num_gt(bpchar, numeric) returns boolean language sql immutable as 'select ixnera.vh_num($1) > $2';
+create function public.db2_tall(bpchar) returns numeric language sql immutable as
+  $$select case when trim($1) ~ '^-?\d+(\.\d*)?$' then trim($1)::numeric end$$;
+create function public.db2_num_eq(numeric, bpchar) returns boolean language sql immutable as 'select $1 = public.db2_tall($2)';
+create function public.db2_num_eq(bpchar, numeric) returns boolean language sql immutable as 'select public.db2_tall($1) = $2';
+create function public.db2_num_gt(bpchar, numeric) returns boolean language sql immutable as 'select public.db2_tall($1) > $2';
 create operator public.= (leftarg = numeric, rightarg = bpchar, function = public.db2_num_eq);
 create operator public.= (leftarg = bpchar, rightarg = numeric, function = public.db2_num_eq);
 create operator public.> (leftarg = bpchar, rightarg = numeric, function = public.db2_num_gt);
@@ -97,7 +97,7 @@ from generate_series(2, 45) i where to_regprocedure('ixnera.dbp203r(' || rtrim(r
 having count(*) > 0 \gexec
 
 -- dtp018R: the printout of a workshop order (ordrenr, visAlleLinjer), one text line a row: head, lines (operations marked
--- '* Operasjon') and, unless visAlleLinjer is 'N', each line's registered time under its marker line. No rows for an
+-- '*Operasjon') and, unless visAlleLinjer is 'N', each line's registered time under its marker line. No rows for an
 -- unknown order.
 create function ixnera.dtp018r(ordrenr text, visallelinjer text) returns table(linje text) language plpgsql stable as $$
 declare o record; l record; t record; strek text := repeat('-', 50);
@@ -109,7 +109,7 @@ begin
     ('Regnr: ' || o.regnr || ' ' || o.regnrbeskrivelse), (''), (o.beskrivelse), (''), (strek);
   for l in select * from ixnera.ordrelinje x where x.ordrenr = o.ordrenr and x.tilbud = '' and not x.slettet
            order by x.sekvensnr, x.datalinjenr loop
-    if l.opkode <> '' then linje := '* Operasjon'; return next; end if;
+    if l.opkode <> '' then linje := '  *Operasjon'; return next; end if;
     linje := rpad(l.tekst, 40) || case when l.linjetype like 'T%' then ''
       else ixnera.wo_tall(l.antall) || ' x ' || ixnera.wo_tall(l.pris) end;
     return next;
