@@ -39,15 +39,16 @@ create table if not exists bilsalg.bilfakt (pregfb varchar(10) not null default 
 create table if not exists bilsalg.kunder (rktofr numeric(6,0) not null default 0);
 select pg_temp.vh_cols('bilsalg.kunder', 'varchar(60)', 'rnvnfr rad1fr rpnrfr rpstfr rtl3fr ztxtfr');
 
--- DB2 compares a number with a character column by the number the characters hold (RKTOFR=SFAKFB, PFNRFB=SEFNFB, SEFNFB > 0).
-create function public.db2_tall(bpchar) returns numeric language sql immutable as
+-- DB2 compares a number with a character column by the number the characters hold (RKTOFR=SFAKFB, PFNRFB=SEFNFB, SEFNFB > 0);
+-- characters that hold no number match nothing.
+create or replace function public.db2_tall(bpchar) returns numeric language sql immutable as
   $$select case when trim($1) ~ '^-?\d+(\.\d*)?$' then trim($1)::numeric end$$;
-create function public.db2_num_eq(numeric, bpchar) returns boolean language sql immutable as 'select $1 = public.db2_tall($2)';
-create function public.db2_num_eq(bpchar, numeric) returns boolean language sql immutable as 'select public.db2_tall($1) = $2';
-create function public.db2_num_gt(bpchar, numeric) returns boolean language sql immutable as 'select public.db2_tall($1) > $2';
-create operator public.= (leftarg = numeric, rightarg = bpchar, function = public.db2_num_eq);
-create operator public.= (leftarg = bpchar, rightarg = numeric, function = public.db2_num_eq);
-create operator public.> (leftarg = bpchar, rightarg = numeric, function = public.db2_num_gt);
+create or replace function public.db2_num_eq(numeric, bpchar) returns boolean language sql immutable as 'select $1 = public.db2_tall($2)';
+create or replace function public.db2_num_eq(bpchar, numeric) returns boolean language sql immutable as 'select public.db2_tall($1) = $2';
+create or replace function public.db2_num_gt(bpchar, numeric) returns boolean language sql immutable as 'select public.db2_tall($1) > $2';
+select format('create operator public.%s (leftarg = %s, rightarg = %s, function = public.%s)', o, l, r, f)
+from (values ('=', 'numeric', 'bpchar', 'db2_num_eq'), ('=', 'bpchar', 'numeric', 'db2_num_eq'), ('>', 'bpchar', 'numeric', 'db2_num_gt')) x(o, l, r, f)
+where not exists (select from pg_operator where oprname = o and oprleft = l::regtype and oprright = r::regtype) \gexec
 
 -- dbp201R: a car's stock status: regnr, bilstatus, lagersekvens, solgtsekvens, number of notes, number of control codes
 -- (handed back: nothing here keeps them), returkode. '00' for a registered car, else the code as sent.
