@@ -1504,8 +1504,8 @@ Public Class Part
             With Retur
                 .Varenr = P_varenr.Value.ToString
                 .Tekst = P_tekst.Value.ToString
-                .Antall = P_lagernr.Value.ToString
-                .Lagernr = P_antall.Value.ToString
+                .Antall = P_antall.Value.ToString
+                .Lagernr = P_lagernr.Value.ToString
                 .DispAntall = P_dispant.Value.ToString
                 .Henvisning1 = P_henv1.Value.ToString
                 .Henvisning1Tekst = P_henv1tekst.Value.ToString
