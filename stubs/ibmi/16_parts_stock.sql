@@ -403,14 +403,14 @@ create or replace procedure ixnera.dlp260r(inout edosbestnr text, inout forhandl
 begin
   insert into ixnera.lagerinngang (delenr, lagernr, antall, nettopris, bestnr)
   select e.delenr, ixnera.sp_lager(''), e.levert, e.pris, e.bestnr from ixnera.edoslinje e
-  where e.bestnr = trim(edosbestnr) and e.forhandlerid = trim(forhandlerid) and not e.mottatt and e.levert > 0;
+  where e.bestnr = trim(dlp260r.edosbestnr) and e.forhandlerid = trim(dlp260r.forhandlerid) and not e.mottatt and e.levert > 0;
   kode := case when found then '00' else '51' end;
-  update ixnera.edoslinje e set mottatt = true where e.bestnr = trim(edosbestnr) and e.forhandlerid = trim(forhandlerid);
+  update ixnera.edoslinje e set mottatt = true where e.bestnr = trim(dlp260r.edosbestnr) and e.forhandlerid = trim(dlp260r.forhandlerid);
 end $$;
 create or replace procedure ixnera.dlp261r(inout edosbestnr text, inout flexibestnr text, inout forhandlerid text, inout kode text)
 language plpgsql as $$
 begin
-  update ixnera.edoslinje e set mottatt = true where e.bestnr = trim(edosbestnr) and e.forhandlerid = trim(forhandlerid)
+  update ixnera.edoslinje e set mottatt = true where e.bestnr = trim(dlp261r.edosbestnr) and e.forhandlerid = trim(dlp261r.forhandlerid)
     and not e.mottatt and exists (select from qs36f."D.BESTR" o where o.obnrfv = ixnera.dtp_nr(flexibestnr) and o.okodfv <> 'U');
   kode := case when found then '00' else '51' end;
 end $$;
