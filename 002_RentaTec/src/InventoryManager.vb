@@ -170,7 +170,7 @@ Public Class InventoryManager
 
         ''' <summary>
         ''' Moves an order to another customer in the backorder register using code "22". The codes
-        ''' "00", "51" and "99" are mapped to the enum members.
+        ''' "00" and "51" are mapped to their enum members, any other code to UkjentFeil99.
         ''' </summary>
         Public Shared Function OppdaterKundenrForOrdre(ordrenr As String, kundenr As String, server As Iseries.Server) As OppdaterKundenrForOrdreReturkoder
             Using cmd As New iDB2Command
@@ -194,7 +194,7 @@ Public Class InventoryManager
                         Return OppdaterKundenrForOrdreReturkoder.Vellykket00
                     ElseIf (returkode = "51") Then
                         Return OppdaterKundenrForOrdreReturkoder.OrdreIkkeFunnet_i_Rest51
-                    ElseIf (returkode = "99") Then
+                    Else
                         Return OppdaterKundenrForOrdreReturkoder.UkjentFeil99
                     End If
                 End With
@@ -1863,8 +1863,8 @@ Public Class InventoryManager
         End Function
 
         ''' <summary>
-        ''' Reads or writes one order line through dlp209R. best is only changed by the quantity
-        ''' recalculation below, never by the call's outputs.
+        ''' Reads or writes one order line through dlp209R. Besides the quantity recalculation below,
+        ''' read mode copies the call's outputs back into best, as UpdatePakkseddel does.
         ''' </summary>
         Public Function UpdateBestilling(ByRef best As Bestilling, server As Iseries.Server, Optional readData As Boolean = False) As String
             Dim retval As String = ""
@@ -1919,6 +1919,21 @@ Public Class InventoryManager
                 End With
 
                 cmd.ExecuteNonQuery()
+                If readData = True Then
+                    With best
+                        .Delenr = pDelenr.Value.ToString
+                        .Tekst = pTekst.Value.ToString
+                        .BestAnt = pBestAnt.Value.ToString
+                        .Antall = pAntall.Value.ToString
+                        .BestNr = pBestnr.Value.ToString
+                        .RestKode = pRestkode.Value.ToString
+                        .RestAnt = pRestant.Value.ToString
+                        .RestPakkseddel = prestpakkseddel.Value.ToString
+                        .AntLev = pAntlev.Value.ToString
+                        .ForventetLevUke = pForventLevUke.Value.ToString
+                        .Returkode = pRetkode.Value.ToString
+                    End With
+                End If
                 ' Unlike most calls here, the code is returned untrimmed, so trim it before
                 ' comparing with a value such as "00".
                 retval = pRetkode.Value
