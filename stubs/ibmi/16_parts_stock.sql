@@ -652,7 +652,7 @@ create or replace procedure ixnera.dlp249r(inout btype text, inout delenr text, 
   inout kode text) language plpgsql as $$
 begin
   update ixnera.bestforslag f set besttype = trim(ny_btype) where f.besttype = trim(btype) and f.varenr = trim(delenr)
-    and f.lagernr = ixnera.sp_lager(lagernr);
+    and f.lagernr = ixnera.sp_lager(dlp249r.lagernr);
   kode := case when found then '00' else '51' end;
 end $$;
 call ixnera.dtp_gjennom('dlp229r', 2);
