@@ -207,9 +207,8 @@ Namespace SQL.QUERIES
                     bilkort.SisteVerkstedbesok = iseriesReader("sisteverkstedbesok").ToString.Trim
                     bilkort.SistRegKm = iseriesReader("kmstand").ToString.Trim
 
-                    ' Only kundekort gets the vehicle card, so the card returned when regEier is
-                    ' set has DefaultBilkort Nothing.
                     kundekort.DefaultBilkort = bilkort
+                    brukersomeier.DefaultBilkort = bilkort
 
                 End While
                 iseriesReader.Close()
@@ -234,9 +233,7 @@ Namespace SQL.QUERIES
 
             itranscust.CommandText = "select * from " & SystemSettings.Sql_Read_Lib & "." & Chr(34) & SystemSettings.Sql_Read_Lib_Prefix & ".RESK" & Chr(34) & " "
             itranscust.Connection = server.Connection
-            ' CloseConnection means closing the reader also closes server.Connection. Callers must
-            ' reopen it before the next query.
-            iseriesReader = itranscust.ExecuteReader(CommandBehavior.CloseConnection)
+            iseriesReader = itranscust.ExecuteReader()
 
             While iseriesReader.Read
                 strOutArr.Add(iseriesReader("RNVNFR").ToString.Trim)
@@ -261,8 +258,7 @@ Namespace SQL.QUERIES
             ' Case-insensitive prefix match on the name. A Nothing str throws.
             itranscust.Parameters.AddWithValue("@sok", str.ToUpper & "%")
             itranscust.Connection = server.Connection
-            ' As above, server.Connection is closed when this returns.
-            iseriesReader = itranscust.ExecuteReader(CommandBehavior.CloseConnection)
+            iseriesReader = itranscust.ExecuteReader()
 
             While iseriesReader.Read
                 strOutArr.Add(iseriesReader("RNVNFR").ToString.Trim)
