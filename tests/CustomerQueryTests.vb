@@ -9,7 +9,7 @@ Public Class CustomerQueryTests
     Private Shared Sub SetCustomersAndCars(server As Server)
         Exec(server, "delete from qs36f.""D.RESK"" where rktofr in (916020, 916021, 916022)")
         Exec(server, "insert into qs36f.""D.RESK"" (rktofr, rnvnfr, radrfr, rpnrfr, rpadfr, rtlffr, rtl3fr) values " &
-             "(916020, 'Ola Nordmann', 'Gate 1', '150', 'OSLO', '22 33 44 55', '900 11 222'), (916021, 'Kari Nordmann AS', 'Vei 2', '5003', 'BERGEN', '', '911 22 333'), " &
+             "(916020, 'Ola Nordmann', 'Gate 1', '150', 'OSLO', '22 33 44 55', '479 16 209'), (916021, 'Kari Nordmann AS', 'Vei 2', '5003', 'BERGEN', '', '911 22 333'), " &
              "(916022, 'Per Uten Bil', '', '', '', '', '')")
         Exec(server, "delete from qs36f.""R01.Z"" where zktofr in (916020, 916021) or k00001 = ' 916020'")
         Exec(server, "insert into qs36f.""R01.Z"" (zktofr, zseqfr, ztxtfr, k00001, f00001) values (916020, 1, 'ola@example.no', ' 916020', 'ola@example.no')")
@@ -32,7 +32,7 @@ Public Class CustomerQueryTests
         Dim navn = CustomerQry.KundeSokResk("Nordmann", server).Where(Function(k) k.Kundenr.StartsWith("91602"))
         Assert.Equal({"916020 Ola Nordmann OSLO 22 33 44 55 ola@example.no", "916021 Kari Nordmann AS BERGEN  "},
                      navn.OrderBy(Function(k) k.Kundenr).Select(Function(k) String.Join(" ", k.Kundenr, k.Navn, k.Postadresse, k.Telefon, k.Epost)))
-        Assert.Equal({"916020"}, CustomerQry.KundeSokResk("90011", server).Select(Function(k) k.Kundenr))
+        Assert.Equal({"916020"}, CustomerQry.KundeSokResk("47916209", server).Select(Function(k) k.Kundenr))
         Assert.Equal({"916022"}, CustomerQry.KundeSokResk("91602'2", server).Select(Function(k) k.Kundenr))
 
         ' A car with a user gives the user; without one, the owner.
@@ -44,7 +44,7 @@ Public Class CustomerQueryTests
                      CustomerQry.KundeSokRegnrListe("916020", server).Select(Function(b) b.Regnr.Trim & " " & b.SistRegKm))
 
         Dim kunde = New CustomerQry().GetCustomerByKID("916020", server)
-        Assert.Equal({"Ola Nordmann", "0150", "OSLO", "ola@example.no", "900 11 222"}, {kunde.Name, kunde.ZipCode, kunde.City, kunde.Email, kunde.CellPhone})
+        Assert.Equal({"Ola Nordmann", "0150", "OSLO", "ola@example.no", "479 16 209"}, {kunde.Name, kunde.ZipCode, kunde.City, kunde.Email, kunde.CellPhone})
         Assert.Null(New CustomerQry().GetCustomerByKID("", server))
         server.Close()
     End Sub
@@ -55,7 +55,7 @@ Public Class CustomerQueryTests
         Dim server = Connect()
         SetCustomersAndCars(server)
         Assert.Contains("Ola Nordmann", CustomerQry.HentKundeAutocompleteListe("ola nord", server).Cast(Of String))
-        Assert.Equal({"916020"}, CustomerQry.KundeSokResk("90011", server).Select(Function(k) k.Kundenr))
+        Assert.Equal({"916020"}, CustomerQry.KundeSokResk("47916209", server).Select(Function(k) k.Kundenr))
         Dim alle = CustomerQry.HentKundeKomlpettListe(server).Cast(Of String).ToList
         Assert.Contains("Kari Nordmann AS", alle)
         Assert.Equal("Per Uten Bil", New CustomerQry().GetCustomerByKID("916022", server).Name)
