@@ -54,14 +54,24 @@ alter table qs36f."D.LTEL" add column if not exists tsidfv numeric(3) not null d
   add column if not exists tbehfv numeric(9,2) not null default 0, add column if not exists tnlpfv char(10) not null default '',
   add column if not exists tnbhfv numeric(9,2) not null default 0, add column if not exists tdtofv numeric(8) not null default 0,
   add column if not exists tdtefv numeric(8) not null default 0;
--- Invoiced part orders (heads and lines).
+-- Part orders, open (DHEAD, DDET) and invoiced (DHHD, DHDT): the open and invoiced tables keep one column order.
+create table if not exists qs36f."D.DHEAD" (ponrfv numeric(7) not null default 0);
 create table if not exists qs36f."D.DHHD" (ponrfv numeric(7) not null default 0);
-alter table qs36f."D.DHHD" add column if not exists pknrfv numeric(6) not null default 0,
-  add column if not exists pfnrfv numeric(7) not null default 0, add column if not exists pfdtfv numeric(8) not null default 0,
-  add column if not exists pkodfv char(1) not null default '';
+create table if not exists qs36f."D.DDET" (qonrfv numeric(7) not null default 0);
 create table if not exists qs36f."D.DHDT" (qonrfv numeric(7) not null default 0);
-alter table qs36f."D.DHDT" add column if not exists qvnrfv char(20) not null default '',
-  add column if not exists qlevfv numeric(9,2) not null default 0, add column if not exists qkodfv char(1) not null default '';
+do $$
+declare t text;
+begin
+  foreach t in array array['qs36f."D.DHEAD"', 'qs36f."D.DHHD"'] loop
+    execute 'alter table ' || t || ' add column if not exists pknrfv numeric(6) not null default 0,
+      add column if not exists pfnrfv numeric(7) not null default 0, add column if not exists pfdtfv numeric(8) not null default 0,
+      add column if not exists pkodfv char(1) not null default ''''';
+  end loop;
+  foreach t in array array['qs36f."D.DDET"', 'qs36f."D.DHDT"'] loop
+    execute 'alter table ' || t || ' add column if not exists qvnrfv char(20) not null default '''',
+      add column if not exists qlevfv numeric(9,2) not null default 0, add column if not exists qkodfv char(1) not null default ''''';
+  end loop;
+end $$;
 -- Customers and vehicles as the queries and the extract read them: RESK, BREG (benrfb owner, bbnrfb user), the finance
 -- system's e-mail rows (Z: zktofr/zseqfr/ztxtfr, and the S/36 key K00001 with the customer number at 2-7 and F00001),
 -- its customer records (R: K00001 with the customer number at 8-13, F00002 with the company code at 789) and the
