@@ -18,7 +18,7 @@ select pg_temp.vh_cols('qs36f."D.BKOD"', 'char(15)', 'xkeyfb'), pg_temp.vh_cols(
 -- The local vehicle register and its copy from the national register (AutoSys).
 create table if not exists qs36f."D.BREG" (bregfb char(10) not null default '');
 create table if not exists qs36f."D.BREGAU" (bregfb char(10) not null default '');
-select pg_temp.vh_cols(t, 'char(1)', 'bkodfb bbevfb bgarfb bathfb'), pg_temp.vh_cols(t, 'char(15)', 'bmrkfb bmkdfb'),
+select pg_temp.vh_cols(t, 'char(1)', 'bkodfb bbevfb'), pg_temp.vh_cols(t, 'char(2)', 'bathfb'), pg_temp.vh_cols(t, 'char(15)', 'bmrkfb bmkdfb bgarfb'),
   pg_temp.vh_cols(t, 'char(30)', 'bmbtfb'), pg_temp.vh_cols(t, 'char(20)', 'bchnfb bgumfb'),
   pg_temp.vh_cols(t, 'numeric(4,0)', 'bmarfb'), pg_temp.vh_cols(t, 'numeric(8,0)', 'bfrgfb'),
   pg_temp.vh_cols(t, 'char(3)', 'bfkufb'), pg_temp.vh_cols(t, 'char(2)', 'bbtpfb'), pg_temp.vh_cols(t, 'char(12)', 'btgkfb'),
@@ -57,7 +57,8 @@ select pg_temp.vh_cols('qs36f."D.BHDT"', 'numeric(3,0)', 'qseqfb qlinfb qaslfb')
 
 -- AutoSys: model and brand registers, and the technical data per regnr (also read by the AUTOSYS user).
 create table if not exists dagvdta.autmodreg (modid integer not null default 0, modmkod char(15) not null default '');
-create table if not exists dagvdta.autsysmrk (mrkkod numeric(5,0) not null default 0, mrkmrk char(15) not null default '');
+create table if not exists dagvdta.autsysmrk (mrkkod numeric(5,0) not null default 0, mrktxt char(30) not null default '',
+  mrkmrk char(15) not null default '');
 create table if not exists ixnera_f.autsystot (totreg char(10) not null default '');
 select pg_temp.vh_cols('ixnera_f.autsystot', 'char(30)', 'totuni totamd totrfn totfrg totmrk totmrt totmbt totbtp tottbt totkgr totmyt totsvo '
   || 'totdsk totdst totlen totbre totsdf totsdb totsff totsfb totmlf totmlb totmhf totmhb totmif totmib totmsf totmsb tottvk totevk tottfl '
@@ -77,10 +78,18 @@ create table if not exists ixnera.rutinestatus (rutine char(10) not null default
   prefiks char(1) not null default '', tekst char(50) not null default '', datostartet date, klokkenstartet time,
   datoferdig date, klokkenferdig time, brukerid char(10) not null default '', status varchar(20) not null default '');
 
--- Helpers: a number from text (blank is 0, a decimal comma is read), and one error flag a field ('D' date yyyymmdd,
+-- Helpers: a number from text (blank is 0, a decimal comma is read), a date from text (dd/mm/yyyy, dd.mm.yyyy,
+-- yyyymmdd or yyyy-mm-dd, else none), and one error flag a field ('D' date yyyymmdd,
 -- 'N' number, other positions always blank), 'X' where the value is wrong.
 create function ixnera.vh_num(v text) returns numeric language sql immutable as
   $$select coalesce(nullif(replace(trim(v), ',', '.'), '')::numeric, 0)$$;
+create function ixnera.vh_dato(v text) returns date language plpgsql immutable as $$
+begin
+  v := trim(coalesce(v, ''));
+  return case when v ~ '^\d{1,2}[./]\d{1,2}[./]\d{4}$' then to_date(translate(v, '.', '/'), 'DD/MM/YYYY')
+    when v ~ '^\d{8}$' and v <> '00000000' then to_date(v, 'YYYYMMDD') when v ~ '^\d{4}-\d\d-\d\d' then to_date(left(v, 10), 'YYYY-MM-DD') end;
+exception when others then return null;
+end $$;
 create function ixnera.vh_flagg(v text[], maske text) returns text language plpgsql immutable as $$
 declare f text := ''; x text; m text;
 begin
@@ -133,9 +142,15 @@ $$;
 create function ixnera.dtp2081r(regnr text, kode text) returns setof ixnera_f.autsystot language sql as
   $$select * from ixnera_f.autsystot t where t.totreg = regnr$$;
 
--- dtp8013r: stores the PKK dates of a chassis number; nothing of it is read back.
-create procedure ixnera.dtp8013r(inout chassisnr text, inout sist text, inout neste text, inout kode text) language plpgsql as
-  $$begin end$$;
+-- dtp8013r: '21' stores the last and next PKK dates of a chassis number (dd/mm/yyyy; other text is no date) for dtp229cl.
+create table if not exists ixnera.pkkdato (chassisnr char(20) primary key, sist date, neste date);
+create procedure ixnera.dtp8013r(inout chassisnr text, inout sist text, inout neste text, inout kode text) language plpgsql as $$
+begin
+  if kode <> '21' then return; end if;
+  insert into ixnera.pkkdato values (chassisnr, ixnera.vh_dato(sist), ixnera.vh_dato(neste))
+    on conflict on constraint pkkdato_pkey do update set sist = excluded.sist, neste = excluded.neste;
+  kode := '00';
+end $$;
 
 -- dtp314r: service history and next service of a regnr; returkode '00' when the vehicle has service data.
 create procedure ixnera.dtp314r(inout regnr text, inout p2 text, inout p3 text, inout p4 text, inout p5 text, inout p6 text,
