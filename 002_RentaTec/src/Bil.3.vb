@@ -96,7 +96,7 @@ Partial Public Class Biladministrasjon
                             ' true. A chosen code is therefore counted before the payer and
                             ' "VI" checks are tried, and no row is added twice.
                             Select Case True
-                                Case velgtKode = True
+                                Case velgtKode = True AndAlso lagerSekvens_txt = lagersekvens
                                     If legTilBelop = True Then kostpris = CStr(CDec(kostpris) * -1)
                                     sum += CDec(kostpris)
                                 Case (interneKundenr.Contains(CStr(reader(9)).Trim) AndAlso (kode_txt = "VE" Or kode_txt = "VI") AndAlso lagerSekvens_txt = lagersekvens)

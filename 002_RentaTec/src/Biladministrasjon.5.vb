@@ -190,9 +190,9 @@ Partial Public Class Biladministrasjon
                     ' CDate throws if column 1 is not a date, which ends the whole read.
                     Dim fakturadato As Date = CDate(reader.Item(1))
                     Dim lagersekvens As String = reader.Item(7).ToString.Trim
-                    ' Compared as integers, so "01" and "1" match. A blank or non-numeric sequence
-                    ' throws.
-                    If CInt(frasekvens) = CInt(lagersekvens) Then
+                    ' Compared as integers, so "01" and "1" match. Rows with a blank sequence are
+                    ' skipped.
+                    If lagersekvens <> "" AndAlso CInt(frasekvens) = CInt(lagersekvens) Then
                         Dim fakturalistinfo As Bil.FakturaListInfo = New Bil.FakturaListInfo
                         Dim belop As String = reader.Item(3).ToString.Trim
                         ' Dots are stripped as thousands separators, so "12.500" becomes "12500".
@@ -240,7 +240,7 @@ Partial Public Class Biladministrasjon
                     Dim lagersekvens As String = reader.Item(7).ToString.Trim
                     ' Both the type and the sequence must match. A row of another type is skipped
                     ' even when its sequence equals frasekvens.
-                    If (fakturatype = "VI" Or fakturatype = "VE") And CInt(frasekvens) = CInt(lagersekvens) Then
+                    If (fakturatype = "VI" Or fakturatype = "VE") AndAlso lagersekvens <> "" AndAlso CInt(frasekvens) = CInt(lagersekvens) Then
                         Dim fakturalistinfo As Bil.FakturaListInfo = New Bil.FakturaListInfo
                         Dim belop As String = reader.Item(3).ToString.Trim
                         belop = belop.Replace(".", "")
