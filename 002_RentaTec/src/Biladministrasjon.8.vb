@@ -157,8 +157,8 @@ Partial Public Class Biladministrasjon
                         .Dekkdimensjon = DBReader("bgumfb")
                         .Forste_regdato = DBReader("bfrgfb")
                         ' srgdfb comes from the joined sale row at bsssfb. It is the same column
-                        ' that OppdaterSistRegdato writes.
-                        .Siste_regdato = DBReader("srgdfb")
+                        ' that OppdaterSistRegdato writes. With no sale row it is empty.
+                        .Siste_regdato = DBReader("srgdfb").ToString
                         .Aarsmodell = DBReader("bmarfb")
                         .Nokkelnr = DBReader("bnnrfb")
                         .Siste_verkstedbesok = DBReader("bsvbfb")

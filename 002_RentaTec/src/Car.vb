@@ -1288,7 +1288,7 @@ Public Class Car
                 ' Integer.TryParse sets the result to 0 when parsing fails, so text that is
                 ' empty or not numeric becomes 0. That is why reusing intParse without a reset
                 ' is harmless.
-                Integer.TryParse(reader("BMÅRFB").ToString.Trim, intParse)
+                Integer.TryParse(reader("BMARFB").ToString.Trim, intParse)
                 Me.ModelYear = intParse
                 Integer.TryParse(reader("BVKTFB").ToString.Trim, intParse)
                 Me.Weight = intParse

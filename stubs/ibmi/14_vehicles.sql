@@ -79,7 +79,7 @@ language sql as $$
     h.hslgfb, coalesce(s.xtxtfb, ''), coalesce(nullif(h.hsnlfb, 0)::text, ''), coalesce(nullif(h.hsnsfb, 0)::text, ''),
     coalesce(nullif(h.hbtkfb, 0)::text, ''), h.hrecfb::text
   from qs36f."D.BHST" h left join qs36f."D.BKOD" s on s.xtypfb = 'AA' and trim(s.xkeyfb) = trim(h.hslgfb)
-  where h.hregfb = regnr order by h.htdtfb, h.hrecfb $$;
+  where h.hregfb = rtrim(regnr) order by h.htdtfb, h.hrecfb $$;
 
 -- dbp216cl: '22' adds a history line under the next record number, '21' changes the line of that record number ('51' when
 -- there is none); '99' and no change when the date is not a date. Hands the line back as dtp048r shows it.
@@ -97,7 +97,7 @@ begin
   update qs36f."D.BHST" set htkdfb = transkode, htdtfb = to_char(d, 'YYYYMMDD')::numeric, hrnrfb = refnr, hbelfb = ixnera.vh_num(belop),
     hmvafb = mvakode, hslgfb = selgernr, hsnlfb = ixnera.vh_num(lagersekvens), hsnsfb = ixnera.vh_num(solgtsekvens), hhbkfb = budsjett,
     hbmmfb = merke_modell
-  where hregfb = regnr and hrecfb = ixnera.vh_num(recordnr);
+  where hregfb = rtrim(regnr) and hrecfb = ixnera.vh_num(recordnr);
   if not found then returkode := '51'; return; end if;
   select h.dato, h.belop, h.selgernavn, h.lagersekvens, h.solgtsekvens into transdato, belop, selgernavn, lagersekvens, solgtsekvens
   from ixnera.dtp048r(dbp216cl.regnr, '01') h where h.recordnr = ixnera.vh_num(dbp216cl.recordnr)::text;
@@ -125,12 +125,12 @@ create function ixnera.dtp033r(nr text, kode text) returns table(dato text, fakt
       ixnera.vh_belop(h.ptotfg) sm, h.pftpfg::text lay, h.pon2fg::text onr, '' tx, 'P' lt, h.pcnrfg::text bet, h.psnrfg::text sel,
       h.pbkdfg::text bk, coalesce(r.rnvnfr::text, '') bnavn, 0 n
     from qs36f."D.GHHD" h left join qs36f."D.RESK" r on r.rktofr = h.pcnrfg
-    where case when kode = '3' then h.pfnrfg = ixnera.vh_num(nr) else h.pregfg = nr end
+    where case when kode = '3' then h.pfnrfg = ixnera.vh_num(nr) else h.pregfg = rtrim(nr) end
     union all
     select to_char(ixnera.vh_dato(h.pfdtfg::text), 'DD.MM.YYYY'), h.pfnrfg, '', '', ixnera.vh_belop(d.qtotfg), '', h.pon2fg::text,
       d.qtx2fg::text, d.qltpfg::text, '', '', '', '', d.qseqfg + 1
     from qs36f."D.GHHD" h join qs36f."D.GHDT" d on d.qon2fg = h.pon2fg
-    where case when kode = '3' then h.pfnrfg = ixnera.vh_num(nr) else h.pregfg = nr end
+    where case when kode = '3' then h.pfnrfg = ixnera.vh_num(nr) else h.pregfg = rtrim(nr) end
   ) x order by x.fnr, x.n $b$ $d$);
 
 -- dtp063r: the open workshop orders of a customer and/or regnr (blank matches any), in the 26 columns of the order list.
@@ -173,7 +173,7 @@ begin
       left join qs36f."D.BKOD" i on i.xtypfb = 'M' and i.xkeyfb = b.bfkifb
       left join qs36f."D.BSLG" s on s.sregfb = b.bregfb and s.sseqfb = b.bsssfb
       left join qs36f."D.BLAG" l on l.lregfb = b.bregfb and l.lseqfb = b.bslsfb
-    where b.bregfb = dtp207cl.regnr;
+    where b.bregfb = rtrim(dtp207cl.regnr);
     if not found then returkode := '51'; end if;
   elsif returkode = '21' then
     update qs36f."D.BREG" set bmrkfb = merke, bmkdfb = modellkode, bmbtfb = modelltekst, bfkufb = fargekodeutv, bfkifb = fargekodeinv,
@@ -182,13 +182,13 @@ begin
       bbkdfb = biltype, bklkfb = klassekode, bbkmfb = ixnera.vh_num(beregnetkm), bsakfb = servavtalekode,
       bavufb = ixnera.vh_ymd(servavtaledato), btgkfb = typegodkjennelse, bvolfb = ixnera.vh_num(motorvolum), bgumfb = dekkdimensjon,
       bgarfb = trim(girkasse), bathfb = trim(drivhjul), benrfb = ixnera.vh_num(eierskundenr), bnnrfb = coalesce(nokkelnr, bnnrfb)
-    where bregfb = dtp207cl.regnr;
+    where bregfb = rtrim(dtp207cl.regnr);
     if not found then returkode := '51'; return; end if;
     update qs36f."D.BLAG" l set llstfb = lagersted, lidtfb = ixnera.vh_ymd(ankommetdato), lrasfb = reservertselger,
       lrtdfb = ixnera.vh_ymd(reservertdato), lfprfb = ixnera.vh_num(forventetpris)
-    from qs36f."D.BREG" b where b.bregfb = dtp207cl.regnr and l.lregfb = b.bregfb and l.lseqfb = b.bslsfb;
+    from qs36f."D.BREG" b where b.bregfb = rtrim(dtp207cl.regnr) and l.lregfb = b.bregfb and l.lseqfb = b.bslsfb;
     update qs36f."D.BSLG" s set srgdfb = ixnera.vh_ymd(sregdato)
-    from qs36f."D.BREG" b where b.bregfb = dtp207cl.regnr and s.sregfb = b.bregfb and s.sseqfb = b.bsssfb;
+    from qs36f."D.BREG" b where b.bregfb = rtrim(dtp207cl.regnr) and s.sregfb = b.bregfb and s.sseqfb = b.bsssfb;
     returkode := '00';
   end if;
 end $$;
@@ -227,7 +227,7 @@ begin
     bfslfb = f32, bbk1fb = f33, bbk2fb = f34, bbk3fb = f35, bbk4fb = f36, bbk5fb = f37, bvktfb = ixnera.vh_num(f38), bkvtfb = f39,
     bldufb = coalesce(nullif(ixnera.vh_num(f40), 0), 10101), bgkvfb = ixnera.vh_num(f41), bpkofb = ixnera.vh_num(f42),
     bpkufb = ixnera.vh_num(f43), bklkfb = f44, bklsfb = f45, bvkdfb = coalesce(leasingverdikode, bvkdfb)
-  where bregfb = regnr;
+  where bregfb = rtrim(regnr);
   if found then returkode := '00'; end if;
 end $$;
 create procedure ixnera.dbp203r(inout regnr text, inout f2 text, inout f3 text, inout f4 text, inout f5 text, inout f6 text,
@@ -300,10 +300,10 @@ create procedure ixnera.dtp229cl(inout regnr text, inout ordrenr text, inout fra
 declare p record;
 begin
   select k.sist, k.neste into p from qs36f."D.BREG" b join ixnera.pkkdato k on k.chassisnr = b.bchnfb
-  where b.bregfb = dtp229cl.regnr and b.bchnfb <> '';
+  where b.bregfb = rtrim(dtp229cl.regnr) and b.bchnfb <> '';
   fradato := rpad(coalesce(to_char(p.sist, 'DD/MM/YYYY'), ''), 10);
   tildato := rpad(coalesce(to_char(p.neste, 'DD/MM/YYYY'), ''), 10);
-  if exists (select from ixnera.pkkordre o where o.regnr = dtp229cl.regnr and o.ordrenr = trim(dtp229cl.ordrenr)) then
+  if exists (select from ixnera.pkkordre o where o.regnr = rtrim(dtp229cl.regnr) and o.ordrenr = trim(dtp229cl.ordrenr)) then
     behkode := '52';
   elsif p.neste <= current_date + interval '2 months' then
     behkode := '00';
@@ -313,7 +313,7 @@ end $$;
 -- dtp230cl: '02' marks the PKK as done on an order, '04' takes the mark away.
 create procedure ixnera.dtp230cl(inout regnr text, inout ordrenr text, inout returkode text) language plpgsql as $$
 begin
-  delete from ixnera.pkkordre o where o.regnr = dtp230cl.regnr and o.ordrenr = trim(dtp230cl.ordrenr);
+  delete from ixnera.pkkordre o where o.regnr = rtrim(dtp230cl.regnr) and o.ordrenr = trim(dtp230cl.ordrenr);
   if returkode = '02' then insert into ixnera.pkkordre values (regnr, trim(ordrenr)); end if;
   if returkode in ('02', '04') then returkode := '00'; end if;
 end $$;
@@ -324,10 +324,10 @@ create procedure ixnera.dtp238r(inout regnr text, inout eier text, inout bruker 
 begin
   if returkode = '21' then
     update qs36f."D.BREG" set benrfb = ixnera.vh_num(eier), bbnrfb = ixnera.vh_num(bruker), bcnrfb = ixnera.vh_num(betaler),
-      bdnrfb = ixnera.vh_num(leaser) where bregfb = dtp238r.regnr;
+      bdnrfb = ixnera.vh_num(leaser) where bregfb = rtrim(dtp238r.regnr);
   end if;
   select b.benrfb, b.bbnrfb, b.bcnrfb, b.bdnrfb, '00' into eier, bruker, betaler, leaser, returkode
-  from qs36f."D.BREG" b where b.bregfb = dtp238r.regnr;
+  from qs36f."D.BREG" b where b.bregfb = rtrim(dtp238r.regnr);
   if not found then returkode := '51'; end if;
 end $$;
 
@@ -339,14 +339,14 @@ begin
   into merkekode, merketekst, modellkode, modelltekst, omodelltekst, retkode
   from qs36f."D.BREG" b left join qs36f."D.BKOD" j on j.xtypfb = 'J' and j.xkeyfb = b.bmrkfb
     left join qs36f."D.BKOD" a on a.xtypfb = 'A' and a.xkeyfb = b.bmkdfb
-  where b.bregfb = dtp298r.regnr;
+  where b.bregfb = rtrim(dtp298r.regnr);
   if not found then select '', '', '', '', '', '51' into merkekode, merketekst, modellkode, modelltekst, omodelltekst, retkode; end if;
 end $$;
 
 -- dtp330r: a vehicle's campaign codes separated by ';'; '00', or '51' when it has none.
 create procedure ixnera.dtp330r(inout regnr text, inout koder text, inout returkode text) language plpgsql as $$
 begin
-  select coalesce(string_agg(trim(k.kode), ';' order by k.kode), '') into koder from ixnera.kampanjekode k where k.regnr = dtp330r.regnr;
+  select coalesce(string_agg(trim(k.kode), ';' order by k.kode), '') into koder from ixnera.kampanjekode k where k.regnr = rtrim(dtp330r.regnr);
   returkode := case when koder = '' then '51' else '00' end;
 end $$;
 
@@ -358,13 +358,13 @@ create procedure ixnera.dbp224r(inout regnr text, inout neste text, inout l1 tex
   inout retur text) language plpgsql as $$
 declare t ixnera.tilleggsinfo;
 begin
-  if not exists (select from qs36f."D.BREG" b where b.bregfb = dbp224r.regnr) or retur not in ('01', '21') then return; end if;
+  if not exists (select from qs36f."D.BREG" b where b.bregfb = rtrim(dbp224r.regnr)) or retur not in ('01', '21') then return; end if;
   if retur = '21' then
     insert into ixnera.tilleggsinfo values (regnr, coalesce(neste, ''), array[l1, l2, l3, l4, l5, l6, l7, l8, l9, l10, l11, l12, l13,
       l14, l15, l16, l17, l18, l19, l20]) on conflict on constraint tilleggsinfo_pkey do update set neste_service = excluded.neste_service,
       ledig = excluded.ledig;
   end if;
-  select * into t from ixnera.tilleggsinfo i where i.regnr = dbp224r.regnr;
+  select * into t from ixnera.tilleggsinfo i where i.regnr = rtrim(dbp224r.regnr);
   if found then retur := '00'; else retur := '51'; t.neste_service := ''; t.ledig := array_fill(''::text, array[20]); end if;
   select t.neste_service, t.ledig[1], t.ledig[2], t.ledig[3], t.ledig[4], t.ledig[5], t.ledig[6], t.ledig[7], t.ledig[8],
     t.ledig[9], t.ledig[10], t.ledig[11], t.ledig[12], t.ledig[13], t.ledig[14], t.ledig[15], t.ledig[16], t.ledig[17], t.ledig[18],
