@@ -335,13 +335,12 @@ Public Class ServiceOrder
                 par1_ordrenr.Direction = ParameterDirection.InputOutput
                 par1_ordrenr.iDB2DbType = iDB2DbType.iDB2Char
 
-                ' In this method the second argument carries .Line and the third carries
-                ' .Sequence. The read-back after the call takes Line from the third argument and
-                ' Sequence from the second.
-                par2_ved_bestUke = New iDB2Parameter("datalinje", .Line)
+                ' The second argument carries .Sequence and the third .Line, as in delete, edit
+                ' and update and as the read-back after the call takes them.
+                par2_ved_bestUke = New iDB2Parameter("datalinje", .Sequence)
                 par2_ved_bestUke.Direction = ParameterDirection.InputOutput
                 par2_ved_bestUke.iDB2DbType = iDB2DbType.iDB2Char
-                par3_kunFaktura = New iDB2Parameter("sekvens", .Sequence)
+                par3_kunFaktura = New iDB2Parameter("sekvens", .Line)
                 par3_kunFaktura.Direction = ParameterDirection.InputOutput
                 par3_kunFaktura.iDB2DbType = iDB2DbType.iDB2Char
 
@@ -587,8 +586,8 @@ Public Class ServiceOrder
                 par1_ordrenr.Direction = ParameterDirection.InputOutput
                 par1_ordrenr.iDB2DbType = iDB2DbType.iDB2Char
 
-                ' Sequence goes in the second position and Line in the third, as in delete and
-                ' update. Insert sends them the other way round.
+                ' Sequence goes in the second position and Line in the third, as in delete, insert
+                ' and update.
                 par2_ved_bestUke = New iDB2Parameter("datalinje", .Sequence)
                 par2_ved_bestUke.Direction = ParameterDirection.InputOutput
                 par2_ved_bestUke.iDB2DbType = iDB2DbType.iDB2Char
