@@ -283,15 +283,15 @@ Public Class ServiceOrderDataLine
         params(1).Value = DataLinenr
         params(2).Value = Sequencenr
         params(3).Value = LineType
-        ' The visibility code goes to position 4 (kunpaafaktura). Every case except OnlyOnInvoice
-        ' leaves it empty.
+        ' The visibility code goes to position 4 (kunpaafaktura), in the codes ManifestProperties
+        ' reads: "F" only on invoice, "*" only on order, empty on both.
         Select Case LineVisible
             Case LineVisibility.OnInvoiceAndOrder
                 params(4).Value = "" 'On both
             Case LineVisibility.OnlyOnInvoice
-                params(4).Value = "*" ' Only invoice
+                params(4).Value = "F" ' Only invoice
             Case LineVisibility.OnlyOnOrder
-                params(4).Value = "" 'only order
+                params(4).Value = "*" 'only order
             Case Else
                 params(4).Value = "" 'only order
         End Select
@@ -776,9 +776,9 @@ Public Class ServiceOrderDataLine
                 cmd.ExecuteNonQuery()
 
                 ' Reloads using the InputOutput values left after the call, not the method
-                ' arguments, so whatever the procedure returns in them is what gets read. No offer
-                ' value is passed to the reload, so it goes out empty.
-                Load(server, _ordrenr.Value, _datalinjenr.Value)
+                ' arguments, so whatever the procedure returns in them is what gets read. The offer
+                ' value goes with the reload, so an offer line is read from the offer tables.
+                Load(server, _ordrenr.Value, _datalinjenr.Value, offerPar)
             End With
         End Using
     End Sub
@@ -882,7 +882,7 @@ Public Class ServiceOrderDataLine
                 cmd.ExecuteNonQuery()
 
                 ' Load fills this object from the created line and marks it loaded.
-                Load(server, _ordrenr.Value, _datalinjenr.Value)
+                Load(server, _ordrenr.Value, _datalinjenr.Value, offerPar)
             End With
         End Using
     End Sub
@@ -1092,7 +1092,7 @@ Public Class ServiceOrderDataLine
                 'Case för skaffekode
                 Dim _skaffekode As New iDB2Parameter("skaffekode", iDB2DbType.iDB2Char)
                 _skaffekode.Direction = ParameterDirection.InputOutput
-                Select Case Me.StockStatus
+                Select Case Me.SkaffeKode
                     Case SkaffeKodeEnum.A_Reserver
                         _skaffekode.Value = "A"
                     Case SkaffeKodeEnum.B_TrengsKanskje
@@ -1113,17 +1113,17 @@ Public Class ServiceOrderDataLine
                 _antall.Value = Me.Amount
                 Dim _rabatt As New iDB2Parameter("rabatt", iDB2DbType.iDB2Char)
                 _rabatt.Direction = ParameterDirection.InputOutput
-                ' The comparison with 0 converts the string to a number, so Discount must hold a
-                ' numeric text here. For example, "0" or "0.00" sends a single blank, and "12.5"
-                ' is sent as it is. The same applies to Price below.
-                If Me.Discount = 0 Then
+                ' A blank Discount, or one that converts to 0, sends a single blank. For example,
+                ' "", "0" or "0,00" sends a blank, and "12,5" is sent as it is. The same applies to
+                ' Price below.
+                If Trim(Me.Discount) = "" OrElse Me.Discount = 0 Then
                     _rabatt.Value = " "
                 Else
                     _rabatt.Value = Me.Discount
                 End If
                 Dim _pris As New iDB2Parameter("pris", iDB2DbType.iDB2Char)
                 _pris.Direction = ParameterDirection.InputOutput
-                If Me.Price = 0 Then
+                If Trim(Me.Price) = "" OrElse Me.Price = 0 Then
                     _pris.Value = " "
                 Else
                     _pris.Value = Me.Price
