@@ -100,18 +100,20 @@ create or replace function ixnera.wo_belop(l ixnera.ordrelinje) returns numeric 
 create or replace function ixnera.wo_nytt_ordrenr() returns numeric language sql stable as $$
   select (floor(coalesce(max(x.ordrenr), 0) / 100) + 1) * 100 from ixnera.ordre x $$;
 
--- dtp025R: an order's lines in sequence (text, type, sequence, data line, info, extra, opnr, sales channel).
+-- dtp025R: an order's lines in sequence (text, type, sequence, data line, info, extra, opnr, sales channel). The info
+-- of a part line is its status: 20 skaffekode A, 30 B, plus 1 when parts are back-ordered (blank for none).
 create or replace function ixnera.dtp025r(ordrenr text, tilbud text) returns table (txt text, type text, seq text,
   datalinenr text, lineinfo text, extra text, opnr text, salgskanal text) language sql stable as $$
   select l.tekst, l.linjetype, l.sekvensnr::text, l.datalinjenr::text,
-    case when l.delenr <> '' then l.delenr else l.opkode end,
+    coalesce(lpad(nullif((case l.skaffekode when 'A' then 20 when 'B' then 30 else 0 end
+      + (l.antallrestnotert > 0)::int) * (l.delenr <> '')::int, 0)::text, 2, '0'), ''),
     case when l.linjetype like 'T%' then '' else ixnera.wo_tall(l.antall) || ' x ' || ixnera.wo_tall(l.pris) end,
     l.opnr, l.salgskanal
   from ixnera.ordrelinje l
   where l.ordrenr = ixnera.wo_nr($1) and l.tilbud = upper(trim(coalesce($2, ''))) and not l.slettet
   order by l.sekvensnr, l.datalinjenr $$;
 
--- dtp217CL: one line by its data line number ("01"); "51" when there is none.
+-- dtp217CL: one line by its data line number ("01"), or ("21") the line saved with the values sent; "51" when there is none.
 create or replace procedure ixnera.dtp217cl(inout ordrenr text, inout datalinjenr text, inout sekvensnr text,
   inout linjetype text, inout kunpaafaktura text, inout text67 text, inout erstatttxt text, inout skaffekode text,
   inout delenr text, inout deleprioritet text, inout antall text, inout rabatt text, inout pris text, inout text25 text,
@@ -123,6 +125,16 @@ begin
   select * into l from ixnera.ordrelinje x where x.ordrenr = ixnera.wo_nr(ordrenr)
     and x.tilbud = upper(trim(coalesce(tilbud, ''))) and x.datalinjenr = ixnera.wo_nr(datalinjenr) and not x.slettet;
   if not found then retkode := '51'; return; end if;
+  if trim(coalesce(behkode, '')) = '21' then
+    update ixnera.ordrelinje x set linjetype = coalesce(nullif(trim(linjetype), ''), x.linjetype),
+      kunpaafaktura = trim(coalesce(kunpaafaktura, '')), tekst = coalesce(nullif(rtrim(text67), ''), x.tekst),
+      erstatttxt = trim(coalesce(erstatttxt, '')), skaffekode = trim(coalesce(skaffekode, '')), delenr = trim(coalesce(delenr, '')),
+      deleprioritet = trim(coalesce(deleprioritet, '')), antall = ixnera.wo_nr(antall), rabatt = ixnera.wo_nr(rabatt),
+      pris = ixnera.wo_nr(pris), salgskanal = trim(coalesce(salgskanal, '')), mvakode = trim(coalesce(mvakode, '')),
+      enhet = trim(coalesce(enhet, '')), lagernr = trim(coalesce(lagernr, '')), opkode = trim(coalesce(opkode, '')),
+      opnr = trim(coalesce(opnr, ''))
+    where x.ordrenr = l.ordrenr and x.tilbud = l.tilbud and x.datalinjenr = l.datalinjenr returning * into l;
+  end if;
   sekvensnr := l.sekvensnr; linjetype := l.linjetype; kunpaafaktura := l.kunpaafaktura; text67 := l.tekst;
   erstatttxt := l.erstatttxt; skaffekode := l.skaffekode; delenr := l.delenr; deleprioritet := l.deleprioritet;
   antall := ixnera.wo_tall(l.antall); rabatt := ixnera.wo_tall(l.rabatt); pris := ixnera.wo_tall(l.pris);
@@ -754,7 +766,7 @@ create or replace function ixnera.dtp059r(tilbudsnr text, utskriftskode text) re
     and not (upper(trim(coalesce($2, ''))) = 'N' and l.delenr <> '' and l.skaffekode = 'B')
   order by l.sekvensnr $$;
 -- dtp244CL: makes an order of an offer: the offer's customer, regnr and lines; the offer's journal gets the order
--- number (DSIT001). "51" no offer, "52" already made into an order.
+-- number (DSIT001, and the journal stand-in's ixnera.dagbok). "51" no offer, "52" already made into an order.
 create or replace procedure ixnera.dtp244cl(inout tilbudsnr text, inout ordrenr text, inout retur text) language plpgsql as $$
 #variable_conflict use_variable
 declare t ixnera.tilbud; o numeric;
@@ -773,6 +785,7 @@ begin
   if t.dagboknr <> 0 then
     update dagvdta.dsit001 s set ton2fs = o where s.tdnrfs = t.dagboknr;
     if not found then insert into dagvdta.dsit001 (tdnrfs, ton2fs) values (t.dagboknr, o); end if;
+    update ixnera.dagbok d set f[13] = o::text where d.nr = t.dagboknr;
   end if;
   ordrenr := o; retur := '00';
 end $$;
