@@ -3,13 +3,20 @@ Imports Integrations.Integrations.Shops.Valretro
 
 ''' <summary>The web-shop client against the shop's stand-in (stubs/ValretroShop on port 8104).</summary>
 Public Class IntegrationsTests
+    Implements IDisposable
+
+    ''' <summary>Mono's SOAP client puts System.Web's configuration system in place of the client one, and
+    ''' ConfigurationManager then reads none of the test assembly's appSettings: each test puts it back.</summary>
+    Private Shared ReadOnly ConfigSystem As FieldInfo = GetType(Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static)
+    Private ReadOnly clientConfigSystem As Object = ConfigSystem.GetValue(Nothing)
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ConfigSystem.SetValue(Nothing, clientConfigSystem)
+    End Sub
 
     ''' <summary>Points the part's service settings at the stand-in: under the test runner there is no
-    ''' entry assembly, and Mono then reads no applicationSettings for the library. The test assembly's
-    ''' appSettings are read first: once Mono's settings provider has run without an entry assembly,
-    ''' ConfigurationManager no longer reads them for the tests that follow.</summary>
+    ''' entry assembly, and Mono then reads no applicationSettings for the library.</summary>
     Shared Sub New()
-        Dim appSettings = Configuration.ConfigurationManager.AppSettings.Count
         Dim settings = GetType(ValretroShop).Assembly.GetType("Integrations.My.MySettings").GetProperty("Default").GetValue(Nothing)
         settings("Integrations_valretro_ExternalAccessService_ExternalAccessService") = "http://127.0.0.1:8104/ExternalAccessService.asmx"
         settings("Integrations_se_valretro_catalog1_ShoppingService") = "http://127.0.0.1:8104/ShoppingService.asmx"
