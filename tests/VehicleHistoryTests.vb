@@ -107,13 +107,15 @@ Public Class VehicleHistoryTests
     <Fact>
     Public Sub VH_J27_ListInvoicesWithTextLines()
         Dim server = Connect()
-        Exec(server, "delete from qs36f.""D.GHHD"" where pon2fg in (727101, 727102)")
-        Exec(server, "delete from qs36f.""D.GHDT"" where qon2fg in (727101, 727102)")
-        Exec(server, "insert into qs36f.""D.GHHD"" (pon2fg, pfnrfg, pfdtfg, pkmsfg, pitpfg, pftpfg, pregfg, ptotfg) values " &
-                     "(727101, 727001, 20240305, 45000, 'K', '1', 'VHJ27A1', 1800), (727102, 727002, 20240610, 52000, 'K', '1', 'VHJ27A1', 400)")
-        Exec(server, "insert into qs36f.""D.GHDT"" (qon2fg, qseqfg, qtx2fg, qltpfg) values (727101, 1, 'Service', 'A'), (727101, 2, 'Olje', 'D'), (727102, 1, 'Dekkskift', 'A')")
+        Kunde(server, 927001, "Faktura Kunde")
+        Dim felt = "status = 'F', fakturanr = ?, fakturadato = ?, km = ?"
+        Ordre(server, 727101, 927001, "VHJ27A1", felt, 727001, "2024-03-05", "45000")
+        Ordre(server, 727102, 927001, "VHJ27A1", felt, 727002, "2024-06-10", "52000")
+        Linje(server, 727101, 1, "TXT", "Service", "", 1, 1800)
+        Linje(server, 727101, 2, "BLD", "Olje")
+        Linje(server, 727102, 1, "TXT", "Dekkskift", "", 1, 400)
         Dim fakturaer = New Car With {.RegNr = "VHJ27A1"}.GetInvoices(server)
-        Assert.Equal({"727001 05.03.2024 45000 1800,00 727101 Service/Olje", "727002 10.06.2024 52000 400,00 727102 Dekkskift"},
+        Assert.Equal({"727002 10/06/2024 52000 500,00 727102 Dekkskift", "727001 05/03/2024 45000 2250,00 727101 Service/Olje"},
                      fakturaer.Select(Function(i) String.Join(" ", i.Invoicenr, i.Invoicedate, i.Km, i.Invoicesum, i.Ordernr, String.Join("/", i.BLBList))))
         Assert.Empty(New Car With {.RegNr = "VHJ27X9"}.GetInvoices(server))
         server.Close()

@@ -214,9 +214,9 @@ Public Class VehicleMasterTests
         Dim server = Connect()
         Dim kj As New Bil
         kj.Opplysninger.Chassisnr = " WVWZZZ1KZAW123456 "
-        Assert.Equal("0047111234564", kj.BeregneKIDChassis("4711", server))
+        Assert.Equal("00471101234568", kj.BeregneKIDChassis("4711", server))
         kj.Opplysninger.Chassisnr = "ABCDEFGH12345"
-        Assert.Equal("0047110123453", kj.BeregneKIDChassis("4711", server))
+        Assert.Equal("00471100123457", kj.BeregneKIDChassis("4711", server))
         kj.Opplysninger.Chassisnr = "AB1"
         Assert.Throws(Of ArgumentOutOfRangeException)(Function() kj.BeregneKIDChassis("4711", server))
         server.Close()

@@ -22,6 +22,11 @@ create function public.ucase(text) returns text language sql immutable as 'selec
 create function public.days(date) returns integer
   language sql immutable as $$select ($1 - date '0001-01-01') + 1$$;
 
+-- A KID: the digits given, then their MOD10 check digit.
+create function ixnera.mod10(s text) returns text language sql immutable as $$
+  select s || (10 - sum(case when i % 2 = 0 then d when d * 2 > 9 then d * 2 - 9 else d * 2 end) % 10) % 10
+  from (select i, substr(reverse(s), i, 1)::int d from generate_series(1, length(s)) i) x $$;
+
 -- The system record (one row) and the users that sign on.
 create table ixnera.sysrec (
   sysname char(8) not null default '', dsb_tidr char(1) not null default '',

@@ -40,7 +40,7 @@ select pg_temp.vh_cols('qs36f."D.BHST"', 'char(2)', 'htkdfb'), pg_temp.vh_cols('
   pg_temp.vh_cols('qs36f."D.BHST"', 'numeric(3,0)', 'hsnlfb hsnsfb'), pg_temp.vh_cols('qs36f."D.BHST"', 'numeric(7,0)', 'hrecfb'),
   pg_temp.vh_cols('qs36f."D.BHST"', 'char(30)', 'hbmmfb'), pg_temp.vh_cols('qs36f."D.BHST"', 'numeric(6,0)', 'hbtkfb');
 
--- Workshop order heads (GHEAD, open) and invoice heads and lines (GHHD, GHDT), for dtp063r and dtp033r.
+-- Workshop order heads (GHEAD, open) and invoice heads and lines (GHHD, GHDT), for dtp063r.
 create table if not exists qs36f."D.GHEAD" (pon2fg numeric(7,0) not null default 0);
 create table if not exists qs36f."D.GHHD" (pon2fg numeric(7,0) not null default 0);
 select pg_temp.vh_cols(t, 'numeric(7,0)', 'pfnrfg pkmsfg'), pg_temp.vh_cols(t, 'numeric(8,0)', 'pfdtfg'),
@@ -113,25 +113,7 @@ create function ixnera.dbp014r(ordrenr text, kode text) returns table(linje text
     select 1, d.qseqfb, rpad(d.qtxtfb, 30) || lpad(ixnera.vh_belop(d.qtotfb), 14) from qs36f."D.BHDT" d where d.qonrfb = ixnera.vh_num(ordrenr)
   ) x order by s, n $$;
 
--- dtp033r: a vehicle's workshop invoices ('3': the invoice of that number), each head row ('P' in column 8) followed by its
--- lines' texts: date, invoice, km, type, sum, layout, order, text, line type, payer, seller, user code, op codes, user,
--- payer name, user name.
-select pg_temp.vh_ny('ixnera.dtp033r(text,text)', $d$
-create function ixnera.dtp033r(nr text, kode text) returns table(dato text, fakturanr text, km text, type text, sum text,
-  layout text, ordrenr text, tekst text, linjetype text, betaler text, selger text, brukerkode text, opkoder text, bruker text,
-  betalernavn text, brukernavn text) language sql as $b$
-  select dato, fnr, km, ty, sm, lay, onr, tx, lt, bet, sel, bk, '', '', bnavn, '' from (
-    select to_char(ixnera.vh_dato(h.pfdtfg::text), 'DD.MM.YYYY') dato, h.pfnrfg fnr, h.pkmsfg::text km, h.pitpfg::text ty,
-      ixnera.vh_belop(h.ptotfg) sm, h.pftpfg::text lay, h.pon2fg::text onr, '' tx, 'P' lt, h.pcnrfg::text bet, h.psnrfg::text sel,
-      h.pbkdfg::text bk, coalesce(r.rnvnfr::text, '') bnavn, 0 n
-    from qs36f."D.GHHD" h left join qs36f."D.RESK" r on r.rktofr = h.pcnrfg
-    where case when kode = '3' then h.pfnrfg = ixnera.vh_num(nr) else h.pregfg = rtrim(nr) end
-    union all
-    select to_char(ixnera.vh_dato(h.pfdtfg::text), 'DD.MM.YYYY'), h.pfnrfg, '', '', ixnera.vh_belop(d.qtotfg), '', h.pon2fg::text,
-      d.qtx2fg::text, d.qltpfg::text, '', '', '', '', d.qseqfg + 1
-    from qs36f."D.GHHD" h join qs36f."D.GHDT" d on d.qon2fg = h.pon2fg
-    where case when kode = '3' then h.pfnrfg = ixnera.vh_num(nr) else h.pregfg = rtrim(nr) end
-  ) x order by x.fnr, x.n $b$ $d$);
+-- dtp033r (a vehicle's workshop invoices) is in 10_workshop_orders2.sql.
 
 -- dtp063r: the open workshop orders of a customer and/or regnr (blank matches any), in the 26 columns of the order list.
 select pg_temp.vh_ny('ixnera.dtp063r(text,text)', $d$
@@ -276,21 +258,7 @@ begin
   end if;
 end $b$ $d$);
 
--- dap207r: a KID: the customer number (6 digits) and the invoice number's digits (6), then a MOD10 check digit; '00'.
-select pg_temp.vh_ny('ixnera.dap207r(text,text,text,text,text)', $d$
-create procedure ixnera.dap207r(inout firmakode text, inout kundenr text, inout fakturanr text, inout kid text,
-  inout returkode text) language plpgsql as $b$
-declare s text := lpad(right(regexp_replace(coalesce(kundenr, ''), '\D', '', 'g'), 6), 6, '0')
-  || lpad(right(regexp_replace(coalesce(fakturanr, ''), '\D', '', 'g'), 6), 6, '0');
-  t int := 0; v int;
-begin
-  for i in 1 .. length(s) loop
-    v := substr(s, length(s) - i + 1, 1)::int * (1 + i % 2);
-    t := t + v / 10 + v % 10;
-  end loop;
-  kid := s || ((10 - t % 10) % 10)::text;
-  returkode := '00';
-end $b$ $d$);
+-- dap207r (a KID) is in 17_salesdesk.sql.
 
 -- dtp229cl: PKK status of a regnr (on an order): last and next PKK from the chassis number's dates (dtp8013r); behkode '52'
 -- when the PKK is marked on that order (dtp230cl), '00' when the next PKK is less than two months away or past, else as sent.

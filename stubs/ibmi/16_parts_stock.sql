@@ -1,4 +1,5 @@
 -- Stand-in for the IBM i side of parts, stock operations, purchasing, part invoices and the customer and vehicle queries (issue 16, SP-J34 to SP-J58).
+o /dev/null
 -- Host tables the code names are declared additively. ixnera.delefelt, deleinfo, lagerbevegelse, lagerinngang, edoslinje,
 -- pakkseddel, bestforslag and kreditnota are this stand-in's own keeping for what the programs store. Numbers go back as
 -- text with a decimal comma; dates in host files are yyyymmdd numbers; ixnera.dtp_nr and dtp_dato (11_journal.sql) read values.
@@ -750,3 +751,4 @@ begin
   returkode := case when ixnera.dtp_nr(fakturanr) > 0 and exists (select from qs36f."D.DHHD" h
     where h.pfnrfv = ixnera.dtp_nr(fakturanr)) then '00' else '51' end;
 end $$;
+\o

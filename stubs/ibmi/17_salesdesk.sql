@@ -78,10 +78,6 @@ create function ixnera.sd_sum(nr numeric) returns void language sql as $$
   update qs36f."D.DHEAD" set potofv = (select coalesce(sum(d.qlsmfv), 0) from qs36f."D.DDET" d where d.qonrfv = nr and d.qkodfv = '')
   where ponrfv = nr $$;
 -- KID: customer number (6) and invoice number (7) with a MOD10 check digit.
-create function ixnera.sd_kid(kundenr numeric, fakturanr numeric) returns text language sql immutable as $$
-  select s || (10 - sum(case when i % 2 = 0 then d when d * 2 > 9 then d * 2 - 9 else d * 2 end) % 10) % 10
-  from (select lpad(kundenr::text, 6, '0') || lpad(fakturanr::text, 7, '0') s) x,
-    lateral (select i, substr(reverse(s), i, 1)::int d from generate_series(1, 13) i) y group by s $$;
 
 -- dlp2011CL (and dlp265CL, the web-shop offer): an order head's 34 fields, behkode, retkode: "22" create, "21" update,
 -- "01" fetch. behkode "00" and the stored fields, or behkode "01" and retkode 51 not found, 54 invoiced, 55 deleted,
@@ -309,17 +305,19 @@ create procedure ixnera.dlp257r(inout ordrenr text, inout kode text) language sq
 -- Programs whose reply the code does not read: the till invoice (dlp217CL) and the EHF send (dlp256R).
 select pg_temp.sd_program('ixnera.dlp217cl', 13, 'a'), pg_temp.sd_program('ixnera.dlp256r', 2, 'a');
 
--- dap2041r: the KID code set up for part invoices; dap207r: firmakode, kundenr, fakturanr, KID, returkode: the KID of a part or car
--- invoice of that customer, returkode "00", or "51" without such an invoice.
+-- dap2041r: the KID code set up for part invoices; dap207r: firmakode, kundenr, fakturanr, KID, returkode: the KID of the
+-- customer (6 digits) and number (7 digits) with its MOD10 digit; returkode "00" for a part or car invoice of that
+-- customer, or "51" without such an invoice.
 create procedure ixnera.dap2041r(inout kid text, inout returkode text) language sql as $$
   select coalesce((select verdier[1] from ixnera.sd_oppsett where navn = 'KID'), ''), '00' $$;
 create or replace procedure ixnera.dap207r(inout firmakode text, inout kundenr text, inout fakturanr text, inout kid text,
   inout returkode text) language plpgsql as $$
 declare k numeric := ixnera.dtp_nr(kundenr); f numeric := ixnera.dtp_nr(fakturanr);
 begin
+  kid := ixnera.mod10(lpad(regexp_replace(coalesce(kundenr, ''), '\D', '', 'g'), 6, '0')
+    || lpad(regexp_replace(coalesce(fakturanr, ''), '\D', '', 'g'), 7, '0'));
   returkode := '51';
   if exists (select from qs36f."D.DHHD" where pfnrfv = f and pknrfv = k) or exists (select from qs36f."D.BHHD" where pfnrfb = f and pknrfb = k) then
-    kid := ixnera.sd_kid(k, f);
     returkode := '00';
   end if;
 end $$;

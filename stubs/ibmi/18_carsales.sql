@@ -124,18 +124,5 @@ begin
   return query values (strek), ('');
 end $$;
 
--- dap207r (firmakode, kundenr, fakturanr, KID, returkode): the KID (customer and invoice number with a mod-10 digit) of a
--- car invoice of that customer, '00'; '51' without one. The sales desk's stand-in makes the same program for part
--- invoices as well; it is made here only where that one is not.
-select $d$create procedure ixnera.dap207r(inout firmakode text, inout kundenr text, inout fakturanr text, inout kid text,
-  inout returkode text) language plpgsql as $b$
-declare s text := lpad(ixnera.vh_num(kundenr)::text, 6, '0') || lpad(ixnera.vh_num(fakturanr)::text, 7, '0');
-begin
-  returkode := '51';
-  if exists (select from qs36f."D.BHHD" where pfnrfb = ixnera.vh_num(fakturanr) and pknrfb = ixnera.vh_num(kundenr)) then
-    kid := s || (10 - (select sum(case when i % 2 = 0 then d when d * 2 > 9 then d * 2 - 9 else d * 2 end)
-      from (select i, substr(reverse(s), i, 1)::int d from generate_series(1, 13) i) x) % 10) % 10;
-    returkode := '00';
-  end if;
-end $b$$d$ where to_regprocedure('ixnera.dap207r(text,text,text,text,text)') is null \gexec
+-- dap207r (the KID of a car invoice) is in 17_salesdesk.sql.
 \o

@@ -16,9 +16,6 @@ create or replace function ixnera.iv_belop(n numeric) returns text language sql 
 create or replace function ixnera.iv_ymd(s text) returns numeric language sql immutable as $$
   select coalesce(to_char(ixnera.wo_dato(s), 'YYYYMMDD')::numeric, 0) $$;
 -- A KID: the digits with a MOD10 (Luhn) check digit.
-create or replace function ixnera.iv_kid(s text) returns text language sql immutable as $$
-  select s || ((10 - sum(case when (length(s) - i) % 2 = 0 then (d * 2) / 10 + (d * 2) % 10 else d end) % 10) % 10)::text
-  from (select i, substr(s, i, 1)::int d from generate_series(1, length(s)) i) x $$;
 
 -- Host tables: the journal's creation date, the offers' journal, the workshop price list, parts, sales channels and the
 -- invoiced (GHHD/GHDT, DHHD/DHDT) and open (GHEAD/GDET, DHEAD/DDET) heads and lines of workshop and parts orders.
@@ -242,7 +239,7 @@ begin
   betalersnavn := coalesce(b.navn, ''); betalersadresse := coalesce(b.adr1, ''); betalersadresse2 := coalesce(b.adr2, '');
   betalerspostadresse := coalesce(b.post, ''); betalerskundenr := h.betaler::text; regnr := h.regnr;
   tekstfakturanr := 'Fakturanr'; fakturanr := coalesce(nullif(h.fakturanr, 0)::text, '');
-  kid := case when h.fakturanr = 0 then '' else ixnera.iv_kid(lpad(h.fakturanr::text, 7, '0')) end;
+  kid := case when h.fakturanr = 0 then '' else ixnera.mod10(lpad(h.fakturanr::text, 7, '0')) end;
   fakturadato := ixnera.wo_dag(h.fakturadato); forfallsdato := ixnera.wo_dag(h.forfallsdato);
   utskriftsklokkeslett := to_char(localtime, 'HH24MI');
   fakturatypetekst := coalesce((select trim(l.tekst) from ixnera.fakturalayout l where l.kode = h.fakturatype), '');
