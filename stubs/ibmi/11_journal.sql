@@ -15,8 +15,8 @@ create or replace function ixnera.dtp_tid(s text) returns time language sql immu
 create or replace function ixnera.dtp_nr(s text) returns numeric language sql immutable as $$
   select case when trim(coalesce(s, '')) ~ '^-?\d+([.,]\d+)?$' then replace(trim(s), ',', '.')::numeric else 0 end $$;
 
--- A program whose reply these jobs take as sent (several belong to other areas), made here only when
--- no file before this one has made it: it hands its n parameters back as sent.
+-- A program whose reply these jobs take as sent, made only when no file before has made it: it hands its
+-- n parameters back as sent.
 create or replace procedure ixnera.dtp_gjennom(navn text, n int) language plpgsql as $$
 begin
   if not exists (select from pg_proc p join pg_namespace s on s.oid = p.pronamespace
@@ -25,10 +25,6 @@ begin
       (select string_agg('inout p' || i || ' text', ',') from generate_series(1, n) i));
   end if;
 end $$;
-call ixnera.dtp_gjennom('dtp2042cl', 34);  -- Customer.Load (customers)
-call ixnera.dtp_gjennom('dtp313r', 4);     -- Customer.Load (customers)
-call ixnera.dtp_gjennom('dtp229cl', 6);    -- WorkshopOrder.GetPkkStatus (workshop orders)
-call ixnera.dtp_gjennom('dtp212cl', 12);   -- Mechanic.StampOutJobs (time registration)
 call ixnera.dtp_gjennom('dtp288r', 4);     -- OrderJournal.EndreInntidspunktOrdre
 
 -- Host tables.

@@ -1,11 +1,6 @@
 -- Stand-in for the IBM i's vehicle register, history, notes and the vehicle programs of VH-J23 to VH-J46 (extends 13_vehicles.sql).
 set client_min_messages = warning;
 \o /dev/null
--- Makes a program that other areas' stand-ins also make, only when no file before this one has made it.
-create function pg_temp.vh_ny(sig text, ddl text) returns void language plpgsql as $$
-begin
-  if to_regprocedure(sig) is null then execute ddl; end if;
-end $$;
 
 -- The vehicle register's other columns; customer numbers, km, dates (yyyymmdd) and amounts are numbers.
 select pg_temp.vh_cols('qs36f."D.BREG"', 'numeric(6,0)', 'benrfb bdnrfb bbnrfb bcnrfb'),
@@ -115,19 +110,7 @@ create function ixnera.dbp014r(ordrenr text, kode text) returns table(linje text
 
 -- dtp033r (a vehicle's workshop invoices) is in 10_workshop_orders2.sql.
 
--- dtp063r: the open workshop orders of a customer and/or regnr (blank matches any), in the 26 columns of the order list.
-select pg_temp.vh_ny('ixnera.dtp063r(text,text)', $d$
-create function ixnera.dtp063r(kundenr text, regnr text) returns table(ordrenr text, reg char(10), inndato text, innkl text,
-  status char(1), kunde text, delestatus text, anmstatus text, anmbruker text, ankstatus text, ordredato text, merke char(15),
-  modkode char(15), modbet char(30), aarsmod text, navn char(30), leiebil text, ordresum text, betaler text, fakturatype char(1),
-  selgernr char(3), selgernavn text, salgskanal text, dato date, tid time, epost text) language sql as $b$
-  select o.pon2fg::text, o.pregfg, to_char(o.podtfg, 'DD.MM.YYYY'), to_char(o.poklfg, 'HH24:MI'), o.pstsfg, o.pknrfg::text, '', '', '',
-    '', to_char(o.podtfg, 'DD.MM.YYYY'), coalesce(b.bmrkfb, ''), coalesce(b.bmkdfb, ''), coalesce(b.bmbtfb, ''),
-    coalesce(b.bmarfb::text, ''), coalesce(r.rnvnfr, ''), '', ixnera.vh_belop(o.ptotfg), o.pcnrfg::text, o.pitpfg, o.psnrfg, '', '',
-    o.podtfg, o.poklfg, ''
-  from qs36f."D.GHEAD" o left join qs36f."D.BREG" b on b.bregfb = o.pregfg left join qs36f."D.RESK" r on r.rktofr = o.pknrfg
-  where (trim(kundenr) = '' or o.pknrfg = ixnera.vh_num(kundenr)) and (trim(regnr) = '' or o.pregfg = trim(regnr))
-  order by o.pon2fg $b$ $d$);
+-- dtp063r (the open workshop orders) is in 09_workshop_orders.sql.
 
 -- dtp207cl: a vehicle as the Car model holds it ('01' reads: '00', or '51' when the regnr is not registered; '21' saves),
 -- dates dd/mm/yyyy; the stock fields are those of the current stock period (bslsfb), the last registration date that of
@@ -186,8 +169,8 @@ begin
     p24, p25, p26, p27, p28, p29, p30, p31, p32, p33, p34, p35, p36, nokkel, returkode);
 end $$;
 
--- dbp2031R (47 fields, the last the leasing value code) and dbp203R (46, without it): save a registered vehicle's master
--- data. 44 flags, 'X' at a wrong number or date (yyyymmdd); '99' and no save when any is set, '00' when saved; an unknown
+-- dbp2031R (47 fields, the last the leasing value code) and dbp203R (46, without it): '01' reads a registered car's master
+-- data ('00'; an unknown regnr keeps the code and fields sent); other codes save it. 44 flags, 'X' at a wrong number or date (yyyymmdd); '99' and no save when any is set, '00' when saved; an unknown
 -- regnr keeps the code sent. Blank service-agreement and leasing end dates are stored as 10101.
 create procedure ixnera.dbp2031r(inout regnr text, inout f2 text, inout f3 text, inout f4 text, inout f5 text, inout f6 text,
   inout f7 text, inout f8 text, inout f9 text, inout f10 text, inout f11 text, inout f12 text, inout f13 text, inout f14 text,
@@ -196,7 +179,19 @@ create procedure ixnera.dbp2031r(inout regnr text, inout f2 text, inout f3 text,
   inout f31 text, inout f32 text, inout f33 text, inout f34 text, inout f35 text, inout f36 text, inout f37 text, inout f38 text,
   inout f39 text, inout f40 text, inout f41 text, inout f42 text, inout f43 text, inout f44 text, inout f45 text,
   inout leasingverdikode text, inout returkode text, inout feilstatuskoder text) language plpgsql as $$
+declare b record;
 begin
+  if returkode = '01' then
+    select * into b from qs36f."D.BREG" x where x.bregfb = dbp2031r.regnr and x.bkodfb <> 'U';
+    if not found then return; end if;
+    select b.benrfb, b.bdnrfb, b.bbnrfb, b.bcnrfb, b.bvolfb, b.bmnrfb, b.bgarfb, b.bathfb, b.bbtpfb, b.bbkdfb, b.befifb, b.bchnfb,
+      b.bmkdfb, b.bmk2fb, b.bmbtfb, b.bmb2fb, b.bkmsfb, b.bgumfb, b.bfrgfb, b.bmarfb, b.bnnrfb, b.bsvbfb, b.bsakfb, b.bklbfb, b.bavufb,
+      b.binrfb, b.bfkufb, b.bfkifb, b.btgkfb, b.bmrkfb, b.bfslfb, b.bbk1fb, b.bbk2fb, b.bbk3fb, b.bbk4fb, b.bbk5fb, b.bvktfb, b.bkvtfb,
+      b.bldufb, b.bgkvfb, b.bpkofb, b.bpkufb, b.bklkfb, b.bklsfb, b.bvkdfb, '00'
+    into f2, f3, f4, f5, f6, f7, f8, f9, f10, f11, f12, f13, f14, f15, f16, f17, f18, f19, f20, f21, f22, f23, f24, f25, f26, f27,
+      f28, f29, f30, f31, f32, f33, f34, f35, f36, f37, f38, f39, f40, f41, f42, f43, f44, f45, leasingverdikode, returkode;
+    return;
+  end if;
   feilstatuskoder := ixnera.vh_flagg(array[f2, f3, f4, f5, f6, f7, f8, f9, f10, f11, f12, f13, f14, f15, f16, f17, f18, f19, f20,
     f21, f22, f23, f24, f25, f26, f27, f28, f29, f30, f31, f32, f33, f34, f35, f36, f37, f38, f39, f40, f41, f42, f43, f44, f45],
     'NNNNN' || repeat(' ', 11) || 'N DN D  D' || repeat(' ', 11) || 'N DNNN  ');
@@ -231,52 +226,11 @@ create function ixnera.dbp001r(sokebegrep text) returns table(regnr char(10)) la
   select b.bregfb from qs36f."D.BREG" b
   where upper(trim(sokebegrep)) in (b.bregfb, upper(b.bchnfb), upper(b.binrfb)) and trim(sokebegrep) <> '' order by 1 $$;
 
--- Remarks on a registration number and/or customer number (dtp050r, dtp253cl: 22 adds with the next sequence, 21 changes,
--- 23 deletes), as the customer and service areas' stand-ins keep them.
-create table if not exists ixnera.merknad (regnr char(10) not null default '', kundenr char(10) not null default '',
-  sekvens char(3) not null default '', kunpaordre char(1) not null default '', tekst char(70) not null default '');
-select pg_temp.vh_ny('ixnera.dtp050r(text,text)', $d$
-create function ixnera.dtp050r(p_regnr text, p_kundenr text)
-  returns table (regnr char(10), kundenr char(10), sekvens char(3), kunpaordre char(1), tekst char(70)) language sql as $b$
-  select m.regnr, m.kundenr, m.sekvens, m.kunpaordre, m.tekst from ixnera.merknad m
-  where (trim(p_regnr) <> '' and m.regnr = trim(p_regnr)) or (trim(p_kundenr) <> '' and m.kundenr = trim(p_kundenr))
-  order by m.sekvens $b$ $d$);
-select pg_temp.vh_ny('ixnera.dtp253cl(text,text,text,text,text,text)', $d$
-create procedure ixnera.dtp253cl(inout p_regnr text, inout p_kundenr text, inout p_tekst text, inout p_kunpaordre text,
-  inout p_sekvens text, inout returkode text) language plpgsql as $b$
-begin
-  if returkode = '22' then
-    select lpad((coalesce(max(sekvens::int), 0) + 1)::text, 3, '0') into p_sekvens from ixnera.merknad
-      where regnr = coalesce(trim(p_regnr), '') and kundenr = coalesce(trim(p_kundenr), '');
-    insert into ixnera.merknad values (coalesce(p_regnr, ''), coalesce(p_kundenr, ''), p_sekvens, coalesce(p_kunpaordre, ''), coalesce(p_tekst, ''));
-  elsif returkode = '21' then
-    update ixnera.merknad set tekst = coalesce(p_tekst, ''), kunpaordre = coalesce(p_kunpaordre, '')
-      where regnr = coalesce(trim(p_regnr), '') and kundenr = coalesce(trim(p_kundenr), '') and sekvens = trim(p_sekvens);
-  elsif returkode = '23' then
-    delete from ixnera.merknad
-      where regnr = coalesce(trim(p_regnr), '') and kundenr = coalesce(trim(p_kundenr), '') and sekvens = trim(p_sekvens);
-  end if;
-end $b$ $d$);
+-- Remarks (dtp050r, dtp253cl) are in 08_services.sql.
 
 -- dap207r (a KID) is in 17_salesdesk.sql.
 
--- dtp229cl: PKK status of a regnr (on an order): last and next PKK from the chassis number's dates (dtp8013r); behkode '52'
--- when the PKK is marked on that order (dtp230cl), '00' when the next PKK is less than two months away or past, else as sent.
-drop procedure if exists ixnera.dtp229cl(text, text, text, text, text, text);
-create procedure ixnera.dtp229cl(inout regnr text, inout ordrenr text, inout fradato text, inout tildato text,
-  inout kontrollutfort text, inout behkode text) language plpgsql as $$
-declare p record;
-begin
-  select k.sist, k.neste into p from qs36f."D.BREG" b join ixnera.pkkdato k on k.chassisnr = b.bchnfb
-  where b.bregfb = rtrim(dtp229cl.regnr) and b.bchnfb <> '';
-  fradato := rpad(coalesce(to_char(p.sist, 'DD/MM/YYYY'), ''), 10);
-  tildato := rpad(coalesce(to_char(p.neste, 'DD/MM/YYYY'), ''), 10);
-  if exists (select from ixnera.pkkordre o where o.regnr = rtrim(dtp229cl.regnr) and o.ordrenr = trim(dtp229cl.ordrenr)) then
-    behkode := '52';
-  elsif p.neste <= current_date + interval '2 months' then
-    behkode := '00';
-  end if;
-end $$;
+-- dtp229cl (the PKK status of a regnr on an order) is in 09_workshop_orders.sql.
 
 -- dtp230cl: '02' marks the PKK as done on an order, '04' takes the mark away.
 create procedure ixnera.dtp230cl(inout regnr text, inout ordrenr text, inout returkode text) language plpgsql as $$

@@ -290,14 +290,6 @@ begin
 end $$;
 select pg_temp.sp_program('dlp222r', 12, 'ixnera.sp_henv(a)');
 
--- dlw893cl (WorkShop.Parts.Part.Load) belongs to 12_journal_parts.sql; where that file is not loaded, this one gives the
--- part's text and location in the store.
-do $$ begin
-  if to_regprocedure('ixnera.dlw893cl(' || (select string_agg('text', ',') from generate_series(1, 25)) || ')') is null then
-    perform pg_temp.sp_program('dlw893cl', 25, 'a[1:2] || coalesce((select array[trim(v.vtxtff), trim(l.llplfv)] from qs36f."D.VARE" v '
-      || 'join qs36f."D.LAGER" l on l.lvnrfv = v.vvnrff and l.llnrfv = ixnera.dtp_nr(a[2]) where v.vvnrff = trim(a[1])), a[3:4]) || a[5:25]');
-  end if;
-end $$;
 
 -- dtp0391r: customer back orders still outstanding (REST), by part and/or customer (blank: all): part, store, text,
 -- customer, date, order type, quantity, order, department, expected date, confirmed by.

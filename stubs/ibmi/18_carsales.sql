@@ -62,40 +62,7 @@ begin
   select b.bskdfb, b.bslsfb, b.bsssfb, b.anm, '00' into bilstatus, lagersekvens, solgtsekvens, antallanmerkninger, returkode;
 end $$;
 
--- dbp2031R (47 fields, the last the leasing value code) and dbp203R (46): '01' reads a registered car's master data
--- ('00'; an unknown regnr keeps the code and fields sent). Other codes go to the save that the vehicles' stand-in
--- (14_vehicles.sql) makes under this name, which is kept as dbp2031r_lagre; without it they are handed back.
-select format('alter procedure %s rename to dbp2031r_lagre', p) from (select to_regprocedure('ixnera.dbp2031r('
-  || rtrim(repeat('text,', 48), ',') || ')') p) x where p is not null \gexec
-create procedure ixnera.dbp2031r(inout regnr text, inout f2 text, inout f3 text, inout f4 text, inout f5 text, inout f6 text,
-  inout f7 text, inout f8 text, inout f9 text, inout f10 text, inout f11 text, inout f12 text, inout f13 text, inout f14 text,
-  inout f15 text, inout f16 text, inout f17 text, inout f18 text, inout f19 text, inout f20 text, inout f21 text, inout f22 text,
-  inout f23 text, inout f24 text, inout f25 text, inout f26 text, inout f27 text, inout f28 text, inout f29 text, inout f30 text,
-  inout f31 text, inout f32 text, inout f33 text, inout f34 text, inout f35 text, inout f36 text, inout f37 text, inout f38 text,
-  inout f39 text, inout f40 text, inout f41 text, inout f42 text, inout f43 text, inout f44 text, inout f45 text,
-  inout leasingverdikode text, inout returkode text, inout feilstatuskoder text) language plpgsql as $$
-declare b record;
-begin
-  if returkode = '01' then
-    select * into b from qs36f."D.BREG" x where x.bregfb = dbp2031r.regnr and x.bkodfb <> 'U';
-    if not found then return; end if;
-    select b.benrfb, b.bdnrfb, b.bbnrfb, b.bcnrfb, b.bvolfb, b.bmnrfb, b.bgarfb, b.bathfb, b.bbtpfb, b.bbkdfb, b.befifb, b.bchnfb,
-      b.bmkdfb, b.bmk2fb, b.bmbtfb, b.bmb2fb, b.bkmsfb, b.bgumfb, b.bfrgfb, b.bmarfb, b.bnnrfb, b.bsvbfb, b.bsakfb, b.bklbfb, b.bavufb,
-      b.binrfb, b.bfkufb, b.bfkifb, b.btgkfb, b.bmrkfb, b.bfslfb, b.bbk1fb, b.bbk2fb, b.bbk3fb, b.bbk4fb, b.bbk5fb, b.bvktfb, b.bkvtfb,
-      b.bldufb, b.bgkvfb, b.bpkofb, b.bpkufb, b.bklkfb, b.bklsfb, b.bvkdfb, '00'
-    into f2, f3, f4, f5, f6, f7, f8, f9, f10, f11, f12, f13, f14, f15, f16, f17, f18, f19, f20, f21, f22, f23, f24, f25, f26, f27,
-      f28, f29, f30, f31, f32, f33, f34, f35, f36, f37, f38, f39, f40, f41, f42, f43, f44, f45, leasingverdikode, returkode;
-  elsif to_regproc('ixnera.dbp2031r_lagre') is not null then
-    call ixnera.dbp2031r_lagre(regnr, f2, f3, f4, f5, f6, f7, f8, f9, f10, f11, f12, f13, f14, f15, f16, f17, f18, f19, f20, f21,
-      f22, f23, f24, f25, f26, f27, f28, f29, f30, f31, f32, f33, f34, f35, f36, f37, f38, f39, f40, f41, f42, f43, f44, f45,
-      leasingverdikode, returkode, feilstatuskoder);
-  end if;
-end $$;
-select format('create procedure ixnera.dbp203r(inout regnr text, %s, inout returkode text, inout feilstatuskoder text) '
-  || 'language plpgsql as $b$declare l text; begin call ixnera.dbp2031r(regnr, %s, l, returkode, feilstatuskoder); end$b$',
-  string_agg('inout f' || i || ' text', ', '), string_agg('f' || i, ', '))
-from generate_series(2, 45) i where to_regprocedure('ixnera.dbp203r(' || rtrim(repeat('text,', 47), ',') || ')') is null
-having count(*) > 0 \gexec
+-- dbp2031R and dbp203R ('01' reads a car's master data) are in 14_vehicles.sql.
 
 -- dtp018R: the printout of a workshop order (ordrenr, visAlleLinjer), one text line a row: head, lines (operations marked
 -- '*Operasjon') and, unless visAlleLinjer is 'N', each line's registered time under its marker line. No rows for an

@@ -4,11 +4,7 @@
 set client_min_messages = warning;
 \o /dev/null
 
--- Vehicle programs that GenererFaktura calls (the vehicles' stand-in makes them): handed back as sent until one is made.
-call ixnera.dtp_gjennom('dtp207cl', 37);
-call ixnera.dtp_gjennom('dtp207cl', 38);
-call ixnera.dtp_gjennom('dtp298r', 7);
-call ixnera.dtp_gjennom('dtp238r', 6);
+-- The vehicle programs that GenererFaktura calls (dtp207cl, dtp298r, dtp238r) are in 14_vehicles.sql.
 
 -- Amounts as the invoice programs print them: "1.234,50"; a yyyymmdd number from a date in any form wo_dato takes.
 create or replace function ixnera.iv_belop(n numeric) returns text language sql immutable as $$
