@@ -1740,14 +1740,7 @@ Namespace Customer
             If Me.Name = "" Then
                 Throw New Exception("Property Name can not be blank.")
             End If
-            ' A customer taken from a search list holds only the list's fields. The rest of the
-            ' record is loaded first, so that it is not sent blank; the name and address that the
-            ' list gave, or that the caller has set since, are kept.
-            If PartialRendered Then
-                Dim n = _name, a1 = _address1, a2 = _address2, z = _zipcode, c = _city
-                RenderPartial()
-                _name = n : _address1 = a1 : _address2 = a2 : _zipcode = z : _city = c
-            End If
+            CompletePartial()
 
             Dim str As String = ""
             Select Case Len(_id.ToString.Trim)
@@ -1958,14 +1951,7 @@ Namespace Customer
             If Me.Name = "" Then
                 Throw New Exception("Property Name can not be blank.")
             End If
-            ' A customer taken from a search list holds only the list's fields. The rest of the
-            ' record is loaded first, so that it is not sent blank; the name and address that the
-            ' list gave, or that the caller has set since, are kept.
-            If PartialRendered Then
-                Dim n = _name, a1 = _address1, a2 = _address2, z = _zipcode, c = _city
-                RenderPartial()
-                _name = n : _address1 = a1 : _address2 = a2 : _zipcode = z : _city = c
-            End If
+            CompletePartial()
 
             ' Pads the id with leading zeros to six characters: "42" becomes "000042", and
             ' "123456" stays as it is. An id of zero length or longer than six characters matches
@@ -2454,6 +2440,19 @@ Namespace Customer
         ''' </summary>
         Protected Friend Sub SetId(id As Integer)
             _id = id
+        End Sub
+
+        ''' <summary>
+        ''' A customer taken from a search list holds only the list's fields. Before a save the rest of
+        ''' the record is loaded, so that it is not sent blank; the name and address that the list
+        ''' gave, or that the caller has set since, are kept.
+        ''' </summary>
+        Private Sub CompletePartial()
+            If PartialRendered Then
+                Dim n = _name, a1 = _address1, a2 = _address2, z = _zipcode, c = _city
+                RenderPartial()
+                _name = n : _address1 = a1 : _address2 = a2 : _zipcode = z : _city = c
+            End If
         End Sub
 
         ''' <summary>
