@@ -252,10 +252,17 @@ Public Class SalesDeskTests
     Public Sub SL_J14_TillInvoice()
         Dim server = Start()
         Dim o = NyOrdre(server, "1701")
-        Dim kvittering As New StoreInvoice With {.Ordernr = o.OrderNr, .Belop = "250,00", .Fakturadato = "20.03.2030"}
+        Del(server, o, "SL17-1", "2")
+        Dim kvittering As New StoreInvoice With {.Ordernr = o.OrderNr, .Fakturadato = "20.03.2030"}
         o.Execute(kvittering, server)
+        Assert.Equal("85", Order.FakturaKlar(o.OrderNr, server))
+        Assert.Equal(625.0, New Order().HentFakturadata(o.OrderNr, server).FakturaSum)
         o.UndoExecute(kvittering, server)
-        Assert.Equal({o.OrderNr, ""}, {kvittering.Ordernr, kvittering.Returkode})
+        Assert.Equal("52", Order.FakturaKlar(o.OrderNr, server))
+        Assert.Null(New Order().HentFakturadata(o.OrderNr, server))
+        ' The lines are back on the open order: invoicing it again bills them.
+        Fakturer(server, o)
+        Assert.Equal(625.0, New Order().HentFakturadata(o.OrderNr, server).FakturaSum)
         server.Close()
     End Sub
 

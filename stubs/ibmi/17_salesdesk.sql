@@ -251,25 +251,32 @@ begin
 end $$;
 select pg_temp.sd_program('ixnera.dtp2651cl', 10, 'ixnera.sd_notat(a)');
 
+-- Moves the orders' heads and lines between open and invoiced ('HEAD:HHD', 'DET:HDT', or back), in the columns both files have.
+create function ixnera.sd_flytt(ordrer numeric[], par text[]) returns void language plpgsql as $$
+declare k text; nr text;
+begin
+  foreach k in array par loop
+    nr := case when k like '%DET%' then 'qonrfv' else 'ponrfv' end;
+    execute format('insert into qs36f.%1$I (%3$s) select %3$s from qs36f.%2$I where %4$s = any($1)', 'D.D' || split_part(k, ':', 2),
+      'D.D' || split_part(k, ':', 1), (select string_agg(quote_ident(c.column_name), ',') from information_schema.columns c
+        join information_schema.columns d on d.table_schema = c.table_schema and d.column_name = c.column_name
+        where c.table_schema = 'qs36f' and c.table_name = 'D.D' || split_part(k, ':', 1) and d.table_name = 'D.D' || split_part(k, ':', 2)),
+      nr) using ordrer;
+    execute format('delete from qs36f.%I where %s = any($1)', 'D.D' || split_part(k, ':', 1), nr) using ordrer;
+  end loop;
+end $$;
+
 -- Invoices the orders as one invoice: heads and lines move to DHHD/DHDT, the totals (VAT 25 % unless the order's momskode is
 -- "0", rounded to whole kroner) go to DFTOT, a payer's name becomes an invoice address (ADRV type 2). Returns the invoice number.
 create function ixnera.sd_fakturer(ordrer numeric[], fdato date, forfall date, tid numeric, betaler numeric, betalernavn text)
 returns numeric language plpgsql as $$
-declare fnr numeric; k text; netto numeric; mva numeric;
+declare fnr numeric; netto numeric; mva numeric;
 begin
   fnr := greatest(170000, (select max(pfnrfv) from qs36f."D.DHHD")) + 1;
   fdato := coalesce(fdato, current_date);
   forfall := coalesce(forfall, fdato + coalesce(nullif(tid, 0), 14)::int);
   perform ixnera.sd_sum(o) from unnest(ordrer) o;
-  foreach k in array array['HEAD:HHD', 'DET:HDT'] loop
-    execute format('insert into qs36f.%1$I (%3$s) select %3$s from qs36f.%2$I where %4$s = any($1)', 'D.D' || split_part(k, ':', 2),
-      'D.D' || split_part(k, ':', 1), (select string_agg(quote_ident(c.column_name), ',') from information_schema.columns c
-        join information_schema.columns d on d.table_schema = c.table_schema and d.column_name = c.column_name
-        where c.table_schema = 'qs36f' and c.table_name = 'D.D' || split_part(k, ':', 1) and d.table_name = 'D.D' || split_part(k, ':', 2)),
-      case when k like 'HEAD%' then 'ponrfv' else 'qonrfv' end) using ordrer;
-  end loop;
-  delete from qs36f."D.DHEAD" where ponrfv = any(ordrer);
-  delete from qs36f."D.DDET" where qonrfv = any(ordrer);
+  perform ixnera.sd_flytt(ordrer, array['HEAD:HHD', 'DET:HDT']);
   update qs36f."D.DHHD" set pfnrfv = fnr, pfdtfv = ixnera.sd_ymd(fdato), pffdfv = ixnera.sd_ymd(forfall), pfftfv = forfall - fdato,
     pbknfv = coalesce(betaler, 0), pvadfv = case when trim(betalernavn) = '' then pvadfv when pvadfv = '1' then '3' else '2' end
   where ponrfv = any(ordrer);
@@ -302,8 +309,27 @@ select pg_temp.sd_program('ixnera.dlp218cl', 17, 'ixnera.sd_faktura(a)');
 -- dlp257R: ordrenr, kode: "85" once the order is invoiced, "52" while it is open, "51" otherwise.
 create procedure ixnera.dlp257r(inout ordrenr text, inout kode text) language sql as $$
   select ordrenr, case ixnera.sd_status(ixnera.dtp_nr(ordrenr)) when 'fakturert' then '85' when 'apen' then '52' else '51' end $$;
--- Programs whose reply the code does not read: the till invoice (dlp217CL) and the EHF send (dlp256R).
-select pg_temp.sd_program('ixnera.dlp217cl', 13, 'a'), pg_temp.sd_program('ixnera.dlp256r', 2, 'a');
+-- dlp217CL (till invoice): the 12 StoreInvoice fields and returkode. "02" invoices the order as dlp218CL does (its returkode);
+-- "09" takes an invoiced order back to open, its invoice totals and payer address gone: "00", "52" for an open order, else "51".
+create function ixnera.sd_kasse(a text[]) returns text[] language plpgsql as $$
+declare nr numeric := ixnera.dtp_nr(a[1]); st text := ixnera.sd_status(nr);
+begin
+  if trim(a[13]) = '02' then
+    a[13] := (ixnera.sd_faktura(a[1:1] || array_fill(''::text, array[8]) || a[6:8] || array['', ''] || a[11:12] || array['']))[17];
+  elsif st <> 'fakturert' then
+    a[13] := case st when 'apen' then '52' else '51' end;
+  else
+    delete from qs36f."D.DFTOT" where tfnrfv = (select pfnrfv from qs36f."D.DHHD" where ponrfv = nr);
+    delete from qs36f."D.ADRV" where vonrfv = nr and vtypfv = '2';
+    perform ixnera.sd_flytt(array[nr], array['HHD:HEAD', 'HDT:DET']);
+    update qs36f."D.DHEAD" set pfnrfv = 0, pfdtfv = 0, pffdfv = 0, pfftfv = 0, pbknfv = 0,
+      pvadfv = case pvadfv when '3' then '1' when '2' then '' else pvadfv end where ponrfv = nr;
+    a[13] := '00';
+  end if;
+  return a;
+end $$;
+-- dlp256R (the EHF send): the code reads nothing back.
+select pg_temp.sd_program('ixnera.dlp217cl', 13, 'ixnera.sd_kasse(a)'), pg_temp.sd_program('ixnera.dlp256r', 2, 'a');
 
 -- dap2041r: the KID code set up for part invoices; dap207r: firmakode, kundenr, fakturanr, KID, returkode: the KID of the
 -- customer (6 digits) and number (7 digits) with its MOD10 digit; returkode "00" for a part or car invoice of that
