@@ -121,7 +121,7 @@ Public Class SalesDeskPrintTests
         ' SL-G11: the offer is made out to the customer it is called with.
         Dim kunde As New Customer.Customer("Kari Nordmann", "Gata 1", "0150", "OSLO") With {.ID = "1701"}
         Dim tilbud = CType(ShopOffer.Create(server, kunde), ShopOffer)
-        Assert.Equal({"1701", "Kari Nordmann", "Gata 1", "OSLO", "001", "DM"}, {tilbud.CustomerId, tilbud.CustomerName, tilbud.CustomerAddress1, tilbud.CustomerCity, tilbud.SellerId, tilbud.Saleschannel})
+        Assert.Equal({"1701", "Kari Nordmann", "Gata 1", "0150", "OSLO", "001", "DM"}, {tilbud.CustomerId, tilbud.CustomerName, tilbud.CustomerAddress1, tilbud.CustomerPostalcode, tilbud.CustomerCity, tilbud.SellerId, tilbud.Saleschannel})
         Assert.Equal({tilbud.OfferId}, Order.GetOrderlist(server, "1701").Select(Function(l) l.ordrenr))
         Dim anonymt = CType(ShopOffer.Create(server), ShopOffer)
         Assert.NotEqual("", anonymt.OfferId)

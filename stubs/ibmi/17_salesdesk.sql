@@ -81,7 +81,7 @@ create function ixnera.sd_sum(nr numeric) returns void language sql as $$
 
 -- dlp2011CL (and dlp265CL, the web-shop offer): an order head's 34 fields, behkode, retkode: "22" create, "21" update,
 -- "01" fetch. behkode "00" and the stored fields, or behkode "01" and retkode 51 not found, 54 invoiced, 55 deleted,
--- 62 unknown customer. A blank name takes the customer's; kundepostnr comes back as 5 digits.
+-- 62 unknown customer. A blank name takes the customer's; dlp2011CL hands kundepostnr back as 5 digits, dlp265CL as sent.
 create function ixnera.sd_hode(a text[], tilbud boolean) returns text[] language plpgsql as $$
 declare nr numeric := ixnera.dtp_nr(a[1]); kode text := trim(a[36]); st text; navn text;
 begin
@@ -110,7 +110,7 @@ begin
   select o.f into a from ixnera.sd_ordre o where o.ordrenr = nr;
   select a[1:2] || array[ixnera.sd_dato(h.podtfv), ixnera.sd_tall(h.potofv)] || a[5:34] into a
   from (select podtfv, potofv from qs36f."D.DHEAD" where ponrfv = nr union all select podtfv, potofv from qs36f."D.DHHD" where ponrfv = nr) h limit 1;
-  if trim(a[8]) ~ '^\d{1,5}$' then a[8] := lpad(trim(a[8]), 5, '0'); end if;
+  if not tilbud and trim(a[8]) ~ '^\d{1,5}$' then a[8] := lpad(trim(a[8]), 5, '0'); end if;
   return a[1:34] || array['00', kode];
 end $$;
 select pg_temp.sd_program('ixnera.dlp2011cl', 36, 'ixnera.sd_hode(a, false)'), pg_temp.sd_program('ixnera.dlp265cl', 36, 'ixnera.sd_hode(a, true)');
