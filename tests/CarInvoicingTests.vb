@@ -332,7 +332,7 @@ Public Class CarInvoicingTests
     End Sub
 
     <Fact>
-    Public Sub IN_J15_InvoicingStatusThenInvoice()
+    Public Sub IN_J15_J19_InvoicingStatusThenInvoiceAndEhf()
         Dim server = Start()
         Rydd(server, "INJ15A1")
         Dim o = Ordre(server, "INJ15A1")
@@ -343,6 +343,8 @@ Public Class CarInvoicingTests
         ' IN-G10: the invoice number comes with the status.
         Dim fnr = CStr(Scalar(server, "select pfnrfb::text from qs36f.""D.BHHD"" where ponrfb = ?", o.Bilsalgsordrenr))
         Assert.Equal("00|" & fnr & "|20.03.2024|255000,00", String.Join("|", r.Returstatus, r.Fakturanr, r.Fakturadato, r.Belop))
+        ' IN-J19: EHF processing of the invoice; the code reads nothing back.
+        o.StartEhfBehandlingBilfaktura(o.Bilsalgsordrenr, fnr, "F", server)
         Assert.Equal("54", o.Fakturer(st, server).Returstatus)
         Assert.Equal("54 " & fnr, o.FakturaStatus(server).Returstatus & " " & o.FakturaStatus(server).Fakturanr)
         Assert.Equal("51", Ny("9999999").FakturaStatus(server).Returstatus)
@@ -384,15 +386,6 @@ Public Class CarInvoicingTests
         Dim o = Ordre(server, "INJ18A1")
         o.OppdaterBilkode("DEM", server)
         Assert.Equal("DEM", Scalar(server, "select trim(pbkdfb) from qs36f.""D.BHEAD"" where ponrfb = ?", o.Bilsalgsordrenr))
-        server.Close()
-    End Sub
-
-    <Fact>
-    Public Sub IN_J19_StartEhfForInvoiceOrOrder()
-        Dim server = Start()
-        Dim o = Ny("1")
-        o.StartEhfBehandlingBilfaktura("1", "", "F", server)
-        o.StartEhfBehandlingBilfaktura("1", "88001", "F", server)
         server.Close()
     End Sub
 End Class

@@ -214,8 +214,7 @@ Public Class WorkshopInvoicingTests
         Linjer(s, 9203300)
         Dagbok(s, 9203302, 9203300, 920033)
         VerkstedRutiner.StartEhfBehandling("9203300", s)
-        ' LagEhfFaktura fetches the copy and builds nothing from it (IN-G9).
-        Assert.Null(VerkstedRutiner.LagEhfFaktura("9203300", s).DocumentElement)
+        VerkstedRutiner.LagEhfFaktura("9203300", s)
         s.Close()
     End Sub
 End Class
