@@ -87,6 +87,25 @@ Public Class CustomerTests
     End Sub
 
     <Fact>
+    Public Sub CT_J6_CustomerOnlyInTheHostRegister()
+        Dim server = Connect()
+        Forget(server, "Sand Register")
+        Exec(server, "delete from ixnera.kunde where kundenr = 923001")
+        Exec(server, "delete from qs36f.""D.RESK"" where rktofr = 923001")
+        Exec(server, "insert into qs36f.""D.RESK"" (rktofr, ralffr, rnvnfr, radrfr, rpnrfr, rpadfr, rtlffr, rtl3fr) values " &
+             "(923001, 'SANDREG', 'Sand Register', 'Fjordgata 4', '4010', 'STAVANGER', '51223344', '92233445')")
+        Dim c As New Customer.Customer
+        c.Load("923001", server)
+        Assert.Equal({"00", "923001", "Sand Register", "Fjordgata 4", "4010", "STAVANGER", "SANDREG", "51223344", "92233445"},
+                     {c.ErrorCode, c.ID, c.Name, c.Address1, c.ZipCode, c.City, c.SearchTerm, c.PhoneHome, c.CellPhone})
+        ' A program that stores something for it takes it in.
+        Assert.Equal("00", c.OppdaterKredittBetingelser("K4", "20", server))
+        c.Load("923001", server)
+        Assert.Equal({"Sand Register", "92233445"}, {c.Name, c.CellPhone})
+        server.Close()
+    End Sub
+
+    <Fact>
     Public Sub CT_J7_CreateUpdateAndSaveSpecialHegre()
         Dim server = Connect()
         Exec(server, "delete from qs36f.""D.RESKT"" where rktofrt = 1")

@@ -8,7 +8,7 @@ alter table qs36f."D.RESK" add column if not exists rnvnfr char(30) not null def
   add column if not exists rpadfr char(25) not null default '', add column if not exists rtl3fr char(15) not null default '',
   add column if not exists rad2fr char(30) not null default '', add column if not exists ralffr char(15) not null default '',
   add column if not exists rrrsfr char(1) not null default '', add column if not exists rktpfr char(1) not null default '',
-  add column if not exists rkodfr char(1) not null default '';
+  add column if not exists rkodfr char(1) not null default '', add column if not exists rtlffr char(15) not null default '';
 create table if not exists qs36f."D.RESKT" (rktofrt numeric(6) not null default 0);
 alter table qs36f."D.RESKT" add column if not exists rforfrt char(1) not null default '';
 create table if not exists dagvdta.dsie001 (emkdfs char(2) not null default '');
@@ -43,6 +43,18 @@ create table if not exists ixnera.kundeepost (kundenr numeric(6), sekvens numeri
   kontakttype text not null default '', primary key (kundenr, sekvens));
 create table if not exists ixnera.forhandsvalg (kundenr numeric(6), regnr text, v text[] not null, primary key (kundenr, regnr));
 create table if not exists ixnera.kontaktvalg (kundenr numeric(6) primary key, v text[] not null);
+-- Every customer the programs know: those in this stand-in's keeping, and those that only the host's register RESK
+-- holds (number, search term, name, address, phones; the rest blank).
+create or replace view ixnera.kunder as
+  select * from ixnera.kunde
+  union all
+  select r.rktofr, array[lpad(r.rktofr::text, 6, '0'), trim(r.ralffr), trim(r.rnvnfr), trim(r.radrfr), trim(r.rad2fr),
+    trim(r.rpnrfr), trim(r.rpadfr), '', trim(r.rtlffr), '', trim(r.rtl3fr)] || array_fill(''::text, array[22]),
+    '', '', '', '', '', '', 0, 0
+  from qs36f."D.RESK" r where not exists (select from ixnera.kunde k where k.kundenr = r.rktofr);
+-- Takes a customer that only RESK holds into this stand-in's keeping, before a program stores something for it.
+create or replace function ixnera.kunde_egen(n numeric) returns void language sql as $$
+  insert into ixnera.kunde select * from ixnera.kunder k where k.kundenr = n on conflict do nothing $$;
 
 -- A number as the programs get it ("42", "000042"); null when blank or not a number.
 create or replace function ixnera.kunde_nr(s text) returns numeric language sql immutable as
@@ -64,12 +76,12 @@ end $$;
 
 -- The customer record behind dtp2042cl: kode 01 reads, 22 creates under the next number, 21 updates;
 -- a field sent as null keeps what is stored. RESK gets the fields that SQL reads (f[2] search term
--- as the alpha key, f[11] the mobile as RTL3FR). 99: no such customer.
+-- as the alpha key, f[9] the home phone as RTLFFR, f[11] the mobile as RTL3FR). 99: no such customer.
 create or replace function ixnera.kunde_2042(g text[], kode text, out f text[], out retur text) language plpgsql as $$
 declare n numeric := ixnera.kunde_nr(g[1]); o text[];
 begin
   f := g;
-  select k.f into o from ixnera.kunde k where k.kundenr = n;
+  select k.f into o from ixnera.kunder k where k.kundenr = n;
   if kode = '22' then
     select coalesce(max(x), 0) + 1 into n from (select rktofr x from qs36f."D.RESK" union all select kundenr from ixnera.kunde) m;
     o := array_fill(''::text, array[33]);
@@ -84,10 +96,11 @@ begin
     f[1] := lpad(n::text, 6, '0');
     insert into ixnera.kunde (kundenr, f) values (n, f) on conflict (kundenr) do update set f = excluded.f;
     update qs36f."D.RESK" set ralffr = left(upper(f[2]), 15), rnvnfr = left(f[3], 30), radrfr = left(f[4], 30),
-      rad2fr = left(f[5], 30), rpnrfr = left(f[6], 4), rpadfr = left(f[7], 25), rtl3fr = left(f[11], 15) where rktofr = n;
+      rad2fr = left(f[5], 30), rpnrfr = left(f[6], 4), rpadfr = left(f[7], 25), rtlffr = left(f[9], 15), rtl3fr = left(f[11], 15) where rktofr = n;
     if not found then
-      insert into qs36f."D.RESK" (rktofr, rktpfr, ralffr, rnvnfr, radrfr, rad2fr, rpnrfr, rpadfr, rtl3fr)
-      values (n, 'D', left(upper(f[2]), 15), left(f[3], 30), left(f[4], 30), left(f[5], 30), left(f[6], 4), left(f[7], 25), left(f[11], 15));
+      insert into qs36f."D.RESK" (rktofr, rktpfr, ralffr, rnvnfr, radrfr, rad2fr, rpnrfr, rpadfr, rtlffr, rtl3fr)
+      values (n, 'D', left(upper(f[2]), 15), left(f[3], 30), left(f[4], 30), left(f[5], 30), left(f[6], 4), left(f[7], 25),
+        left(f[9], 15), left(f[11], 15));
     end if;
   end if;
   retur := '00';
@@ -142,9 +155,10 @@ create or replace function ixnera.dtp0041r(text, text, text, text, text) returns
 create or replace procedure ixnera.dtp309r(inout kundenr text, inout valg text, inout retur text) language plpgsql as $$
 begin
   if retur = '21' then
+    perform ixnera.kunde_egen(ixnera.kunde_nr($1));
     update ixnera.kunde set fakturavalg = coalesce(trim(valg), '') where ixnera.kunde.kundenr = ixnera.kunde_nr($1);
   else
-    select k.fakturavalg into valg from ixnera.kunde k where k.kundenr = ixnera.kunde_nr($1);
+    select k.fakturavalg into valg from ixnera.kunder k where k.kundenr = ixnera.kunde_nr($1);
   end if;
   retur := case when found then '00' else '99' end;
 end $$;
@@ -155,10 +169,11 @@ create or replace procedure ixnera.dtp313r(inout kundenr text, inout sone text, 
 declare n numeric := ixnera.kunde_nr(kundenr);
 begin
   if retur = '21' then
+    perform ixnera.kunde_egen(n);
     update ixnera.kunde set sone = coalesce(trim($2), '') where ixnera.kunde.kundenr = n;
     update qs36f."D.RESK" set rrrsfr = left(coalesce(trim(reserv), ''), 1) where rktofr = n;
   else
-    select k.sone, r.rrrsfr into sone, reserv from ixnera.kunde k join qs36f."D.RESK" r on r.rktofr = k.kundenr where k.kundenr = n;
+    select k.sone, r.rrrsfr into sone, reserv from ixnera.kunder k join qs36f."D.RESK" r on r.rktofr = k.kundenr where k.kundenr = n;
   end if;
   retur := case when found then '00' else '99' end;
 end $$;
@@ -167,17 +182,18 @@ end $$;
 -- reads or stores a customer's credit code and due days.
 create or replace procedure ixnera.dtp237r(inout kid text, inout kredkode text, inout retur text) language plpgsql as $$
 begin
-  select k.kredittkode into kredkode from ixnera.kunde k where k.kundenr = ixnera.kunde_nr(kid);
+  select k.kredittkode into kredkode from ixnera.kunder k where k.kundenr = ixnera.kunde_nr(kid);
   retur := case when found then '00' else '99' end;
 end $$;
 create or replace procedure ixnera.dtp293r(inout kundenr text, inout kode text, inout forfall text, inout retur text)
   language plpgsql as $$
 begin
   if retur = '21' then
+    perform ixnera.kunde_egen(ixnera.kunde_nr($1));
     update ixnera.kunde set kredittkode = coalesce(trim(kode), ''), forfallstid = coalesce(trim(forfall), '')
       where ixnera.kunde.kundenr = ixnera.kunde_nr($1);
   else
-    select k.kredittkode, k.forfallstid into kode, forfall from ixnera.kunde k where k.kundenr = ixnera.kunde_nr($1);
+    select k.kredittkode, k.forfallstid into kode, forfall from ixnera.kunder k where k.kundenr = ixnera.kunde_nr($1);
   end if;
   retur := case when found then '00' else '99' end;
 end $$;
@@ -191,7 +207,7 @@ create or replace procedure ixnera.dtp259r(inout kundenr text, inout betkode tex
   inout bettekst text, inout retur text) language plpgsql as $$
 begin
   select rpad(k.betbetkode, 2), to_char(k.kredittgrense, 'FM999999990.00'), to_char(k.saldo, 'FM999999990.00'),
-    rpad(k.betbettekst, 30) into betkode, grense, saldo, bettekst from ixnera.kunde k where k.kundenr = ixnera.kunde_nr($1);
+    rpad(k.betbettekst, 30) into betkode, grense, saldo, bettekst from ixnera.kunder k where k.kundenr = ixnera.kunde_nr($1);
   retur := case when found then '00' else '99' end;
 end $$;
 
@@ -209,14 +225,14 @@ begin
     p10 := v[8]; p11 := v[9]; p12 := v[10]; p13 := v[11];
     retur := '00';
   else
-    retur := case when exists (select from ixnera.kunde k where k.kundenr = n) then '51' else '99' end;
+    retur := case when exists (select from ixnera.kunder k where k.kundenr = n) then '51' else '99' end;
   end if;
 end $$;
 
 -- dtp077r(kundenr): the customer's e-mail addresses; SEKVENS 1 is the main one on the customer record.
 create or replace function ixnera.dtp077r(text) returns table (sekvens numeric(3), epostadresse text, kode3 text)
   language sql as $$
-  select 1::numeric(3), k.f[14], ''::text from ixnera.kunde k where k.kundenr = ixnera.kunde_nr($1) and trim(k.f[14]) <> ''
+  select 1::numeric(3), k.f[14], ''::text from ixnera.kunder k where k.kundenr = ixnera.kunde_nr($1) and trim(k.f[14]) <> ''
   union all
   select e.sekvens, e.epost, e.kontakttype from ixnera.kundeepost e where e.kundenr = ixnera.kunde_nr($1)
   order by 1 $$;
