@@ -229,8 +229,10 @@ Public Class CustomerTests
         c.getExtraInfo(server)
         Assert.Equal({"14", "14 dager netto".PadRight(30), "50000.00", "1250.50"},
                      {c.Extrainfo.BetalingsbetingelseKode, c.Extrainfo.BetalingsbetingelseText, c.Extrainfo.Kredittgrense, c.Extrainfo.Saldo})
-        Assert.Equal("01", Customer.Customer.UbetaltePosterStatus(c.ID, server))
+        Dim paid = NewCustomer(server, "Kroken Betalt")
         Dim unknown As New Customer.Customer With {.ID = "999995"}
+        ' Unpaid items: an open balance, none, no such customer.
+        Assert.Equal({"10", "00", "99"}, {c, paid, unknown}.Select(Function(k) Customer.Customer.UbetaltePosterStatus(k.ID, server)))
         Assert.Equal("99", unknown.OppdaterKredittBetingelser("K1", "10", server))
         server.Close()
     End Sub

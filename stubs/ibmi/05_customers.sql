@@ -198,8 +198,11 @@ begin
   retur := case when found then '00' else '99' end;
 end $$;
 
--- dtp294R(kundenr, retur): our code shows nothing beyond the call; hands it back as sent.
-create or replace procedure ixnera.dtp294r(inout kundenr text, inout retur text) language plpgsql as $$begin end$$;
+-- dtp294R(kundenr, retur): the customer's unpaid items: 10 when it has an open balance (dtp259r's saldo), 00 when
+-- it has none, 99 when there is no such customer.
+create or replace procedure ixnera.dtp294r(inout kundenr text, inout retur text) language sql as $$
+  select kundenr, coalesce((select case when k.saldo <> 0 then '10' else '00' end from ixnera.kunder k
+    where k.kundenr = ixnera.kunde_nr($1)), '99') $$;
 
 -- dtp259r(kundenr, betbetingkode, kredgrense, saldo, betbetingtekst, kode): payment terms and balance,
 -- as fixed-width CHAR fields.
