@@ -347,7 +347,14 @@ Public Class CustomerTests
         Assert.False(Customer.Kundeoppfolging.HarKundeoppfolgingsTekst(server))
         Exec(server, "insert into dagvdta.dsie001 (emkdfs, eseqfs, etxtfs) values ('O1', 1, 'Hvordan gikk det?')")
         Assert.True(Customer.Kundeoppfolging.HarKundeoppfolgingsTekst(server))
-        Customer.Kundeoppfolging.LeggInnKundeoppfolgingSMS("1234", server)
+        ' The follow-up text goes to the order customer's mobile, in the message queue.
+        Dim c = NewCustomer(server, "Rud Oppfølging", "OSLO", "41800018")
+        Exec(server, "delete from dagvdta.dsif001 where ftnrfs = '41800018'")
+        Exec(server, "delete from ixnera.ordre where ordrenr = 7700518")
+        Exec(server, "insert into ixnera.ordre (ordrenr, kundenr, regnr) values (7700518, ?, 'CT18SMS')", CInt(c.ID))
+        Customer.Kundeoppfolging.LeggInnKundeoppfolgingSMS("7700518", server)
+        Dim queued = New Customer.MessageCenter().GetMessageLog("41800018", server).Single
+        Assert.Equal({"Hvordan gikk det? Takk for besøket", "97"}, {queued.Message.Trim, queued.Status})
         server.Close()
     End Sub
 

@@ -285,8 +285,16 @@ begin
   retur := '00';
 end $$;
 
--- dtp290r(ordrenr, kode 06): our code shows nothing beyond the call; hands it back as sent.
-create or replace procedure ixnera.dtp290r(inout ordrenr text, inout kode text) language plpgsql as $$begin end$$;
+-- dtp290r(ordrenr, kode 06): queues the follow-up text (DSIE001 code O1, its lines in sequence order) for the
+-- mobile of the order's customer now, through dtp239r; 00 when queued, else kode comes back as sent.
+create or replace procedure ixnera.dtp290r(inout ordrenr text, inout kode text) language plpgsql as $$
+declare m text := (select k.f[11] from ixnera.ordre o join ixnera.kunder k on k.kundenr = o.kundenr
+  where o.ordrenr = ixnera.kunde_nr($1));
+  t text := (select string_agg(trim(e.etxtfs), ' ' order by e.eseqfs) from dagvdta.dsie001 e where e.emkdfs = 'O1');
+  k text := '97'; d text := to_char(localtimestamp, 'DD/MM/YYYY'); kl text := to_char(localtimestamp, 'HH24:MI:00');
+begin
+  call ixnera.dtp239r(k, m, t, d, kl, kode);
+end $$;
 
 -- dtp020R(kundenr, kode): the customer's journals: number, date, registration number, status.
 create or replace function ixnera.dtp020r(text, text) returns table (dagboknr numeric(7), dato text, regnr char(10),
