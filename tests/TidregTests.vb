@@ -29,6 +29,8 @@ Public Class TidregTests
         Dim server = Start(9601, 9602)
         Dim t As New TR.Tidreg
         t.StempleInn("960001", "9601", "RE", "F", "10", {"Skift olje", "Sjekk dekk"}, server)
+        ' 9602 is clocked in when registering past clockings: their notes go to the clocking registered.
+        t.StempleInn("960003", "9602", "RE", "F", "10", Nothing, server)
         t.StempleInn("960002", "9602", "RE", "F", "10", #3/5/2024 7:30:00 AM#, #3/5/2024 9:15:00 AM#, {"Bremser"}, server)
         t.StempleInn("960002", "9602", "DI", "F", "10", "06/03/2024", "08:00:00", "06/03/2024", "08:45:00", "A", Nothing, server)
         t.StempleInn("960001", "9699", "RE", "F", "10", {"Ukjent"}, server)

@@ -170,16 +170,15 @@ begin
   utdato := to_char(i.adauft, 'DD/MM/YYYY'); utkl := to_char(i.asutft, 'HH24:MI:SS'); kode := '00';
 end $$;
 
--- dtp216cl: stores note line sekvens of a clocking, named by its running number or by the employee (then the running
--- clocking, else the latest); 01 when there is none.
+-- dtp216cl: stores note line sekvens of a clocking, named by its running number or by the employee (then the clocking
+-- registered last); 01 when there is none.
 create or replace procedure ixnera.dtp216cl(inout linjenr text, inout sekvens text, inout txt text, inout kode text)
 language plpgsql as $$
 declare n numeric;
 begin
   select slnrft into n from tidrdta.dtds001 where slnrft = ixnera.tr_nr(linjenr);
   if n is null then
-    select slnrft into n from tidrdta.dtds001 where sansft = ixnera.tr_nr(linjenr)
-    order by sdauft = '0001-01-01' desc, sdaift desc, sinkft desc, slnrft desc limit 1;
+    select max(slnrft) into n from tidrdta.dtds001 where sansft = ixnera.tr_nr(linjenr);
   end if;
   if n is null then kode := '01'; return; end if;
   delete from tidrdta.dtin001 where nlnrft = n and nseqft = ixnera.tr_nr(sekvens);
