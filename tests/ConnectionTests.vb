@@ -70,4 +70,20 @@ Public Class ConnectionTests
         Assert.Equal("DAGVDTA", SystemSettings.Sql_Dagv_Lib)
         Assert.Equal("01950", SystemSettings.i5_wg_version)
     End Sub
+
+    <Fact>
+    Public Sub CT_J35_CompanyAddressesAndWorkshopInfo()
+        Dim server = Connect()
+        Dim epost = "post@lordevan.no", web = "www.lordevan.no", adr1 = "Verkstedveien 1", adr2 = "Postboks 12"
+        SystemInfo.LagreFirmaAdresser(epost, web, adr1, adr2, server)
+        Dim e = "", w = "", a1 = "", a2 = ""
+        SystemInfo.HentFirmaAdresser(e, w, a1, a2, server)
+        Assert.Equal({"post@lordevan.no", "www.lordevan.no", "Verkstedveien 1", "Postboks 12"}, {e, w, a1, a2})
+        Exec(server, "delete from ixnera.masterreg_verksted")
+        Exec(server, "insert into ixnera.masterreg_verksted (firmakode, standard_layoutkode, tidregistrering, kid_kreditfaktura) values ('01', 'L2', 'J', 'N')")
+        Dim v = MasterRegister.HentVerkstedInfo(server)
+        Assert.Equal({"W1", "01", "01", "L2", "J", "N", ""},
+                     {v.SkjermId, v.Lagernr, v.Firmakode, v.StandardLayoutkode, v.Tidregistrering, v.KID_PaKreditfaktura, v.Fastprissystemkode})
+        server.Close()
+    End Sub
 End Class

@@ -52,8 +52,8 @@ create table if not exists ixnera.timepris (liste char(1) primary key, p numeric
   v numeric(9,2) not null default 0, l numeric(9,2) not null default 0, a numeric(9,2) not null default 0,
   t numeric(9,2) not null default 0, r numeric(9,2) not null default 0);
 
--- Company data: the letterhead per data prefix, the master registers, the stock interest rate, the
--- customers' VAT codes and the report column settings (dbp2171r).
+-- Company data: the letterhead per data prefix, the master registers, the company's e-mail, web site and
+-- address lines (dtp297R), the stock interest rate, the customers' VAT codes and the report column settings (dbp2171r).
 create table if not exists ixnera.firmaopplysning (prefiks char(1) primary key, firmanavn char(30) not null default '',
   firmaadresse1 char(30) not null default '', firmaadresse2 char(30) not null default '',
   firmapostadresse char(30) not null default '', firmatelefon char(15) not null default '',
@@ -73,6 +73,16 @@ create table if not exists ixnera.masterreg_dele (firmakode char(2) not null def
   pakkseddel_lagerinngang char(1) not null default '', ekstra_delerabatt char(1) not null default '');
 create table if not exists ixnera.masterreg_bil (firmakode char(2) not null default '', okonomisystemkode char(2) not null default '',
   antkopier_faktura char(2) not null default '', antkopier_innbytte char(2) not null default '', kidkode char(2) not null default '');
+create table if not exists ixnera.masterreg_verksted (firmakode char(2) not null default '',
+  okonomisystemkode char(2) not null default '', selektering_salgskanal char(1) not null default '',
+  standard_layoutkode char(2) not null default '', tidbehandlingskode_op char(1) not null default '',
+  salgskanalkode char(2) not null default '', tidregistrering char(1) not null default '',
+  operasjonsbehandlingskode char(1) not null default '', fastprissystemkode char(1) not null default '',
+  tidlinjer_ma_tastes char(1) not null default '', utskrift_sletting char(1) not null default '',
+  antall_belopslinjer char(1) not null default '', ekstra_delerabatt char(1) not null default '',
+  ikke_regnr_faktura char(1) not null default '', kid_kreditfaktura char(1) not null default '');
+create table if not exists ixnera.firmaadresse (epost text not null, hjemmeside text not null, adr1 text not null,
+  adr2 text not null);
 create table if not exists ixnera.lagerrente (sats char(6) not null default '');
 create table if not exists ixnera.kundemva (kundenr numeric(6) primary key, vatkode char(20) not null default '');
 create table if not exists ixnera.rapportkolonne (rapportkode char(6) not null, kolonne char(2) not null,
@@ -227,6 +237,33 @@ begin
     m.pakkseddel_sletting, m.familiegrupper, m.innpris_lagerinngang, m.prefix_miljoavgift, m.kundepostering_kontant,
     m.pakkseddel_lagerinngang, m.ekstra_delerabatt
   into p3, p4, p5, p6, p7, p8, p9, p10, p11, p12, p13, p14 from ixnera.masterreg_dele m;
+  kode := case when found then '00' else '51' end;
+end $$;
+
+-- dap205r: the workshop master register, with the signed-on user's screen and store.
+create or replace procedure ixnera.dap205r(inout skjermid text, inout lagernr text, inout p3 text, inout p4 text,
+  inout p5 text, inout p6 text, inout p7 text, inout p8 text, inout p9 text, inout p10 text, inout p11 text,
+  inout p12 text, inout p13 text, inout p14 text, inout p15 text, inout p16 text, inout p17 text, inout kode text)
+  language plpgsql as $$
+begin
+  select b.wsid, b.lagernr into skjermid, lagernr from ixnera.brukere b where b.brukerid = upper(current_user);
+  select m.firmakode, m.okonomisystemkode, m.selektering_salgskanal, m.standard_layoutkode, m.tidbehandlingskode_op,
+    m.salgskanalkode, m.tidregistrering, m.operasjonsbehandlingskode, m.fastprissystemkode, m.tidlinjer_ma_tastes,
+    m.utskrift_sletting, m.antall_belopslinjer, m.ekstra_delerabatt, m.ikke_regnr_faktura, m.kid_kreditfaktura
+  into p3, p4, p5, p6, p7, p8, p9, p10, p11, p12, p13, p14, p15, p16, p17 from ixnera.masterreg_verksted m;
+  kode := case when found then '00' else '51' end;
+end $$;
+
+-- dtp297R(epost, hjemmeside, adr1, adr2, kode): the company's e-mail, web site and address lines; 21 stores those
+-- sent, 01 reads them. 00, or 51 when none are stored.
+create or replace procedure ixnera.dtp297r(inout epost text, inout hjemmeside text, inout adr1 text, inout adr2 text,
+  inout kode text) language plpgsql as $$
+begin
+  if kode = '21' then
+    delete from ixnera.firmaadresse;
+    insert into ixnera.firmaadresse values (coalesce(epost, ''), coalesce(hjemmeside, ''), coalesce(adr1, ''), coalesce(adr2, ''));
+  end if;
+  select f.epost, f.hjemmeside, f.adr1, f.adr2 into epost, hjemmeside, adr1, adr2 from ixnera.firmaadresse f;
   kode := case when found then '00' else '51' end;
 end $$;
 
