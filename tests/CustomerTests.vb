@@ -87,6 +87,25 @@ Public Class CustomerTests
     End Sub
 
     <Fact>
+    Public Sub CT_J6_CustomerOnlyInTheHostRegister()
+        Dim server = Connect()
+        Forget(server, "Sand Register")
+        Exec(server, "delete from ixnera.kunde where kundenr = 923001")
+        Exec(server, "delete from qs36f.""D.RESK"" where rktofr = 923001")
+        Exec(server, "insert into qs36f.""D.RESK"" (rktofr, ralffr, rnvnfr, radrfr, rpnrfr, rpadfr, rtlffr, rtl3fr) values " &
+             "(923001, 'SANDREG', 'Sand Register', 'Fjordgata 4', '4010', 'STAVANGER', '51223344', '92233445')")
+        Dim c As New Customer.Customer
+        c.Load("923001", server)
+        Assert.Equal({"00", "923001", "Sand Register", "Fjordgata 4", "4010", "STAVANGER", "SANDREG", "51223344", "92233445"},
+                     {c.ErrorCode, c.ID, c.Name, c.Address1, c.ZipCode, c.City, c.SearchTerm, c.PhoneHome, c.CellPhone})
+        ' A program that stores something for it takes it in.
+        Assert.Equal("00", c.OppdaterKredittBetingelser("K4", "20", server))
+        c.Load("923001", server)
+        Assert.Equal({"Sand Register", "92233445"}, {c.Name, c.CellPhone})
+        server.Close()
+    End Sub
+
+    <Fact>
     Public Sub CT_J7_CreateUpdateAndSaveSpecialHegre()
         Dim server = Connect()
         Exec(server, "delete from qs36f.""D.RESKT"" where rktofrt = 1")
@@ -210,8 +229,10 @@ Public Class CustomerTests
         c.getExtraInfo(server)
         Assert.Equal({"14", "14 dager netto".PadRight(30), "50000.00", "1250.50"},
                      {c.Extrainfo.BetalingsbetingelseKode, c.Extrainfo.BetalingsbetingelseText, c.Extrainfo.Kredittgrense, c.Extrainfo.Saldo})
-        Assert.Equal("01", Customer.Customer.UbetaltePosterStatus(c.ID, server))
+        Dim paid = NewCustomer(server, "Kroken Betalt")
         Dim unknown As New Customer.Customer With {.ID = "999995"}
+        ' Unpaid items: an open balance, none, no such customer.
+        Assert.Equal({"10", "00", "99"}, {c, paid, unknown}.Select(Function(k) Customer.Customer.UbetaltePosterStatus(k.ID, server)))
         Assert.Equal("99", unknown.OppdaterKredittBetingelser("K1", "10", server))
         server.Close()
     End Sub
@@ -326,7 +347,14 @@ Public Class CustomerTests
         Assert.False(Customer.Kundeoppfolging.HarKundeoppfolgingsTekst(server))
         Exec(server, "insert into dagvdta.dsie001 (emkdfs, eseqfs, etxtfs) values ('O1', 1, 'Hvordan gikk det?')")
         Assert.True(Customer.Kundeoppfolging.HarKundeoppfolgingsTekst(server))
-        Customer.Kundeoppfolging.LeggInnKundeoppfolgingSMS("1234", server)
+        ' The follow-up text goes to the order customer's mobile, in the message queue.
+        Dim c = NewCustomer(server, "Rud Oppfølging", "OSLO", "41800018")
+        Exec(server, "delete from dagvdta.dsif001 where ftnrfs = '41800018'")
+        Exec(server, "delete from ixnera.ordre where ordrenr = 7700518")
+        Exec(server, "insert into ixnera.ordre (ordrenr, kundenr, regnr) values (7700518, ?, 'CT18SMS')", CInt(c.ID))
+        Customer.Kundeoppfolging.LeggInnKundeoppfolgingSMS("7700518", server)
+        Dim queued = New Customer.MessageCenter().GetMessageLog("41800018", server).Single
+        Assert.Equal({"Hvordan gikk det? Takk for besøket", "97"}, {queued.Message.Trim, queued.Status})
         server.Close()
     End Sub
 
