@@ -100,7 +100,7 @@ Public Class CalendarTests
         Dim server = Staff(Connect())
         Assert.Equal("20", Away("901", Day, 8, 12, "S").Save(server))
         Assert.Equal("20", Away("902", Day, 8, 16, "F", Day.AddDays(5)).Save(server))
-        Assert.Equal({"0001-01-01", "2030-03-20"}, Enumerable.Range(901, 2).Select(Function(m) CStr(Scalar(server, "select urtdft::text from tidrdta.dtiu001 where uansft=?", m))))
+        Assert.Equal({"2030-03-15", "2030-03-20"}, Enumerable.Range(901, 2).Select(Function(m) CStr(Scalar(server, "select urtdft::text from tidrdta.dtiu001 where uansft=?", m))))
         Assert.Equal("20", Away("901", Day, 8, 12, "S").Delete(server))
         ' Deleting it again finds nothing.
         Assert.Equal("51", Away("901", Day, 8, 12, "S").Delete(server))
@@ -112,11 +112,15 @@ Public Class CalendarTests
     Public Sub WJ_J5_IsAMechanicAbsentOnADate()
         Dim server = Staff(Connect())
         Away("902", Day, 8, 16, "F", Day.AddDays(5)).Save(server)
+        Away("901", Day.AddDays(1), 9, 11, "S").Save(server)
         Dim a = Absence.CheckAbsenceOnDate("902", Day.AddDays(2), server)
         Assert.Equal({"902", "F", "2", "Kurs F"}, {a.MecId.ToString, a.Absencetype.Trim, a.Recurringtype, a.ShortDescription.Trim})
         Assert.Equal({Day, Day.AddDays(5)}, {a.AbsenceDate, a.RecurringToDate})
         Assert.Equal({8, 16}, {a.FromTime.Hour, a.ToTime.Hour})
-        ' The day after the period, and another mechanic, find nothing.
+        ' A day absence is found on its day.
+        a = Absence.CheckAbsenceOnDate("901", Day.AddDays(1), server)
+        Assert.Equal({"901", "S", "1", "9"}, {a.MecId.ToString, a.Absencetype.Trim, a.Recurringtype, a.FromTime.Hour.ToString})
+        ' The day after the period or the day, and another mechanic, find nothing.
         Assert.Null(Absence.CheckAbsenceOnDate("902", Day.AddDays(6), server).MecId)
         Assert.Null(Absence.CheckAbsenceOnDate("901", Day.AddDays(2), server).MecId)
         server.Close()

@@ -97,7 +97,8 @@ begin
   p30 := '00';
 end $$;
 
--- dtp221r: saves ("21") or deletes ("23") a mechanic's absence; "20" done, "51" nothing to delete.
+-- dtp221r: saves ("21") or deletes ("23") a mechanic's absence; "20" done, "51" nothing to delete. A day absence
+-- (no repeat-to date) repeats to its own day.
 create procedure ixnera.dtp221r(inout mek text, inout dato text, inout frakl text, inout tilkl text, inout kode text,
   inout reptype text, inout repkode text, inout reptil text, inout tekst text, inout retur text) language plpgsql as $$
 begin
@@ -109,7 +110,7 @@ begin
   end if;
   insert into tidrdta.dtiu001 (uansft, uidtft, ufklft, utklft, ustsft, urtpft, urkdft, urtdft, utxtft)
   values (ixnera.dtp_nr(mek), ixnera.dtp_dato(dato), ixnera.dtp_tid(frakl), ixnera.dtp_tid(tilkl), coalesce(kode, ''),
-    ixnera.dtp_nr(reptype), coalesce(repkode, ''), coalesce(ixnera.dtp_dato(reptil), '0001-01-01'), coalesce(tekst, ''));
+    ixnera.dtp_nr(reptype), coalesce(repkode, ''), greatest(ixnera.dtp_dato(dato), ixnera.dtp_dato(reptil)), coalesce(tekst, ''));
   retur := '20';
 end $$;
 
