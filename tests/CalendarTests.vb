@@ -273,7 +273,14 @@ Public Class CalendarTests
     <Fact>
     Public Sub WJ_J15_ChangeAJournalsArrivalTime()
         Dim server = Connect()
-        Assert.Equal("21", OrderJournal.EndreInntidspunktOrdre("5001", "15/03/2030", "08:30", server))
+        Dim oj As New OrderJournal With {.Customer = New Customer.Customer With {.ID = "990042"}, .InDate = Day,
+            .InTime = New Date(1, 1, 1, 8, 30, 0), .NoOutDate = True}
+        Assert.True(oj.Save(server) And oj.TransferToOrder(server))
+        Assert.Equal("00", OrderJournal.EndreInntidspunktOrdre(oj.OrderId, "18/03/2030", "10:15", server))
+        Dim back As New OrderJournal
+        Assert.True(back.Load(oj.JournalId, server))
+        Assert.Equal("18.03.2030 10:15", back.InDate.ToString("dd.MM.yyyy") & " " & back.InTime.ToString("HH\:mm"))
+        Assert.Equal("51", OrderJournal.EndreInntidspunktOrdre("9915999", "18/03/2030", "10:15", server))
         server.Close()
     End Sub
 End Class

@@ -25,7 +25,6 @@ begin
       (select string_agg('inout p' || i || ' text', ',') from generate_series(1, n) i));
   end if;
 end $$;
-call ixnera.dtp_gjennom('dtp288r', 4);     -- OrderJournal.EndreInntidspunktOrdre
 
 -- Host tables.
 create table if not exists qs36f."D.RESK" (rktofr numeric(6) not null default 0);
@@ -436,6 +435,16 @@ begin
     kode := coalesce((select f.kode from ixnera.firma2 f where f.ordrenr = trim(dap211r.ordrenr)), '');
   end if;
   retur := '00';
+end $$;
+
+-- dtp288r: moves the arrival date and time (p2, p3) of the order's journal; "00", or "51" when no journal has the order.
+create procedure ixnera.dtp288r(inout ordrenr text, inout dato text, inout kl text, inout retur text) language plpgsql as $$
+declare o numeric := ixnera.dtp_nr(ordrenr);
+begin
+  update ixnera.dagbok set f[3] = to_char(ixnera.dtp_dato(dato), 'FMDD/MM/YYYY'), f[5] = to_char(ixnera.dtp_tid(kl), 'HH24:MI')
+  where ixnera.dtp_nr(f[13]) = o and o <> 0;
+  update dagvdta.dsit001 set tsd3fs = ixnera.dtp_dato(dato), tsk3fs = ixnera.dtp_tid(kl) where ton2fs = o and o <> 0;
+  retur := case when found then '00' else '51' end;
 end $$;
 
 -- dtp030r: journals coming in between two dates (journal, customer, regnr, date, time, order, status).
