@@ -15,11 +15,12 @@ Public Class CalendarTests
              "11:30,12:00,11:30,12:00,11:30,12:00,11:30,12:00,0,0,0,0,0,0}")
     End Sub
 
-    ' Employees 901-904 with an empty schedule and no absences.
+    ' Employees 901-904 with an empty schedule, no absences and no clockings.
     Private Shared Function Staff(server As Server) As Server
         Exec(server, "delete from tidrdta.dtia001 where aansft::text in ('901','902','903','904')")
         Exec(server, "delete from tidrdta.dtiq001 where qansft between 901 and 904")
         Exec(server, "delete from tidrdta.dtiu001 where uansft between 901 and 904")
+        Exec(server, "delete from tidrdta.dtds001 where sansft between 901 and 904")
         For Each m In {({"901", "Ola Mekaniker", "5", "", "5001"}), ({"902", "Kari Mekaniker", "12", "", "0"}),
                        ({"903", "Per Sluttet", "5", "U", "5001"}), ({"904", "Lise Kontor", "901", "", "0"})}
             Exec(server, "insert into tidrdta.dtia001 (aansft, anvnft, aavdft, akodft, aaonft) values (?,?,?,?,?)", m(0), m(1), m(2), m(3), m(4))
@@ -208,9 +209,15 @@ Public Class CalendarTests
     <Fact>
     Public Sub WJ_J12_StampOutAMechanicsJobs()
         Dim server = Staff(Connect())
+        Dim t As New Tidreg.Tidreg
+        t.StempleInn("5001", "901", "RE", "F", "5", Nothing, server)
+        t.StempleInn("5002", "901", "RE", "F", "5", Nothing, server)
+        Dim clockedIn = Function() Tidreg.Tidreg.InnstempledeMekanikere(server).Where(Function(m) m.mekanikerid = "901").Select(Function(m) m.ordrenr)
         Dim mec As New Mechanic("Ola", "901")
+        mec.StampOutJobs(server, "5002")
+        Assert.Equal({"5001"}, clockedIn())
         mec.StampOutJobs(server)
-        mec.StampOutJobs(server, "5001")
+        Assert.Empty(clockedIn())
         server.Close()
     End Sub
 
