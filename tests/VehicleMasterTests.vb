@@ -118,11 +118,15 @@ Public Class VehicleMasterTests
         car.Transmission = New Transmission("Manuell", 1, "MANUELL")
         car.Location = "L2"
         car.LastRegDate = New Date(2024, 4, 2)
+        car.Kmdate = New Date(2024, 3, 28)
         car.Save(server)
         Dim kj As New Bil
         kj.HentOpplysninger("VHJ31A1", server)
         Assert.Equal("61000 2020 MANUELL 20240402 L2 928001 N7", String.Join(" ", kj.Opplysninger.Siste_kmstand, kj.Opplysninger.Aarsmodell, kj.Opplysninger.Geartype.Trim,
             kj.Opplysninger.Siste_regdato, kj.LagerSekvens.Lagersted.Trim, kj.Opplysninger.Kundenr_eier, kj.Opplysninger.Nokkelnr.Trim))
+        Dim again As New Car
+        again.load("VHJ31A1", server, True)
+        Assert.Equal(New Date(2024, 3, 28), again.Kmdate)
         Assert.Equal("20190615 20240120", Field(server, "VHJ31A1", "bfrgfb") & " " & Scalar(server, "select lrtdfb::text from qs36f.""D.BLAG"" where lregfb = 'VHJ31A1'").ToString)
         server.Close()
     End Sub

@@ -2122,9 +2122,11 @@ Public Class Car
                 Dim param19kmdato As New iDB2.iSeries.iDB2Parameter("kmdato", "")
                 param19kmdato.iDB2DbType = iDB2.iSeries.iDB2DbType.iDB2Char
                 param19kmdato.Direction = ParameterDirection.InputOutput
-                ' The km date is always sent blank, so Kmdate is never written by Save
-                ' whatever value it holds.
-                param19kmdato.Value = " "
+                If Kmdate <> DateTime.MinValue Then
+                    param19kmdato.Value = Formats.DateFormats.GetDateStr(Kmdate)
+                Else
+                    param19kmdato.Value = " "
+                End If
 
                 Dim param20forventetpris As New iDB2.iSeries.iDB2Parameter("forventetpris", "")
                 param20forventetpris.iDB2DbType = iDB2.iSeries.iDB2DbType.iDB2Char

@@ -49,12 +49,13 @@ select pg_temp.vh_cols('qs36f."D.GHDT"', 'numeric(3,0)', 'qseqfg'), pg_temp.vh_c
   pg_temp.vh_cols('qs36f."D.GHDT"', 'char(15)', 'qvnrfg'), pg_temp.vh_cols('qs36f."D.GHDT"', 'char(1)', 'qltpfg'),
   pg_temp.vh_cols('qs36f."D.GHDT"', 'numeric(11,2)', 'qtotfg');
 
--- This stand-in's own keeping: the PKK marked on a workshop order (dtp230cl), campaign codes (dtp330r) and the
--- next-service info with its twenty free fields (dbp224R).
+-- This stand-in's own keeping: the PKK marked on a workshop order (dtp230cl), campaign codes (dtp330r), the
+-- next-service info with its twenty free fields (dbp224R) and the date of the km reading (dtp207cl, yyyymmdd).
 create table if not exists ixnera.pkkordre (regnr char(10) not null, ordrenr char(10) not null, primary key (regnr, ordrenr));
 create table if not exists ixnera.kampanjekode (regnr char(10) not null, kode char(10) not null, primary key (regnr, kode));
 create table if not exists ixnera.tilleggsinfo (regnr char(10) primary key, neste_service char(6) not null default '',
   ledig text[] not null default array_fill(''::text, array[20]));
+create table if not exists ixnera.bil_kmdato (regnr char(10) primary key, dato numeric(8,0) not null default 0);
 
 -- Helpers: a yyyymmdd number as dd/mm/yyyy ('' when none), text as a yyyymmdd number (0 when no date), an amount as text
 -- with a decimal comma.
@@ -127,7 +128,7 @@ begin
   if returkode = '01' then
     select b.bmrkfb, b.bmkdfb, b.bmbtfb, b.bfkufb, coalesce(u.xtxtfb, ''), b.bfkifb, coalesce(i.xtxtfb, ''), b.befifb, b.bmarfb,
       b.bvktfb, ixnera.vh_dmy(b.bfrgfb), ixnera.vh_dmy(coalesce(s.srgdfb, 0)), coalesce(l.llstfb, ''), ixnera.vh_dmy(coalesce(l.lidtfb, 0)),
-      coalesce(l.lrasfb, ''), ixnera.vh_dmy(coalesce(l.lrtdfb, 0)), b.bkmsfb, '', coalesce(trunc(l.lfprfb)::text, ''), b.bmk2fb,
+      coalesce(l.lrasfb, ''), ixnera.vh_dmy(coalesce(l.lrtdfb, 0)), b.bkmsfb, ixnera.vh_dmy(coalesce(k.dato, 0)), coalesce(trunc(l.lfprfb)::text, ''), b.bmk2fb,
       b.bchnfb, b.binrfb, ixnera.vh_dmy(coalesce(l.lpdtfb, 0)), b.bbtpfb, b.bbkdfb, b.bklkfb, b.bbkmfb, b.bsakfb,
       ixnera.vh_dmy(b.bavufb), b.btgkfb, b.bvolfb, b.bgumfb, b.bgarfb, b.bathfb, b.benrfb, b.bnnrfb, '00'
     into merke, modellkode, modelltekst, fargekodeutv, fargeutv, fargekodeinv, fargeinnv, utstyr, aarsmodell, vekt, fregdato,
@@ -138,6 +139,7 @@ begin
       left join qs36f."D.BKOD" i on i.xtypfb = 'M' and i.xkeyfb = b.bfkifb
       left join qs36f."D.BSLG" s on s.sregfb = b.bregfb and s.sseqfb = b.bsssfb
       left join qs36f."D.BLAG" l on l.lregfb = b.bregfb and l.lseqfb = b.bslsfb
+      left join ixnera.bil_kmdato k on k.regnr = b.bregfb
     where b.bregfb = rtrim(dtp207cl.regnr);
     if not found then returkode := '51'; end if;
   elsif returkode = '21' then
@@ -149,6 +151,8 @@ begin
       bgarfb = trim(girkasse), bathfb = trim(drivhjul), benrfb = ixnera.vh_num(eierskundenr), bnnrfb = coalesce(nokkelnr, bnnrfb)
     where bregfb = rtrim(dtp207cl.regnr);
     if not found then returkode := '51'; return; end if;
+    insert into ixnera.bil_kmdato values (rtrim(dtp207cl.regnr), ixnera.vh_ymd(kmdato))
+      on conflict on constraint bil_kmdato_pkey do update set dato = excluded.dato;
     update qs36f."D.BLAG" l set llstfb = lagersted, lidtfb = ixnera.vh_ymd(ankommetdato), lrasfb = reservertselger,
       lrtdfb = ixnera.vh_ymd(reservertdato), lfprfb = ixnera.vh_num(forventetpris)
     from qs36f."D.BREG" b where b.bregfb = rtrim(dtp207cl.regnr) and l.lregfb = b.bregfb and l.lseqfb = b.bslsfb;
