@@ -150,6 +150,7 @@ Public Class InventoryTests
         SetPart(server, "SP16-251", "Fjær", "", 800)
         SetStock(server, "SP16-251", 1, 1, "J-02")
         Exec(server, "delete from qs36f.""D.BESTR"" where obnrfv = 9164001 or olevfv = 91601")
+        Exec(server, "delete from ixnera.lagerinngang where bestnr = '9164001'")
         Exec(server, "insert into qs36f.""D.BESTR"" (ovnrfv, obnrfv, obtpfv, odatfv, oantfv, orstfv, olevfv, olnrfv) values " &
              "('SP16-250', 9164001, 'N', 20240201, 10, 10, 91601, 1), ('SP16-251', 9164001, 'N', 20240201, 4, 4, 91601, 1)")
         Exec(server, "delete from ixnera.masterreg_dele")
@@ -173,9 +174,12 @@ Public Class InventoryTests
         Assert.Equal("3", best.Antall)
         Assert.Equal("51", reg.UpdateBestilling(New InventoryManager.AutoInventoryReg.Bestilling With {.Delenr = "SP16-259", .BestNr = "9164001"}, server, True).Trim)
 
+        ' Running the order takes what was received into stock once; the rest stays on order.
         Assert.Equal("00", reg.KjorBestNr("9164001", "F-77", server).Trim)
-        Assert.Equal({12D, 2D}, {Stock(server, "SP16-250"), Stock(server, "SP16-251")})
+        Assert.Equal({0D, 4D}, {Stock(server, "SP16-250"), Stock(server, "SP16-251")})
         Assert.Equal("51", reg.KjorBestNr("9164001", "F-77", server).Trim)
+        Assert.Equal({"SP16-250 Støtdemper 12 0 12", "SP16-251 Fjær 4 3 1"},
+                     reg.HentBestillingsNummer("9164001", server).Select(Function(r) String.Join(" ", r.Take(5).Select(Function(c) c.Trim))))
         Assert.Equal("00", reg.DeleteBestilling("9164001", server))
         Assert.Equal("51", reg.DeleteBestilling("9164001", server))
         Assert.Empty(reg.HentBestillingsNummerList("91601", server))

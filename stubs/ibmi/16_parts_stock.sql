@@ -400,8 +400,8 @@ create or replace function ixnera.dlp027r(bibl text, bestnr text, kode text) ret
   from ixnera.edoslinje e where e.bibliotek = trim(bibl) and e.bestnr = trim(dlp027r.bestnr) order by e.linjenr $$;
 
 -- dlp260R "06": an EDOS order of the dealer, not yet received, becomes receipt lines (its delivered quantities into the
--- user's store) waiting for dlp211R; "00", or "51". dlp261R "06": the same order matched to our purchase order, which
--- dlp212R then receives; "00", or "51" when either is missing.
+-- user's store) waiting for dlp211R; "00", or "51". dlp261R "06": the same order matched to our purchase order, whose
+-- outstanding quantities it books as delivered on receipt lines waiting for dlp212R; "00", or "51" when either is missing.
 create or replace procedure ixnera.dlp260r(inout edosbestnr text, inout forhandlerid text, inout kode text) language plpgsql as $$
 begin
   insert into ixnera.lagerinngang (delenr, lagernr, antall, nettopris, bestnr)
@@ -416,6 +416,10 @@ begin
   update ixnera.edoslinje e set mottatt = true where e.bestnr = trim(dlp261r.edosbestnr) and e.forhandlerid = trim(dlp261r.forhandlerid)
     and not e.mottatt and exists (select from qs36f."D.BESTR" o where o.obnrfv = ixnera.dtp_nr(flexibestnr) and o.okodfv <> 'U');
   kode := case when found then '00' else '51' end;
+  insert into ixnera.lagerinngang (delenr, lagernr, antall, bestnr) select trim(o.ovnrfv), o.olnrfv, o.orstfv, o.obnrfv::text
+  from qs36f."D.BESTR" o where o.obnrfv = ixnera.dtp_nr(flexibestnr) and o.okodfv <> 'U' and o.orstfv > 0 and kode = '00';
+  update qs36f."D.BESTR" set olntfv = olntfv + orstfv, orstfv = 0
+  where obnrfv = ixnera.dtp_nr(flexibestnr) and okodfv <> 'U' and kode = '00';
 end $$;
 
 -- dlp211R "06": posts the user's waiting receipt lines into stock; "00", or "51" when there are none.
@@ -429,16 +433,15 @@ begin
   kode := case when n > 0 then '00' else '51' end;
 end $$;
 
--- dlp212R "06": receives what is outstanding on a purchase order into stock; "00", or "51" when nothing is.
+-- dlp212R "06": posts the receipt lines that dlp209R or dlp261R left waiting for a purchase order into stock; "00", or
+-- "51" when there are none.
 create or replace procedure ixnera.dlp212r(inout bestnr text, inout pakkseddelnr text, inout kode text) language plpgsql as $$
 declare r record; n int := 0;
 begin
-  for r in select o.ovnrfv, o.olnrfv, o.orstfv from qs36f."D.BESTR" o
-      where o.obnrfv = ixnera.dtp_nr(bestnr) and o.okodfv <> 'U' and o.orstfv > 0 loop
-    call ixnera.sp_inn(trim(r.ovnrfv), r.olnrfv, r.orstfv);
+  for r in delete from ixnera.lagerinngang i where i.bestnr = ixnera.dtp_nr(dlp212r.bestnr)::text returning * loop
+    call ixnera.sp_inn(r.delenr, r.lagernr, r.antall);
     n := n + 1;
   end loop;
-  update qs36f."D.BESTR" set olntfv = olntfv + orstfv, orstfv = 0 where obnrfv = ixnera.dtp_nr(bestnr) and okodfv <> 'U';
   kode := case when n > 0 then '00' else '51' end;
 end $$;
 
@@ -494,8 +497,9 @@ call ixnera.dtp_gjennom('dlp254cl', 4);
 
 -- Supplier orders and packing slips. dlp239R: whether net prices may change at goods receipt (the parts master
 -- register's flag, J/N). dlp209R: an order line (part, order): "21" with rest code "E" sets the ordered quantity to p4,
--- otherwise registers p4 as delivered, leaving p7 outstanding under rest code "R" and nothing else, with the expected week
--- from p10; "01" (and after "21") gives text, ordered, outstanding, delivered and week; "00", or "51" without the line.
+-- otherwise registers p4 as delivered, on a receipt line waiting for dlp212R, leaving p7 outstanding under rest code "R"
+-- and nothing else, with the expected week from p10; "01" (and after "21") gives text, ordered, outstanding, delivered and
+-- week; "00", or "51" without the line.
 -- dlp231R "24": deletes an order; "00", or "51". dlp013R: a supplier's orders (number, date, type, lines, store).
 -- dlp006R: an order's lines (18 columns).
 create or replace procedure ixnera.dlp239r(inout nettopriskode text, inout kode text) language plpgsql as $$
@@ -516,6 +520,8 @@ begin
     update qs36f."D.BESTR" set olntfv = olntfv + ixnera.dtp_nr(a[4]),
       orstfv = case when trim(a[6]) = 'R' then ixnera.dtp_nr(a[7]) else 0 end,
       olukfv = coalesce(nullif(ixnera.dtp_nr(a[10]), 0), olukfv) where ovnrfv = nr and obnrfv = b and okodfv <> 'U';
+    insert into ixnera.lagerinngang (delenr, lagernr, antall, bestnr)
+    select nr, o.olnrfv, ixnera.dtp_nr(a[4]), b::text from qs36f."D.BESTR" o where o.ovnrfv = nr and o.obnrfv = b and o.okodfv <> 'U';
   end if;
   select o.*, coalesce(v.vtxtff, '') vtxtff into r from qs36f."D.BESTR" o left join qs36f."D.VARE" v on v.vvnrff = o.ovnrfv
   where o.ovnrfv = nr and o.obnrfv = b and o.okodfv <> 'U';
