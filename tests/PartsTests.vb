@@ -31,15 +31,18 @@ Friend Module PartRows
         Exec(server, "insert into ixnera.delefelt values (?, ?, string_to_array(?, '|'))", nr, lager, String.Join("|", f))
     End Sub
 
-    ''' <summary>The stock list as a print controller runs it (no printer here): begin, pages while more, end.</summary>
+    ''' <summary>The stock list as a print controller runs it (no printer here): begin, pages while more, end.
+    ''' SistSide holds the last page printed.</summary>
     Class Liste
         Inherits Inventory.BeholdningslisteVarer
+        ReadOnly Property SistSide As New Drawing.Bitmap(1100, 850)
         Function SkrivUt() As Integer
             Dim sider = 0
-            Using bilde As New Drawing.Bitmap(1100, 850), g = Drawing.Graphics.FromImage(bilde)
+            Using g = Drawing.Graphics.FromImage(SistSide)
                 OnBeginPrint(New Drawing.Printing.PrintEventArgs)
                 Dim side As Drawing.Printing.PrintPageEventArgs
                 Do
+                    g.Clear(Drawing.Color.White)
                     side = New Drawing.Printing.PrintPageEventArgs(g, New Drawing.Rectangle(0, 0, 1100, 850), New Drawing.Rectangle(0, 0, 1100, 850), DefaultPageSettings)
                     OnPrintPage(side)
                     sider += 1
@@ -47,6 +50,15 @@ Friend Module PartRows
                 OnEndPrint(New Drawing.Printing.PrintEventArgs)
             End Using
             Return sider
+        End Function
+
+        ''' <summary>Whether the last page shows the text at y as the list draws its column headings.</summary>
+        Function Viser(tekst As String, y As Integer) As Boolean
+            Using ventet As New Drawing.Bitmap(1100, 850), g = Drawing.Graphics.FromImage(ventet), f As New Drawing.Font("Arial", 9, Drawing.FontStyle.Bold)
+                g.Clear(Drawing.Color.White)
+                g.DrawString(tekst, f, Drawing.Brushes.Black, 0, y)
+                Return Enumerable.Range(0, 1100 * 25).All(Function(i) ventet.GetPixel(i Mod 1100, y + i \ 1100).ToArgb = SistSide.GetPixel(i Mod 1100, y + i \ 1100).ToArgb)
+            End Using
         End Function
     End Class
 
@@ -138,12 +150,16 @@ Public Class PartsTests
         SetPart(server, "SP16-130", "Bremsekloss", "SPX", 450)
         SetStock(server, "SP16-130", 1, 4, "D-01", 200)
         SetPart(server, "SP16-131", "Bremsekloss bak", "SPX", 350)
-        SetStock(server, "SP16-131", 1, 0, "D-02", 150)
+        SetStock(server, "SP16-131", 1, 0.5D, "D-02", 150)
+        SetPart(server, "SP16-132", "Bremseskive", "SPX", 900)
+        SetStock(server, "SP16-132", 1, 2, "D-03", 612.5D)
         server.Close()
         Dim liste As New Liste With {.ServerAdresse = StandIn.Address, .ServerBrukernavn = StandIn.UserId,
             .ServerPassord = StandIn.Password, .MinBeholdning = "1", .Merke = "SPX"}
-        ' One page of rows (the one part in stock), then the totals page.
+        ' One page of rows (the two parts with at least 1 in stock), then the totals page with their values.
         Assert.Equal(2, liste.SkrivUt())
+        Assert.True(liste.Viser("Selekterte/utskrevede varers verdi etter kostpris:" & vbTab & "2025,00" & vbTab & "Ekskl. mva.", 50))
+        Assert.True(liste.Viser("Selekterte/utskrevede varers verdi etter utsalgspris:" & vbTab & "3600,00" & vbTab & "Ekskl. mva.", 80))
     End Sub
 
     <Fact>

@@ -34,6 +34,8 @@ Public Class BeholdningslisteVarer
     ''' instead of rows.
     ''' </summary>
     Private teller As Integer = 0
+    ' Value at cost and at sale price of the rows printed so far.
+    Private kostVerdi, utsalgVerdi As Decimal
 
     ''' <summary>
     ''' Returns the x where str must start so its measured width ends at locationEndPoint, e.g. end
@@ -61,6 +63,8 @@ Public Class BeholdningslisteVarer
     Private Sub _BeginPrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) Handles MyBase.BeginPrint
         ' Reset here so printing the same document again starts with the column page.
         teller = 0
+        kostVerdi = 0
+        utsalgVerdi = 0
         'Sett p' font og brush
         overskriftFont = New Font("Arial", 12, FontStyle.Bold)
         kolonneFont = New Font("Arial", 9, FontStyle.Bold)
@@ -144,9 +148,9 @@ Public Class BeholdningslisteVarer
         ' Totals page, reached only after the last rows were printed on a page that was not full.
         If teller > 0 Then
             'Skriv ut selekterte/utskrevet varers verdi
-            e.Graphics.DrawString("Selekterte/utskrevede varers verdi etter kostpris:" + vbTab + "1.341.747,39" + vbTab + "Ekskl. mva.", kolonneFont, Brushes.Black, New Point(0, 50))
+            e.Graphics.DrawString("Selekterte/utskrevede varers verdi etter kostpris:" + vbTab + kostVerdi.ToString("0.00") + vbTab + "Ekskl. mva.", kolonneFont, Brushes.Black, New Point(0, 50))
 
-            e.Graphics.DrawString("Selekterte/utskrevede varers verdi etter utsalgspris:" + vbTab + "2.341.747,39" + vbTab + "Ekskl. mva.", kolonneFont, Brushes.Black, New Point(0, 80))
+            e.Graphics.DrawString("Selekterte/utskrevede varers verdi etter utsalgspris:" + vbTab + utsalgVerdi.ToString("0.00") + vbTab + "Ekskl. mva.", kolonneFont, Brushes.Black, New Point(0, 80))
 
         Else
             Dim location1 As PointF = New PointF(0, 30)
@@ -255,6 +259,8 @@ Public Class BeholdningslisteVarer
             ' one sits at y 785.
             While (rdr.Read())
                 teller += 1
+                kostVerdi += rdr.Item("kostpris") * rdr.Item("beholdning")
+                utsalgVerdi += rdr.Item("utsalgspris") * rdr.Item("beholdning")
                 e.Graphics.DrawString(rdr.Item("varenr").ToString.Trim, linjeFont, Brushes.Black, location1)
                 e.Graphics.DrawString(rdr.Item("tekst").ToString.Trim, linjeFont, Brushes.Black, location2)
                 e.Graphics.DrawString(rdr.Item("lokalisering").ToString.Trim, linjeFont, Brushes.Black, location3)
