@@ -15,11 +15,12 @@ Public Class CalendarTests
              "11:30,12:00,11:30,12:00,11:30,12:00,11:30,12:00,0,0,0,0,0,0}")
     End Sub
 
-    ' Employees 901-904 with an empty schedule and no absences.
+    ' Employees 901-904 with an empty schedule, no absences and no clockings.
     Private Shared Function Staff(server As Server) As Server
         Exec(server, "delete from tidrdta.dtia001 where aansft::text in ('901','902','903','904')")
         Exec(server, "delete from tidrdta.dtiq001 where qansft between 901 and 904")
         Exec(server, "delete from tidrdta.dtiu001 where uansft between 901 and 904")
+        Exec(server, "delete from tidrdta.dtds001 where sansft between 901 and 904")
         For Each m In {({"901", "Ola Mekaniker", "5", "", "5001"}), ({"902", "Kari Mekaniker", "12", "", "0"}),
                        ({"903", "Per Sluttet", "5", "U", "5001"}), ({"904", "Lise Kontor", "901", "", "0"})}
             Exec(server, "insert into tidrdta.dtia001 (aansft, anvnft, aavdft, akodft, aaonft) values (?,?,?,?,?)", m(0), m(1), m(2), m(3), m(4))
@@ -100,7 +101,7 @@ Public Class CalendarTests
         Dim server = Staff(Connect())
         Assert.Equal("20", Away("901", Day, 8, 12, "S").Save(server))
         Assert.Equal("20", Away("902", Day, 8, 16, "F", Day.AddDays(5)).Save(server))
-        Assert.Equal({"0001-01-01", "2030-03-20"}, Enumerable.Range(901, 2).Select(Function(m) CStr(Scalar(server, "select urtdft::text from tidrdta.dtiu001 where uansft=?", m))))
+        Assert.Equal({"2030-03-15", "2030-03-20"}, Enumerable.Range(901, 2).Select(Function(m) CStr(Scalar(server, "select urtdft::text from tidrdta.dtiu001 where uansft=?", m))))
         Assert.Equal("20", Away("901", Day, 8, 12, "S").Delete(server))
         ' Deleting it again finds nothing.
         Assert.Equal("51", Away("901", Day, 8, 12, "S").Delete(server))
@@ -112,11 +113,15 @@ Public Class CalendarTests
     Public Sub WJ_J5_IsAMechanicAbsentOnADate()
         Dim server = Staff(Connect())
         Away("902", Day, 8, 16, "F", Day.AddDays(5)).Save(server)
+        Away("901", Day.AddDays(1), 9, 11, "S").Save(server)
         Dim a = Absence.CheckAbsenceOnDate("902", Day.AddDays(2), server)
         Assert.Equal({"902", "F", "2", "Kurs F"}, {a.MecId.ToString, a.Absencetype.Trim, a.Recurringtype, a.ShortDescription.Trim})
         Assert.Equal({Day, Day.AddDays(5)}, {a.AbsenceDate, a.RecurringToDate})
         Assert.Equal({8, 16}, {a.FromTime.Hour, a.ToTime.Hour})
-        ' The day after the period, and another mechanic, find nothing.
+        ' A day absence is found on its day.
+        a = Absence.CheckAbsenceOnDate("901", Day.AddDays(1), server)
+        Assert.Equal({"901", "S", "1", "9"}, {a.MecId.ToString, a.Absencetype.Trim, a.Recurringtype, a.FromTime.Hour.ToString})
+        ' The day after the period or the day, and another mechanic, find nothing.
         Assert.Null(Absence.CheckAbsenceOnDate("902", Day.AddDays(6), server).MecId)
         Assert.Null(Absence.CheckAbsenceOnDate("901", Day.AddDays(2), server).MecId)
         server.Close()
@@ -204,9 +209,15 @@ Public Class CalendarTests
     <Fact>
     Public Sub WJ_J12_StampOutAMechanicsJobs()
         Dim server = Staff(Connect())
+        Dim t As New Tidreg.Tidreg
+        t.StempleInn("5001", "901", "RE", "F", "5", Nothing, server)
+        t.StempleInn("5002", "901", "RE", "F", "5", Nothing, server)
+        Dim clockedIn = Function() Tidreg.Tidreg.InnstempledeMekanikere(server).Where(Function(m) m.mekanikerid = "901").Select(Function(m) m.ordrenr)
         Dim mec As New Mechanic("Ola", "901")
+        mec.StampOutJobs(server, "5002")
+        Assert.Equal({"5001"}, clockedIn())
         mec.StampOutJobs(server)
-        mec.StampOutJobs(server, "5001")
+        Assert.Empty(clockedIn())
         server.Close()
     End Sub
 
@@ -269,7 +280,14 @@ Public Class CalendarTests
     <Fact>
     Public Sub WJ_J15_ChangeAJournalsArrivalTime()
         Dim server = Connect()
-        Assert.Equal("21", OrderJournal.EndreInntidspunktOrdre("5001", "15/03/2030", "08:30", server))
+        Dim oj As New OrderJournal With {.Customer = New Customer.Customer With {.ID = "990042"}, .InDate = Day,
+            .InTime = New Date(1, 1, 1, 8, 30, 0), .NoOutDate = True}
+        Assert.True(oj.Save(server) And oj.TransferToOrder(server))
+        Assert.Equal("00", OrderJournal.EndreInntidspunktOrdre(oj.OrderId, "18/03/2030", "10:15", server))
+        Dim back As New OrderJournal
+        Assert.True(back.Load(oj.JournalId, server))
+        Assert.Equal("18.03.2030 10:15", back.InDate.ToString("dd.MM.yyyy") & " " & back.InTime.ToString("HH\:mm"))
+        Assert.Equal("51", OrderJournal.EndreInntidspunktOrdre("9915999", "18/03/2030", "10:15", server))
         server.Close()
     End Sub
 End Class
