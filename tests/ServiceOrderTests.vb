@@ -109,8 +109,8 @@ Public Class ServiceOrderTests
         Kunde(s, 909037, "Historikk Betaler")
         Kunde(s, 909137, "Historikk Bruker")
         Dim felt = "status = 'F', betaler = 909037, fakturanr = ?, fakturadato = ?, km = '12345', fakturatype = 'K', layout = '01', selgernr = '001', brukerkode = 'LORDEVAN'"
-        Ordre(s, 9037100, 909137, "ZZ37001", felt, 703701, "2024-05-02")
-        Ordre(s, 9037200, 909137, "ZZ37001", felt, 703702, "2024-06-01")
+        Ordre(s, 9037100, 909137, "ZZ37001", felt, 703701, 20240502)
+        Ordre(s, 9037200, 909137, "ZZ37001", felt, 703702, 20240601)
         Ordre(s, 9037300, 909137, "ZZ37001", "")
         Linje(s, 9037100, 1, "TXT", "Service")
         Linje(s, 9037100, 2, "BLD", "Motorolje", "OL1", 2, 100)
@@ -129,12 +129,8 @@ Public Class ServiceOrderTests
         Assert.Equal(2, ServiceOrder.SalesHistory(False, "ZZ37001", s).Tables(0).Rows.Count)
         Assert.Equal(4, ServiceOrder.SalesHistory(True, "ZZ37001", s).Tables(0).Rows.Count)
         Assert.Empty(ServiceOrder.HentFakturaHistorikk("ZZ37999", s))
-        ' The text search reads the invoiced heads and lines (GHHD/GHDT).
-        Exec(s, "delete from qs36f.""D.GHHD"" where pon2fg = 9037100")
-        Exec(s, "delete from qs36f.""D.GHDT"" where qon2fg = 9037100")
-        Exec(s, "insert into qs36f.""D.GHHD"" (pon2fg, pfdtfg, pfnrfg, pkmsfg, pitpfg, pcnrfg) values (9037100, 20240502, 703701, 12345, 'K', 909037)")
-        Exec(s, "insert into qs36f.""D.GHDT"" (qon2fg, qtx2fg, qvnrfg, qltpfg) values (9037100, 'Motorolje 5W30', 'OL1', 'BLD'), (9037100, 'Vask', '', 'TXT')")
-        Dim found = ServiceOrder.OrderDetailsTextSearch("olje 5w", s).Single
+        ' The text search reads the invoiced orders' heads and lines (GHHD/GHDT).
+        Dim found = ServiceOrder.OrderDetailsTextSearch("motorolj", s).Single
         Assert.Equal({"9037100", "20240502", "703701", "12345", "909037"}, {found.ordrenr, found.fakturadato, found.fakturanr, found.km, found.betaler})
         Assert.Empty(ServiceOrder.OrderDetailsTextSearch("ingen slik tekst 37", s))
         s.Close()
@@ -209,7 +205,7 @@ Public Class ServiceOrderDataLineTests
         d.UpdateTextDataLine(s, "9040100", "1", "", ServiceOrderDataLine.TextLineType.TXFCanDelete, LineVisibility.OnInvoiceAndOrder, "Endret", False)
         Assert.Equal({"1", "TXF", "Endret", "05"}, {d.DataLinenr, d.LineType, d.Text67, d.OperationCodenr})
         d.DeleteTextDataLine(s, "9040100", "2", "", ServiceOrderDataLine.TextLineType.TXTCanEditAndDelete)
-        Assert.Equal("true", Felt(s, 9040100, 2, "slettet"))
+        Assert.Equal("U", Felt(s, 9040100, 2, "slettet"))
         ' An offer's line is read back from the offer (WO-G13).
         Exec(s, "delete from ixnera.ordrelinje where ordrenr = 904001")
         Exec(s, "delete from ixnera.tilbud where tilbudsnr = 904001")

@@ -109,8 +109,8 @@ Public Class VehicleHistoryTests
         Dim server = Connect()
         Kunde(server, 927001, "Faktura Kunde")
         Dim felt = "status = 'F', fakturanr = ?, fakturadato = ?, km = ?"
-        Ordre(server, 727101, 927001, "VHJ27A1", felt, 727001, "2024-03-05", "45000")
-        Ordre(server, 727102, 927001, "VHJ27A1", felt, 727002, "2024-06-10", "52000")
+        Ordre(server, 727101, 927001, "VHJ27A1", felt, 727001, 20240305, "45000")
+        Ordre(server, 727102, 927001, "VHJ27A1", felt, 727002, 20240610, "52000")
         Linje(server, 727101, 1, "TXT", "Service", "", 1, 1800)
         Linje(server, 727101, 2, "BLD", "Olje")
         Linje(server, 727102, 1, "TXT", "Dekkskift", "", 1, 400)

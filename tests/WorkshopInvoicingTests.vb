@@ -34,7 +34,7 @@ Public Class WorkshopInvoicingTests
     Public Sub IN_J24_InvoiceLogSaveAndLoad()
         Dim s = Connect()
         Prepare(s, 920024)
-        Ordre(s, 9202400, 920024, "", "status = 'F', fakturanr = 9202401, fakturadato = '1999-03-16'")
+        Ordre(s, 9202400, 920024, "", "status = 'F', fakturanr = 9202401, fakturadato = 19990316")
         Exec(s, "delete from ixnera.fakturalogg where fakturanr in ('9202401', '9202402')")
         Call New FakturaLog With {.Avdeling = "V", .Lagernr = "01", .Fakturanr = "9202401", .Kundenr = "920024", .EpostAdresse = "kari@example.no", .Type = "E"}.Save(s)
         Call New FakturaLog With {.Avdeling = "V", .Lagernr = "01", .Fakturanr = "9202402", .Kundenr = "920024", .EpostAdresse = "per@example.no", .Type = "P"}.Save(s)
@@ -114,7 +114,7 @@ Public Class WorkshopInvoicingTests
     <Fact>
     Public Sub IN_J27_InvoiceDetails()
         Dim s = Prepare(Connect(), 920028)
-        Ordre(s, 9202800, 920028, "IN12345", "ordredato = '1999-03-15', regnrbeskrivelse = 'Toyota Corolla'")
+        Ordre(s, 9202800, 920028, "IN12345", "ordredato = 19990315, regnrbeskrivelse = 'Toyota Corolla'")
         Linjer(s, 9202800)
         Dim vfi = VerkstedRutiner.HentFakturaInfo("9202800", s)
         Assert.Equal({"9202800", "15/03/1999", "3651,00", "A", "IN12345", "Toyota Corolla", "920028", "Faktura Kunde 920028", "00"},
@@ -185,7 +185,7 @@ Public Class WorkshopInvoicingTests
     <Fact>
     Public Sub IN_J29_InvoiceCopyAndTestInvoice()
         Dim s = Prepare(Connect(), 920032)
-        Ordre(s, 9203200, 920032, "IN12347", "status = 'F', fakturanr = 9203201, fakturadato = '1999-03-16', forfallsdato = '1999-03-30'")
+        Ordre(s, 9203200, 920032, "IN12347", "status = 'F', fakturanr = 9203201, fakturadato = 19990316, forfallsdato = '1999-03-30'")
         Linjer(s, 9203200)
         Dagbok(s, 9203202, 9203200, 920032)
         Ordre(s, 9203203, 920032, "IN12347", "")

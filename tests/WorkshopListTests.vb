@@ -17,8 +17,8 @@ Public Class WorkshopListTests
         For Each t In {"GHHD", "GHEAD"}
             Dim nr = If(t = "GHHD", 9203400, 9203410)
             Exec(s, "insert into qs36f.""D." & t & """ (pon2fg, pfdtfg, podtfg, pfnrfg, pregfg) values (?, ?, 19990502, ?, 'IN34000')", nr, If(t = "GHHD", 19990510, 0), If(t = "GHHD", 9203401, 0))
-            Exec(s, "insert into qs36f.""D." & If(t = "GHHD", "GHDT", "GDET") & """ (qon2fg, qantfg, qlevfg, qrstfg, qvnrfg, qbelfg, qlsmfg, qrabfg, qntifg, qsknfg, qtx2fg, qrecfg, qtdtfg) " &
-                 "values (?, 3, 2, 1, ?, 200, 360, 10, 150, 'V1', 'Bremsekloss', 'D', 19990505)", nr, If(t = "GHHD", "GV1", "GV2"))
+            Exec(s, "insert into qs36f.""D." & If(t = "GHHD", "GHDT", "GDET") & """ (qon2fg, qantfg, qlevfg, qrstfg, qvnrfg, qbelfg, qrabfg, qntifg, qsknfg, qtx2fg, qrecfg, qtdtfg) " &
+                 "values (?, 3, 2, 1, ?, 200, 10, 150, 'V1', 'Bremsekloss', 'D', 19990505)", nr, If(t = "GHHD", "GV1", "GV2"))
         Next
         For Each t In {"DHHD", "DHEAD"}
             Dim nr = If(t = "DHHD", 9203420, 9203430)

@@ -28,7 +28,7 @@ Public Class WorkshopOrderLineTests
         Assert.False(items(3).Permit.CanEdit)
         Assert.True(items(1).Permit.CanEdit And items(1).Permit.CanDelete)
         ' The hidden *BELOP line was deleted on the server.
-        Assert.True(CBool(Scalar(s, "select slettet from ixnera.ordrelinje where ordrenr = 9011100 and datalinjenr = 4")))
+        Assert.Equal("U", Scalar(s, "select slettet from ixnera.ordrelinje where ordrenr = 9011100 and datalinjenr = 4"))
         Assert.Equal(5, Lines(s, "9011100").Count)
         Assert.Empty(Lines(s, "9011999"))
         s.Close()

@@ -13,18 +13,21 @@ Friend Module WorkshopOrderRows
         Exec(s, "insert into qs36f.""D.RESK"" (rktofr, rnvnfr) values (?, ?)", kundenr, navn)
     End Sub
 
-    ''' <summary>An order; sett is an optional "col = ?, ..." list for the values that follow.</summary>
+    ''' <summary>An order (in place of any order of that number); sett is an optional "col = ?, ..." list for the values that follow.</summary>
     Sub Ordre(s As Iseries.Server, ordrenr As Integer, kundenr As Integer, regnr As String, sett As String, ParamArray verdier() As Object)
+        Exec(s, "delete from ixnera.ordrelinje where ordrenr = ? and tilbud = ''", ordrenr)
+        Exec(s, "delete from ixnera.ordre where ordrenr = ?", ordrenr)
         Exec(s, "insert into ixnera.ordre (ordrenr, kundenr, betaler, regnr) values (?, ?, ?, ?)", ordrenr, kundenr, kundenr, regnr)
         If sett <> "" Then Exec(s, "update ixnera.ordre set " & sett & " where ordrenr = " & ordrenr, verdier)
     End Sub
 
-    ''' <summary>A line at sequence 10 x its data line number.</summary>
+    ''' <summary>A line at sequence 10 x its data line number, kept with its order (GDET, or GHDT when invoiced).</summary>
     Sub Linje(s As Iseries.Server, ordrenr As Integer, dl As Integer, type As String, tekst As String, Optional delenr As String = "",
               Optional antall As Decimal = 1, Optional pris As Decimal = 0, Optional mva As String = "", Optional skaffe As String = "",
               Optional rest As Decimal = 0, Optional tilbud As String = "")
-        Exec(s, "insert into ixnera.ordrelinje (ordrenr, tilbud, datalinjenr, sekvensnr, linjetype, tekst, delenr, antall, pris, mvakode, skaffekode, antallrestnotert) values (?,?,?,?,?,?,?,?,?,?,?,?)",
-             ordrenr, tilbud, dl, dl * 10, type, tekst, delenr, antall, pris, mva, skaffe, rest)
+        Exec(s, "insert into ixnera.ordrelinje (ordrenr, tilbud, datalinjenr, sekvensnr, linjetype, tekst, delenr, antall, pris, mvakode, skaffekode, antallrestnotert, status) " &
+             "values (?,?,?,?,?,?,?,?,?,?,?,?,coalesce((select status from ixnera.ordre where ordrenr = ? and ? = ''), 'A'))",
+             ordrenr, tilbud, dl, dl * 10, type, tekst, delenr, antall, pris, mva, skaffe, rest, ordrenr, tilbud)
     End Sub
 End Module
 
@@ -115,7 +118,7 @@ Public Class WorkshopOrderTests
     Public Sub WO_J5_J6_J7_OrderStatusSaveAndReopen()
         Dim s = Connect()
         Kunde(s, 909005, "Stine Status")
-        Ordre(s, 9005100, 909005, "ZZ50001", "ordredato = '2024-02-01', delestatus = '2', rekvisisjonsstatus = 'R'")
+        Ordre(s, 9005100, 909005, "ZZ50001", "ordredato = 20240201, delestatus = '2', rekvisisjonsstatus = 'R'")
         Ordre(s, 9005200, 909005, "ZZ50002", "status = 'F', fakturanr = 700005")
         Linje(s, 9005100, 1, "BLB", "Arbeid", antall:=2, pris:=450)
         Dim w As New WorkshopOrder
@@ -263,8 +266,6 @@ Public Class WorkshopOrderTests
                      {inv.Ordernr, inv.Invoicetype, inv.Cost, inv.Terminaldate, inv.Regnr, inv.Payerscustid, inv.Payersname, inv.Orderstatus})
         Assert.Equal("Personbil", inv.RegnrDescription)
         Assert.Null(OrderInvoice("9026999", s).Ordernr)
-        Exec(s, "delete from qs36f.""D.GHEAD"" where pon2fg = 9026100")
-        Exec(s, "insert into qs36f.""D.GHEAD"" (pon2fg) values (9026100)")
         SettBetalingstype("9026100", "K", s)
         Assert.Equal("K", Scalar(s, "select pek1fg from qs36f.""D.GHEAD"" where pon2fg = 9026100"))
         s.Close()

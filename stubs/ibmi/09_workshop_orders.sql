@@ -1,6 +1,7 @@
 -- Stand-in for the IBM i programs of workshop orders: order lists and status, order lines (part, price, text, time lines), header operations and offers.
--- Host tables the code names are declared additively (GHEAD, DSIT001, RESK, BREG). ixnera.ordre, ordrelinje, tidlinje,
--- tilbud, ordrelas, linjesperre, miljoavgift and deloperasjon are this stand-in's own keeping for what the programs store.
+-- Host tables the code names are declared additively (DSIT001, RESK, BREG); the orders and their lines are kept in the
+-- host's order files GHEAD, GHHD, GDET and GHDT (below). ixnera.tidlinje, tilbud, ordrelas, linjesperre, miljoavgift
+-- and deloperasjon are this stand-in's own keeping for what the programs store.
 -- Values come as text: numbers with a decimal comma or point (blank = 0), dates as dd/mm/yyyy, d.m.yyyy, yyyy-mm-dd or
 -- yyyymmdd; amounts go back with two decimals and a comma, dates as dd/mm/yyyy.
 
@@ -21,10 +22,13 @@ exception when others then return null;
 end $$;
 create or replace function ixnera.wo_dag(d date) returns text language sql immutable as $$
   select coalesce(to_char(d, 'DD/MM/YYYY'), '') $$;
+-- The host's dates: a yyyymmdd number (0 none) as dd/mm/yyyy, and a date as that number.
+create or replace function ixnera.wo_dag(n numeric) returns text language sql immutable as $$
+  select ixnera.wo_dag(to_date(nullif(n, 0)::text, 'YYYYMMDD')) $$;
+create or replace function ixnera.wo_ymd(d date) returns numeric language sql immutable as $$
+  select to_char(d, 'YYYYMMDD')::numeric $$;
 
 -- Host tables.
-create table if not exists qs36f."D.GHEAD" (pon2fg numeric(7) not null default 0);
-alter table qs36f."D.GHEAD" add column if not exists pek1fg char(1) not null default '';
 create table if not exists dagvdta.dsit001 (tdnrfs numeric(7) not null default 0);
 alter table dagvdta.dsit001 add column if not exists ton2fs numeric(7) not null default 0;
 create table if not exists qs36f."D.RESK" (rktofr numeric(6) not null default 0);
@@ -33,31 +37,64 @@ create table if not exists qs36f."D.BREG" (bregfb char(10) not null default '');
 alter table qs36f."D.BREG" add column if not exists bmrkfb char(15) not null default '',
   add column if not exists bmkdfb char(15) not null default '', add column if not exists bchnfb char(20) not null default '';
 
--- An order (status A open, F invoiced). Order numbers end in a two-digit sub-order part.
-create table ixnera.ordre (ordrenr numeric(7) primary key, kundenr numeric(6) not null default 0,
-  betaler numeric(6) not null default 0, regnr text not null default '', regnrbeskrivelse text not null default '',
-  leiebilregnr text not null default '', status text not null default 'A', delestatus text not null default '',
+-- The host's workshop order files are the one store of the orders: the heads of open orders in GHEAD and of invoiced
+-- ones in GHHD, their lines in GDET and GHDT. They are partitions of one head table and one line table, so that an
+-- order invoiced (status F) moves with its lines from GHEAD/GDET to GHHD/GHDT. Host columns: order (pon2fg/qon2fg),
+-- deleted U (pkodfg/qkodfg), order and invoice date yyyymmdd, invoice number, regnr, payer, invoice type, layout,
+-- seller, user code, km, payment type (pek1fg); a line's amount, delivered, back-ordered, part, price, discount,
+-- net price, sales channel, text, line type, record D (a part line), line date and line sum (delivered x price less
+-- discount). The other columns are the order programs' own keeping. ixnera.ordre and ixnera.ordrelinje are the
+-- programs' names for the columns; an order's status is A open or F invoiced. Order numbers end in a two-digit
+-- sub-order part. The lines of an offer (tilbud A, ordrenr = the offer's number) are kept in ixnera.tilbudslinje.
+create table ixnera.ordrehode (pon2fg numeric(7) not null default 0, pkodfg char(1) not null default '',
+  podtfg numeric(8) not null default to_char(current_date, 'YYYYMMDD')::numeric, pfdtfg numeric(8) not null default 0,
+  pfnrfg numeric(7) not null default 0, pregfg char(10) not null default '', pcnrfg numeric(6) not null default 0,
+  pitpfg char(2) not null default '', pftpfg char(2) not null default '', psnrfg char(3) not null default '',
+  pbkdfg char(10) not null default '', pkmsfg numeric(7) not null default 0, pek1fg char(1) not null default '',
+  status text not null default 'A', kundenr numeric(6) not null default 0, regnrbeskrivelse text not null default '',
+  leiebilregnr text not null default '', delestatus text not null default '',
   delestatus_b text not null default '', tidstatus text not null default '', tidstatus_tidr text not null default '',
   rekvisisjonsstatus text not null default '', anmstatus text not null default '', anmbruker text not null default '',
   ankstatus text not null default '', eiendom text not null default '', intern text not null default '',
   beskrivelse text not null default '', inndato date not null default current_date,
-  innkl time not null default '00:00', utdato date, utkl time, ordredato date not null default current_date,
-  booket timestamp not null default '0001-01-01', fakturatype text not null default '', fakturadato date,
-  forfallsdato date, forfallstid text not null default '', fakturanr numeric(7) not null default 0,
-  kreditnota numeric(7) not null default 0, nyordre numeric(7) not null default 0, km text not null default '',
-  salgskanal text not null default '', selgernr text not null default '', lagernr text not null default '',
-  smsbelop text not null default '', sms text not null default '');
--- The lines of an order (tilbud '') or of an offer (tilbud 'A', ordrenr = offer number). A deleted line stays, marked.
-create table ixnera.ordrelinje (ordrenr numeric(7) not null, tilbud text not null default '', datalinjenr int not null,
-  sekvensnr int not null default 0, linjetype text not null default '', kunpaafaktura text not null default '',
-  tekst text not null default '', erstatttxt text not null default '', skaffekode text not null default '',
-  delenr text not null default '', deleprioritet text not null default '', antall numeric(11, 2) not null default 0,
-  antalllevert numeric(11, 2) not null default 0, antallrestnotert numeric(11, 2) not null default 0,
-  bestillingskode text not null default '', restkode text not null default '', rabatt numeric(5, 2) not null default 0,
-  pris numeric(11, 2) not null default 0, salgskanal text not null default '', mvakode text not null default '',
-  enhet text not null default '', lagernr text not null default '', opkode text not null default '',
-  opnr text not null default '', programinfo text not null default '', programdata text not null default '',
-  slettet boolean not null default false, primary key (ordrenr, tilbud, datalinjenr));
+  innkl time not null default '00:00', utdato date, utkl time, booket timestamp not null default '0001-01-01',
+  forfallsdato date, forfallstid text not null default '', kreditnota numeric(7) not null default 0,
+  nyordre numeric(7) not null default 0, salgskanal text not null default '', lagernr text not null default '',
+  smsbelop text not null default '', sms text not null default '', makspris text not null default '',
+  egenandel text not null default '', mvakode text not null default '', jobbtype text not null default '',
+  avdeling text not null default '') partition by list (status);
+create table qs36f."D.GHEAD" partition of ixnera.ordrehode for values in ('A');
+create table qs36f."D.GHHD" partition of ixnera.ordrehode (status default 'F') for values in ('F');
+create view ixnera.ordre as select pon2fg ordrenr, kundenr, pcnrfg betaler, pregfg regnr, regnrbeskrivelse, leiebilregnr,
+  status, delestatus, delestatus_b, tidstatus, tidstatus_tidr, rekvisisjonsstatus, anmstatus, anmbruker, ankstatus,
+  eiendom, intern, beskrivelse, inndato, innkl, utdato, utkl, podtfg ordredato, booket, pitpfg fakturatype,
+  pfdtfg fakturadato, forfallsdato, forfallstid, pfnrfg fakturanr, kreditnota, nyordre, pkmsfg km, salgskanal,
+  psnrfg selgernr, lagernr, smsbelop, sms, makspris, egenandel, pftpfg layout, mvakode, jobbtype, avdeling,
+  pbkdfg brukerkode from ixnera.ordrehode;
+-- A deleted line stays, marked (slettet U).
+create table ixnera.ordredetalj (qon2fg numeric(7) not null default 0, qkodfg char(1) not null default '',
+  qantfg numeric(9, 2) not null default 0, qlevfg numeric(9, 2) not null default 0, qrstfg numeric(9, 2) not null default 0,
+  qvnrfg char(15) not null default '', qbelfg numeric(11, 2) not null default 0, qrabfg numeric(5, 2) not null default 0,
+  qntifg numeric(11, 2) not null default 0, qsknfg char(2) not null default '', qtx2fg varchar(67) not null default '',
+  qtxtfg char(30) not null default '', qltpfg char(3) not null default '', qrecfg char(1) not null default '',
+  qdprfg char(1) not null default '', qtdtfg numeric(8) not null default to_char(current_date, 'YYYYMMDD')::numeric,
+  qtotfg numeric(11, 2) not null default 0,
+  qlsmfg numeric(11, 2) not null generated always as (round(qlevfg * qbelfg * (1 - qrabfg / 100), 2)) stored,
+  status text not null default 'A', tilbud text not null default '', datalinjenr int not null default 0,
+  sekvensnr int not null default 0, kunpaafaktura text not null default '', erstatttxt text not null default '',
+  skaffekode text not null default '', deleprioritet text not null default '', bestillingskode text not null default '',
+  restkode text not null default '', mvakode text not null default '', enhet text not null default '',
+  lagernr text not null default '', opkode text not null default '', opnr text not null default '',
+  programinfo text not null default '', programdata text not null default '', varegruppe text not null default '')
+  partition by list ((tilbud || status));
+create table qs36f."D.GDET" partition of ixnera.ordredetalj for values in ('A');
+create table qs36f."D.GHDT" partition of ixnera.ordredetalj (status default 'F') for values in ('F');
+create table ixnera.tilbudslinje partition of ixnera.ordredetalj for values in ('AA');
+create view ixnera.ordrelinje as select qon2fg ordrenr, tilbud, datalinjenr, sekvensnr, qltpfg linjetype, kunpaafaktura,
+  qtx2fg tekst, erstatttxt, skaffekode, qvnrfg delenr, deleprioritet, qantfg antall, qlevfg antalllevert,
+  qrstfg antallrestnotert, bestillingskode, restkode, qrabfg rabatt, qbelfg pris, qsknfg salgskanal, mvakode, enhet, lagernr,
+  opkode, opnr, programinfo, programdata, qkodfg slettet, qntifg nettopris, varegruppe, status, qrecfg
+  from ixnera.ordredetalj;
 -- Mechanic time on a data line of an order.
 create table ixnera.tidlinje (ordrenr numeric(7), datalinjenr int, sekvensnr int, linjetype text not null default '',
   mekanikernr text not null default '', mekanikertekst text not null default '', timer_effektiv numeric(7, 2) not null default 0,
@@ -87,11 +124,11 @@ begin
   select coalesce(max(x.datalinjenr), 0) + 1 into dl from ixnera.ordrelinje x where x.ordrenr = o and x.tilbud = t;
   if s > 0 then
     update ixnera.ordrelinje x set sekvensnr = x.sekvensnr + 1
-    where x.ordrenr = o and x.tilbud = t and not x.slettet and x.sekvensnr >= s
-      and exists (select from ixnera.ordrelinje y where y.ordrenr = o and y.tilbud = t and not y.slettet and y.sekvensnr = s);
+    where x.ordrenr = o and x.tilbud = t and x.slettet = '' and x.sekvensnr >= s
+      and exists (select from ixnera.ordrelinje y where y.ordrenr = o and y.tilbud = t and y.slettet = '' and y.sekvensnr = s);
     sq := s;
   else
-    select coalesce(max(x.sekvensnr), 0) + 1 into sq from ixnera.ordrelinje x where x.ordrenr = o and x.tilbud = t and not x.slettet;
+    select coalesce(max(x.sekvensnr), 0) + 1 into sq from ixnera.ordrelinje x where x.ordrenr = o and x.tilbud = t and x.slettet = '';
   end if;
 end $$;
 create or replace function ixnera.wo_belop(l ixnera.ordrelinje) returns numeric language sql immutable as $$
@@ -110,7 +147,7 @@ create or replace function ixnera.dtp025r(ordrenr text, tilbud text) returns tab
     case when l.linjetype like 'T%' then '' else ixnera.wo_tall(l.antall) || ' x ' || ixnera.wo_tall(l.pris) end,
     l.opnr, l.salgskanal
   from ixnera.ordrelinje l
-  where l.ordrenr = ixnera.wo_nr($1) and l.tilbud = upper(trim(coalesce($2, ''))) and not l.slettet
+  where l.ordrenr = ixnera.wo_nr($1) and l.tilbud = upper(trim(coalesce($2, ''))) and l.slettet = ''
   order by l.sekvensnr, l.datalinjenr $$;
 
 -- dtp217CL: one line by its data line number ("01"), or ("21") the line saved with the values sent; "51" when there is none.
@@ -123,7 +160,7 @@ create or replace procedure ixnera.dtp217cl(inout ordrenr text, inout datalinjen
 declare l ixnera.ordrelinje;
 begin
   select * into l from ixnera.ordrelinje x where x.ordrenr = ixnera.wo_nr(ordrenr)
-    and x.tilbud = upper(trim(coalesce(tilbud, ''))) and x.datalinjenr = ixnera.wo_nr(datalinjenr) and not x.slettet;
+    and x.tilbud = upper(trim(coalesce(tilbud, ''))) and x.datalinjenr = ixnera.wo_nr(datalinjenr) and x.slettet = '';
   if not found then retkode := '51'; return; end if;
   if trim(coalesce(behkode, '')) = '21' then
     update ixnera.ordrelinje x set linjetype = coalesce(nullif(trim(linjetype), ''), x.linjetype),
@@ -164,20 +201,20 @@ begin
     n := ixnera.wo_ny_linje(o, t, ixnera.wo_nr(sekvensnr)::int);
     insert into ixnera.ordrelinje (ordrenr, tilbud, datalinjenr, sekvensnr, linjetype, kunpaafaktura, skaffekode, delenr,
       antall, antalllevert, antallrestnotert, bestillingskode, restkode, rabatt, pris, tekst, salgskanal, mvakode, enhet,
-      lagernr, programinfo)
+      lagernr, programinfo, qrecfg)
     values (o, t, n.dl, n.sq, trim(linjetype), trim(coalesce(kunpaafaktura, '')), trim(coalesce(skaffekode, '')),
       trim(delenummer), coalesce(nullif(ixnera.wo_nr(antall), 0), 1), ixnera.wo_nr(antalllevert), ixnera.wo_nr(antallrestnotert),
       trim(coalesce(bestillingskode, '')), trim(coalesce(restkode, '')), ixnera.wo_nr(rabatt), ixnera.wo_nr(pris),
       left(trim(coalesce(deletekst, '')), 48), trim(coalesce(salgskanal, '')), trim(coalesce(momskode, '')),
-      trim(coalesce(enhetsbetegnelse, '')), trim(coalesce(lagernr, '')), trim(coalesce(programinfo, '')))
+      trim(coalesce(enhetsbetegnelse, '')), trim(coalesce(lagernr, '')), trim(coalesce(programinfo, '')), 'D')
     returning * into l;
     m := (select a.avgiftdelenr from ixnera.miljoavgift a where a.delenr = l.delenr);
   elsif b in ('21', '23') then
     select * into l from ixnera.ordrelinje x where x.ordrenr = o and x.tilbud = t and x.datalinjenr = ixnera.wo_nr(datalinjenr);
     if not found then retkode := '51'; return; end if;
-    if l.slettet then retkode := '56'; return; end if;
+    if l.slettet <> '' then retkode := '56'; return; end if;
     if b = '23' then
-      update ixnera.ordrelinje x set slettet = true where x.ordrenr = o and x.tilbud = t and x.datalinjenr = l.datalinjenr;
+      update ixnera.ordrelinje x set slettet = 'U' where x.ordrenr = o and x.tilbud = t and x.datalinjenr = l.datalinjenr;
       retkode := '00'; return;
     end if;
     update ixnera.ordrelinje x set linjetype = coalesce(nullif(trim(linjetype), ''), x.linjetype),
@@ -232,9 +269,9 @@ begin
   elsif b in ('21', '23') then
     select * into l from ixnera.ordrelinje x where x.ordrenr = o and x.tilbud = t and x.datalinjenr = ixnera.wo_nr(datalinjenr);
     if not found then returkode := '51'; return; end if;
-    if l.slettet then returkode := '56'; return; end if;
+    if l.slettet <> '' then returkode := '56'; return; end if;
     if b = '23' then
-      update ixnera.ordrelinje x set slettet = true where x.ordrenr = o and x.tilbud = t and x.datalinjenr = l.datalinjenr;
+      update ixnera.ordrelinje x set slettet = 'U' where x.ordrenr = o and x.tilbud = t and x.datalinjenr = l.datalinjenr;
       returkode := '00'; return;
     end if;
     update ixnera.ordrelinje x set linjetype = coalesce(nullif(trim(linjetype), ''), x.linjetype),
@@ -273,9 +310,9 @@ begin
   elsif b in ('21', '23') then
     select * into l from ixnera.ordrelinje x where x.ordrenr = o and x.tilbud = t and x.datalinjenr = ixnera.wo_nr(datalinjenr);
     if not found then returkode := '51'; return; end if;
-    if l.slettet then returkode := '56'; return; end if;
+    if l.slettet <> '' then returkode := '56'; return; end if;
     if b = '23' then
-      update ixnera.ordrelinje x set slettet = true where x.ordrenr = o and x.tilbud = t and x.datalinjenr = l.datalinjenr;
+      update ixnera.ordrelinje x set slettet = 'U' where x.ordrenr = o and x.tilbud = t and x.datalinjenr = l.datalinjenr;
       returkode := '00'; return;
     end if;
     update ixnera.ordrelinje x set linjetype = coalesce(nullif(trim(linjetype), ''), x.linjetype),
@@ -298,12 +335,12 @@ declare o numeric := ixnera.wo_nr(ordrenr); t text := upper(trim(coalesce(tilbud
   f numeric := ixnera.wo_nr(fralinje); e numeric := ixnera.wo_nr(etterline);
   ti numeric := greatest(ixnera.wo_nr(fralinje), ixnera.wo_nr(tillinje));
 begin
-  if not exists (select from ixnera.ordrelinje x where x.ordrenr = o and x.tilbud = t and not x.slettet
+  if not exists (select from ixnera.ordrelinje x where x.ordrenr = o and x.tilbud = t and x.slettet = ''
                  and x.sekvensnr between f and ti) then retur := '51'; return; end if;
   update ixnera.ordrelinje x set sekvensnr = y.ny from (
     select z.datalinjenr, row_number() over (order by case when z.sekvensnr between f and ti then e + 0.5 else z.sekvensnr end,
       z.sekvensnr) ny
-    from ixnera.ordrelinje z where z.ordrenr = o and z.tilbud = t and not z.slettet) y
+    from ixnera.ordrelinje z where z.ordrenr = o and z.tilbud = t and z.slettet = '') y
   where x.ordrenr = o and x.tilbud = t and x.datalinjenr = y.datalinjenr;
   retur := '00';
 end $$;
@@ -318,10 +355,10 @@ create or replace procedure ixnera.dtp278r(inout fraordre text, inout fralinje t
 declare l ixnera.ordrelinje; o numeric := ixnera.wo_nr(tilordre); n record;
 begin
   select * into l from ixnera.ordrelinje x where x.ordrenr = ixnera.wo_nr(fraordre) and x.tilbud = ''
-    and x.sekvensnr = ixnera.wo_nr(fralinje) and not x.slettet order by x.datalinjenr limit 1;
+    and x.sekvensnr = ixnera.wo_nr(fralinje) and x.slettet = '' order by x.datalinjenr limit 1;
   if not found or not ixnera.wo_finnes(o, '') then retur := '51'; return; end if;
   if upper(trim(coalesce(flyttkode, ''))) = 'F' then
-    update ixnera.ordrelinje x set slettet = true where x.ordrenr = l.ordrenr and x.tilbud = '' and x.datalinjenr = l.datalinjenr;
+    update ixnera.ordrelinje x set slettet = 'U' where x.ordrenr = l.ordrenr and x.tilbud = '' and x.datalinjenr = l.datalinjenr;
   end if;
   n := ixnera.wo_ny_linje(o, '', ixnera.wo_nr(tillinje)::int);
   l.ordrenr := o; l.datalinjenr := n.dl; l.sekvensnr := n.sq;
@@ -351,7 +388,7 @@ begin
   select * into l from ixnera.ordrelinje x where x.ordrenr = ixnera.wo_nr(ordrenr)
     and x.tilbud = upper(trim(coalesce(tilbudskode, ''))) and x.datalinjenr = ixnera.wo_nr(datalinjenr);
   if not found then retur := '51'; return; end if;
-  if l.slettet then retur := '56'; return; end if;
+  if l.slettet <> '' then retur := '56'; return; end if;
   update ixnera.ordrelinje x set salgskanal = trim(coalesce(salgskanal, '')), mvakode = trim(coalesce(mva, ''))
   where x.ordrenr = l.ordrenr and x.tilbud = l.tilbud and x.datalinjenr = l.datalinjenr;
   retur := '00';
@@ -394,7 +431,7 @@ declare o numeric := ixnera.wo_nr(ordrenr); d int := ixnera.wo_nr(datalinjenr); 
   b text := trim(coalesce(behandlingskode, '')); k text := '01';
 begin
   if b = '22' then
-    if not exists (select from ixnera.ordrelinje x where x.ordrenr = o and x.tilbud = '' and x.datalinjenr = d and not x.slettet)
+    if not exists (select from ixnera.ordrelinje x where x.ordrenr = o and x.tilbud = '' and x.datalinjenr = d and x.slettet = '')
       then returkode := '51'; return; end if;
     select coalesce(max(x.sekvensnr), 0) + 1 into s from ixnera.tidlinje x where x.ordrenr = o and x.datalinjenr = d;
   elsif b in ('21', '23') then
@@ -437,7 +474,7 @@ begin
     coalesce(sum(ixnera.wo_belop(l)) filter (where l.delenr <> ''), 0) deler,
     coalesce(sum(ixnera.wo_belop(l)) filter (where l.delenr <> '' and l.skaffekode = 'B'), 0) bnetto,
     coalesce(sum(ixnera.wo_belop(l)) filter (where l.delenr <> '' and l.skaffekode = 'B' and l.mvakode <> '0'), 0) bgrunnlag
-  into s from ixnera.ordrelinje l where l.ordrenr = o and l.tilbud = t and not l.slettet;
+  into s from ixnera.ordrelinje l where l.ordrenr = o and l.tilbud = t and l.slettet = '';
   nettobelop := ixnera.wo_tall(s.netto); mvagrunnlag := ixnera.wo_tall(s.grunnlag);
   faktiskmvagrunnlag := mvagrunnlag; mvabelop := ixnera.wo_tall(round(s.grunnlag * 0.25, 2));
   totalbelop := ixnera.wo_tall(round(s.netto + s.grunnlag * 0.25));
@@ -459,7 +496,7 @@ language sql stable as $$
     o.delestatus, o.anmstatus, o.anmbruker, o.ankstatus, ixnera.wo_dag(o.ordredato), coalesce(b.bmrkfb, ''),
     coalesce(b.bmkdfb, ''), '', '', coalesce(r.rnvnfr, ''), case when $3 then o.fakturanr::text else o.leiebilregnr end,
     (select ixnera.wo_tall(sum(ixnera.wo_belop(l))) from ixnera.ordrelinje l where l.ordrenr = o.ordrenr and l.tilbud = ''
-       and not l.slettet),
+       and l.slettet = ''),
     o.betaler::text, o.fakturatype, o.selgernr, coalesce(u.navn, ''), o.salgskanal, o.booket::date, o.booket::time, ''
   from ixnera.ordre o left join qs36f."D.RESK" r on r.rktofr = o.kundenr
     left join qs36f."D.BREG" b on trim(b.bregfb) = o.regnr left join ixnera.brukere u on u.selgernr = o.selgernr and o.selgernr <> ''
@@ -523,9 +560,9 @@ begin
     foreach v in array array[ordredato, fakturadato, forfallsdato] loop
       if trim(coalesce(v, '')) <> '' and ixnera.wo_dato(v) is null then returcode := '61'; return; end if;
     end loop;
-    update ixnera.ordre x set ordredato = coalesce(ixnera.wo_dato(ordredato), x.ordredato),
+    update ixnera.ordre x set ordredato = coalesce(ixnera.wo_ymd(ixnera.wo_dato(ordredato)), x.ordredato),
       fakturatype = coalesce(nullif(trim(fakturatype), ''), x.fakturatype),
-      fakturadato = coalesce(ixnera.wo_dato(fakturadato), x.fakturadato),
+      fakturadato = coalesce(ixnera.wo_ymd(ixnera.wo_dato(fakturadato)), x.fakturadato),
       forfallsdato = coalesce(ixnera.wo_dato(forfallsdato), x.forfallsdato),
       forfallstid = coalesce(nullif(trim(forfallstid), ''), x.forfallstid), regnr = coalesce(nullif(trim(regnr), ''), x.regnr),
       regnrbeskrivelse = coalesce(nullif(trim(regnrbeskrivelse), ''), x.regnrbeskrivelse),
@@ -534,12 +571,13 @@ begin
     where x.ordrenr = o returning * into h;
   elsif k = '09' then
     if h.status <> 'F' then returcode := '53'; return; end if;
-    update ixnera.ordre x set status = 'A', fakturanr = 0, fakturadato = null where x.ordrenr = o returning * into h;
+    update ixnera.ordre x set status = 'A', fakturanr = 0, fakturadato = 0 where x.ordrenr = o returning * into h;
+    update ixnera.ordrelinje x set status = 'A' where x.ordrenr = o and x.tilbud = '';
   end if;
   ordrestatus := h.status; delestatusa := h.delestatus; delestatusb := h.delestatus_b; tidstatustid := h.tidstatus;
   tidstatustidr := h.tidstatus_tidr; rekvisisjonsstatus := h.rekvisisjonsstatus;
   belop := (select ixnera.wo_tall(sum(ixnera.wo_belop(l))) from ixnera.ordrelinje l where l.ordrenr = o and l.tilbud = ''
-            and not l.slettet);
+            and l.slettet = '');
   ordredato := ixnera.wo_dag(h.ordredato); fakturatype := h.fakturatype; fakturadato := ixnera.wo_dag(h.fakturadato);
   forfallsdato := ixnera.wo_dag(h.forfallsdato); forfallstid := h.forfallstid; regnr := h.regnr;
   regnrbeskrivelse := h.regnrbeskrivelse; betalerskundenr := h.betaler;
@@ -566,13 +604,13 @@ end $$;
 
 -- dtp074r: the order's text lines.
 create or replace function ixnera.dtp074r(ordrenr text, ant_lin text) returns table (tekstlinje text) language sql stable as $$
-  select l.tekst from ixnera.ordrelinje l where l.ordrenr = ixnera.wo_nr($1) and l.tilbud = '' and not l.slettet
+  select l.tekst from ixnera.ordrelinje l where l.ordrenr = ixnera.wo_nr($1) and l.tilbud = '' and l.slettet = ''
     and l.linjetype like 'TX%' order by l.sekvensnr $$;
 -- dtp045R: the order's parts: part number, text, amount, delivered.
 create or replace function ixnera.dtp045r(ordrenr text) returns table (delenr text, tekst text, antall text, levert text)
 language sql stable as $$
   select l.delenr, l.tekst, ixnera.wo_tall(l.antall), ixnera.wo_tall(l.antalllevert) from ixnera.ordrelinje l
-  where l.ordrenr = ixnera.wo_nr($1) and l.tilbud = '' and not l.slettet and l.delenr <> '' order by l.sekvensnr $$;
+  where l.ordrenr = ixnera.wo_nr($1) and l.tilbud = '' and l.slettet = '' and l.delenr <> '' order by l.sekvensnr $$;
 -- dtp245R: "01" reads the order's parts status, any other code sets it. "51" when there is no order.
 create or replace procedure ixnera.dtp245r(inout ordrenr text, inout kode text) language plpgsql as $$
 #variable_conflict use_variable
@@ -599,7 +637,7 @@ begin
   if not ixnera.wo_finnes(o, '') then kode := '51'; return; end if;
   if trim(coalesce(kode, '')) = '21' then
     if trim(coalesce(km, '')) !~ '^\d+$' then kode := '61'; return; end if;
-    update ixnera.ordre x set km = trim(km) where x.ordrenr = o;
+    update ixnera.ordre x set km = trim(km)::numeric where x.ordrenr = o;
   end if;
   km := (select x.km from ixnera.ordre x where x.ordrenr = o); kode := '00';
 end $$;
@@ -611,7 +649,7 @@ begin
   if not ixnera.wo_finnes(o, '') then returkode := '51'; return; end if;
   if trim(coalesce(returkode, '')) = '21' then
     if ixnera.wo_dato(ordredato) is null then returkode := '61'; return; end if;
-    update ixnera.ordre x set ordredato = ixnera.wo_dato(ordredato) where x.ordrenr = o;
+    update ixnera.ordre x set ordredato = ixnera.wo_ymd(ixnera.wo_dato(ordredato)) where x.ordrenr = o;
   end if;
   ordredato := (select ixnera.wo_dag(x.ordredato) from ixnera.ordre x where x.ordrenr = o); returkode := '00';
 end $$;
@@ -642,7 +680,7 @@ begin
   if not found then returkode := '51'; return; end if;
   ordredato := ixnera.wo_dag(h.ordredato); ordrestatus := h.status; fakturatype := h.fakturatype;
   belop := (select ixnera.wo_tall(sum(ixnera.wo_belop(l))) from ixnera.ordrelinje l where l.ordrenr = h.ordrenr
-            and l.tilbud = '' and not l.slettet);
+            and l.tilbud = '' and l.slettet = '');
   fakturadato := ixnera.wo_dag(h.fakturadato); forfallsdato := ixnera.wo_dag(h.forfallsdato); forfallstid := h.forfallstid;
   regnr := h.regnr; regnrbeskrivelse := h.regnrbeskrivelse; betalerskundenr := h.betaler;
   betalersnavn := coalesce((select r.rnvnfr from qs36f."D.RESK" r where r.rktofr = h.betaler), ''); returkode := '00';
@@ -667,7 +705,7 @@ declare o numeric := ixnera.wo_nr(ordrenr); t text := upper(trim(coalesce(tilbud
 begin
   if not ixnera.wo_finnes(o, t) then returkode := '51'; return; end if;
   if t = '' and (select x.status from ixnera.ordre x where x.ordrenr = o) = 'F' then returkode := '53'; return; end if;
-  returkode := case when exists (select from ixnera.ordrelinje l where l.ordrenr = o and l.tilbud = t and not l.slettet
+  returkode := case when exists (select from ixnera.ordrelinje l where l.ordrenr = o and l.tilbud = t and l.slettet = ''
     and l.delenr <> '') then '01' else '00' end;
   delete from ixnera.ordrelinje l where l.ordrenr = o and l.tilbud = t;
   if t = 'A' then delete from ixnera.tilbud x where x.tilbudsnr = o;
@@ -685,20 +723,15 @@ begin
   k := ixnera.wo_nytt_ordrenr();
   select coalesce(max(x.fakturanr), 0) + 1 into f from ixnera.ordre x;
   insert into ixnera.ordre (ordrenr, kundenr, betaler, regnr, status, fakturatype, fakturadato, fakturanr)
-  values (k, h.kundenr, h.betaler, h.regnr, 'F', h.fakturatype, current_date, f);
-  insert into ixnera.ordrelinje select k, l.tilbud, l.datalinjenr, l.sekvensnr, l.linjetype, l.kunpaafaktura, l.tekst,
-    l.erstatttxt, l.skaffekode, l.delenr, l.deleprioritet, -l.antall, l.antalllevert, l.antallrestnotert, l.bestillingskode,
-    l.restkode, l.rabatt, l.pris, l.salgskanal, l.mvakode, l.enhet, l.lagernr, l.opkode, l.opnr, l.programinfo,
-    l.programdata, l.slettet
-  from ixnera.ordrelinje l where l.ordrenr = h.ordrenr and l.tilbud = '';
+  values (k, h.kundenr, h.betaler, h.regnr, 'F', h.fakturatype, ixnera.wo_ymd(current_date), f);
+  insert into ixnera.ordrelinje select (jsonb_populate_record(l, jsonb_build_object('ordrenr', k, 'antall', -l.antall,
+    'antalllevert', -l.antalllevert))).* from ixnera.ordrelinje l where l.ordrenr = h.ordrenr and l.tilbud = '';
   if upper(trim(coalesce(kode, ''))) = 'D' then
     n := k + 100;
     insert into ixnera.ordre (ordrenr, kundenr, betaler, regnr, regnrbeskrivelse, fakturatype)
     values (n, h.kundenr, h.betaler, h.regnr, h.regnrbeskrivelse, h.fakturatype);
-    insert into ixnera.ordrelinje select n, l.tilbud, l.datalinjenr, l.sekvensnr, l.linjetype, l.kunpaafaktura, l.tekst,
-      l.erstatttxt, l.skaffekode, l.delenr, l.deleprioritet, l.antall, 0, 0, l.bestillingskode, l.restkode, l.rabatt, l.pris,
-      l.salgskanal, l.mvakode, l.enhet, l.lagernr, l.opkode, l.opnr, l.programinfo, l.programdata, l.slettet
-    from ixnera.ordrelinje l where l.ordrenr = h.ordrenr and l.tilbud = '';
+    insert into ixnera.ordrelinje select (jsonb_populate_record(l, jsonb_build_object('ordrenr', n, 'antalllevert', 0,
+      'antallrestnotert', 0, 'status', 'A'))).* from ixnera.ordrelinje l where l.ordrenr = h.ordrenr and l.tilbud = '';
   end if;
   update ixnera.ordre x set kreditnota = k, nyordre = n where x.ordrenr = h.ordrenr;
   behkode := '00';
@@ -731,7 +764,7 @@ begin
   if not ixnera.wo_finnes(o, '') then returkode := '51'; return; end if;
   select case when count(distinct l.mvakode) > 1 then '65' else '00' end,
     case when bool_or(l.antallrestnotert > 0) then '71' else '00' end into returkodemva, returkoderest
-  from ixnera.ordrelinje l where l.ordrenr = o and l.tilbud = '' and not l.slettet;
+  from ixnera.ordrelinje l where l.ordrenr = o and l.tilbud = '' and l.slettet = '';
   returkode := '00';
 end $$;
 -- dtp276r: the order's regnr, user (customer) and payer ("51" no order).
@@ -775,7 +808,7 @@ create or replace function ixnera.dtp046r(kundenr text, regnr text) returns tabl
 -- dtp059r: an offer's lines for print (line type and text), with "N" without the B parts.
 create or replace function ixnera.dtp059r(tilbudsnr text, utskriftskode text) returns table (linje text) language sql stable as $$
   select l.linjetype || ' ' || l.tekst from ixnera.ordrelinje l
-  where l.ordrenr = ixnera.wo_nr($1) and l.tilbud = 'A' and not l.slettet
+  where l.ordrenr = ixnera.wo_nr($1) and l.tilbud = 'A' and l.slettet = ''
     and not (upper(trim(coalesce($2, ''))) = 'N' and l.delenr <> '' and l.skaffekode = 'B')
   order by l.sekvensnr $$;
 -- dtp244CL: makes an order of an offer: the offer's customer, regnr and lines; the offer's journal gets the order
@@ -789,10 +822,7 @@ begin
   if t.ordrenr <> 0 then ordrenr := t.ordrenr; retur := '52'; return; end if;
   o := ixnera.wo_nytt_ordrenr();
   insert into ixnera.ordre (ordrenr, kundenr, betaler, regnr) values (o, t.kundenr, t.kundenr, t.regnr);
-  insert into ixnera.ordrelinje select o, '', l.datalinjenr, l.sekvensnr, l.linjetype, l.kunpaafaktura, l.tekst,
-    l.erstatttxt, l.skaffekode, l.delenr, l.deleprioritet, l.antall, l.antalllevert, l.antallrestnotert, l.bestillingskode,
-    l.restkode, l.rabatt, l.pris, l.salgskanal, l.mvakode, l.enhet, l.lagernr, l.opkode, l.opnr, l.programinfo,
-    l.programdata, l.slettet
+  insert into ixnera.ordrelinje select (jsonb_populate_record(l, jsonb_build_object('ordrenr', o, 'tilbud', ''))).*
   from ixnera.ordrelinje l where l.ordrenr = t.tilbudsnr and l.tilbud = 'A';
   update ixnera.tilbud x set status = 'O', ordrenr = o where x.tilbudsnr = t.tilbudsnr;
   if t.dagboknr <> 0 then

@@ -1,39 +1,23 @@
 -- Stand-in for the IBM i programs of workshop orders part 2: service-order part lines and history, line objects, sub-orders, VAT transfer and waiting orders.
--- Builds on 09_workshop_orders.sql (ixnera.ordre, ordrelinje and the wo_* helpers). The sub-order values, the lines' net
--- price and product group are kept on those tables; ixnera.mvaflytting (as in 20_workshop_invoicing.sql) keeps moved VAT.
+-- Builds on 09_workshop_orders.sql (the orders in GHEAD/GHHD and their lines in GDET/GHDT, as ixnera.ordre and
+-- ordrelinje, and the wo_* helpers), which keeps the sub-order values and the lines' net price and product group too;
+-- ixnera.mvaflytting (as in 20_workshop_invoicing.sql) keeps moved VAT.
 
--- This stand-in's own keeping, added to part 1's tables.
-alter table ixnera.ordrelinje add column if not exists nettopris numeric(11, 2) not null default 0,
-  add column if not exists varegruppe text not null default '';
-alter table ixnera.ordre add column if not exists makspris text not null default '',
-  add column if not exists egenandel text not null default '', add column if not exists layout text not null default '',
-  add column if not exists mvakode text not null default '', add column if not exists jobbtype text not null default '',
-  add column if not exists avdeling text not null default '', add column if not exists brukerkode text not null default '';
 create table if not exists ixnera.mvaflytting (fraordre numeric(7) primary key, tilordre numeric(7) not null,
   momsbelop numeric(11, 2) not null default 0);
 
--- Host tables: waiting orders, and the invoiced heads and lines that the text search reads.
+-- Host tables: waiting orders.
 create table if not exists dagvdta.dsio001 (odnrfs numeric(7) not null default 0);
 alter table dagvdta.dsio001 add column if not exists ostsfs char(1) not null default '',
   add column if not exists oknrfs numeric(6) not null default 0, add column if not exists oseqfs numeric(5) not null default 0,
   add column if not exists otxtfs char(60) not null default '', add column if not exists oregfs char(10) not null default '',
   add column if not exists oon2fs numeric(7) not null default 0, add column if not exists ood1fs date not null default '0001-01-01',
   add column if not exists ook1fs time not null default '00:00';
-create table if not exists qs36f."D.GHHD" (pon2fg numeric(7) not null default 0);
-alter table qs36f."D.GHHD" add column if not exists pfdtfg numeric(8) not null default 0,
-  add column if not exists pfnrfg numeric(7) not null default 0, add column if not exists pkmsfg numeric(7) not null default 0,
-  add column if not exists pitpfg char(2) not null default '', add column if not exists pftpfg char(2) not null default '',
-  add column if not exists pcnrfg numeric(6) not null default 0, add column if not exists psnrfg char(3) not null default '',
-  add column if not exists pbkdfg char(10) not null default '';
-create table if not exists qs36f."D.GHDT" (qon2fg numeric(7) not null default 0);
-alter table qs36f."D.GHDT" add column if not exists qtx2fg char(30) not null default '',
-  add column if not exists qvnrfg char(15) not null default '', add column if not exists qtxtfg char(30) not null default '',
-  add column if not exists qltpfg char(3) not null default '', add column if not exists qtotfg numeric(11, 2) not null default 0;
 
 -- An order's net sum and VAT (25 % on lines whose VAT code is not 0), as dtp292R counts them.
 create or replace function ixnera.wo_sum(o numeric, out netto numeric, out mva numeric) language sql stable as $$
   select coalesce(sum(ixnera.wo_belop(l)), 0), round(coalesce(sum(ixnera.wo_belop(l)) filter (where l.mvakode <> '0'), 0) * 0.25, 2)
-  from ixnera.ordrelinje l where l.ordrenr = o and l.tilbud = '' and not l.slettet $$;
+  from ixnera.ordrelinje l where l.ordrenr = o and l.tilbud = '' and l.slettet = '' $$;
 
 -- dtp219CL with 18 slots (no delivered, back-ordered, order and rest codes, no program info/data): as the 24-slot one.
 create or replace procedure ixnera.dtp219cl(inout ordrenr text, inout datalinjenr text, inout sekvensnr text,
@@ -70,7 +54,7 @@ create or replace function ixnera.dtp0371r(o text, t text) returns table (ordren
     l.bestillingskode, l.deleprioritet, '', '', '', ixnera.wo_tall(l.nettopris), l.varegruppe, l.kunpaafaktura,
     ixnera.wo_tall(round(l.pris * (1 - l.rabatt / 100), 2))
   from ixnera.ordrelinje l left join ixnera.ordre h on h.ordrenr = l.ordrenr and l.tilbud = ''
-  where l.ordrenr = ixnera.wo_nr($1) and l.tilbud = upper(trim(coalesce($2, ''))) and not l.slettet and l.delenr <> ''
+  where l.ordrenr = ixnera.wo_nr($1) and l.tilbud = upper(trim(coalesce($2, ''))) and l.slettet = '' and l.delenr <> ''
   order by l.sekvensnr $$;
 
 -- Invoice history of the invoiced orders: per order (newest invoice first) a "P" row, then its lines' text and type;
@@ -83,14 +67,14 @@ create or replace function ixnera.wo_historikk(r text, f numeric, k numeric, hod
   select ixnera.wo_dag(h.fakturadato), h.fakturanr::text, h.km, h.fakturatype, ixnera.wo_tall(round(s.netto + s.mva)),
     h.layout, h.ordrenr::text, x.tekst, x.linjetype, h.betaler::text, h.selgernr, h.brukerkode,
     coalesce((select string_agg(distinct l.opkode, ' ') from ixnera.ordrelinje l where l.ordrenr = h.ordrenr
-              and l.tilbud = '' and not l.slettet and l.opkode <> ''), ''),
+              and l.tilbud = '' and l.slettet = '' and l.opkode <> ''), ''),
     h.kundenr::text, coalesce(b.rnvnfr::text, ''), coalesce(u.rnvnfr::text, ''), h.regnr
   from ixnera.ordre h cross join ixnera.wo_sum(h.ordrenr) s
     left join qs36f."D.RESK" b on b.rktofr = h.betaler left join qs36f."D.RESK" u on u.rktofr = h.kundenr
     cross join lateral (select '' tekst, 'P' linjetype, -1 n
                         union all
                         select l.tekst, l.linjetype, l.sekvensnr from ixnera.ordrelinje l
-                        where l.ordrenr = h.ordrenr and l.tilbud = '' and not l.slettet and not $4) x
+                        where l.ordrenr = h.ordrenr and l.tilbud = '' and l.slettet = '' and not $4) x
   where h.status = 'F' and ($1 is null or h.regnr = trim($1)) and ($2 is null or h.fakturanr = $2)
     and ($3 is null or $3 in (h.kundenr, h.betaler))
   order by h.fakturadato desc, h.fakturanr desc, x.n $$;
@@ -120,11 +104,11 @@ declare k text := trim(coalesce(returkode, '')); t text := case when k in ('11',
 begin
   if k in ('21', '31') then
     update ixnera.ordrelinje x set nettopris = ixnera.wo_nr(nettopris), varegruppe = trim(coalesce(varegruppe, ''))
-    where x.ordrenr = ixnera.wo_nr(ordrenr) and x.tilbud = t and x.datalinjenr = ixnera.wo_nr(datalinjenr) and not x.slettet
+    where x.ordrenr = ixnera.wo_nr(ordrenr) and x.tilbud = t and x.datalinjenr = ixnera.wo_nr(datalinjenr) and x.slettet = ''
     returning * into l;
   else
     select * into l from ixnera.ordrelinje x where x.ordrenr = ixnera.wo_nr(ordrenr) and x.tilbud = t
-      and x.datalinjenr = ixnera.wo_nr(datalinjenr) and not x.slettet;
+      and x.datalinjenr = ixnera.wo_nr(datalinjenr) and x.slettet = '';
   end if;
   nettopris := case when l.ordrenr is null then '' else ixnera.wo_tall(l.nettopris) end; varegruppe := coalesce(l.varegruppe, '');
   returkode := case when l.ordrenr is null then '51' else '00' end;

@@ -216,7 +216,8 @@ language sql as $$
 
 -- dtp210cl: the journal. Return code "01" reads journal p1 ("00", or "51" when there is none);
 -- "22" (or no number) creates one and hands its number back in p1; "21" and any other action
--- update it, "23" also giving it an order number (p14). A blank order number keeps the stored
+-- update it, "23" also making its workshop order (GHEAD, 09_workshop_orders.sql: the next order number, in p14, with
+-- the user, payer and regnr) where it has none. A blank order number keeps the stored
 -- one; a blank user or payer customer (p17, p18) is the customer (p2); a blank sales rep (p29)
 -- is the signed-on user's.
 create procedure ixnera.dtp210cl(inout dagboknr text, inout kundenr text, inout regnr text, inout inndato text,
@@ -253,10 +254,14 @@ begin
     ordrenr := coalesce(v[13], '');
   end if;
   if returkode = '23' and ixnera.dtp_nr(ordrenr) = 0 then
-    select (coalesce(max(ixnera.dtp_nr(d.f[13])), 0) + 1)::text into ordrenr from ixnera.dagbok d;
+    ordrenr := ixnera.wo_nytt_ordrenr();
   end if;
   if ixnera.dtp_nr(brkundenr) = 0 then brkundenr := kundenr; end if;
   if ixnera.dtp_nr(betkundenr) = 0 then betkundenr := kundenr; end if;
+  if returkode = '23' and not ixnera.wo_finnes(ixnera.dtp_nr(ordrenr), '') then
+    insert into ixnera.ordre (ordrenr, kundenr, betaler, regnr)
+    values (ixnera.dtp_nr(ordrenr), ixnera.dtp_nr(brkundenr), ixnera.dtp_nr(betkundenr), left(trim(coalesce(regnr, '')), 10));
+  end if;
   if trim(coalesce(selgernr, '')) = '' then
     select b.selgernr into selgernr from ixnera.brukere b where b.brukerid = upper(current_user);
   end if;

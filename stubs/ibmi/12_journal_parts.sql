@@ -37,12 +37,7 @@ create table if not exists qs36f."D.GOPR" (okodfg char(1) not null default '', o
   oid1fg char(1) not null default '', osorfg char(2) not null default '', ortdfg numeric(3) not null default 0,
   ofprfg char(11) not null default '', otprfg char(11) not null default '', ottkfg char(15) not null default '',
   oid2fg char(1) not null default '', osnwfg numeric(5) not null default 0, okatfg char(10) not null default '');
--- Workshop order heads: pkodfg 'U' deleted, pfnrfg the invoice number (0 while unsettled).
-create table if not exists qs36f."D.GHEAD" (pon2fg numeric(7) not null default 0);
-alter table qs36f."D.GHEAD" add column if not exists pkodfg char(1) not null default '',
-  add column if not exists podtfg numeric(8) not null default 0, add column if not exists pfdtfg numeric(8) not null default 0,
-  add column if not exists pfnrfg numeric(7) not null default 0, add column if not exists pregfg char(10) not null default '',
-  add column if not exists psnrfg char(3) not null default '', add column if not exists pitpfg char(2) not null default '';
+-- Workshop order heads (GHEAD, 09_workshop_orders.sql): pkodfg 'U' deleted, pfnrfg the invoice number (0 while unsettled).
 -- Parts, stock per store, customer back orders and purchase orders.
 create table if not exists qs36f."D.VARE" (vvnrff char(20) not null default '');
 alter table qs36f."D.VARE" add column if not exists vtxtff char(30) not null default '',

@@ -35,20 +35,6 @@ select pg_temp.vh_cols('qs36f."D.BHST"', 'char(2)', 'htkdfb'), pg_temp.vh_cols('
   pg_temp.vh_cols('qs36f."D.BHST"', 'numeric(3,0)', 'hsnlfb hsnsfb'), pg_temp.vh_cols('qs36f."D.BHST"', 'numeric(7,0)', 'hrecfb'),
   pg_temp.vh_cols('qs36f."D.BHST"', 'char(30)', 'hbmmfb'), pg_temp.vh_cols('qs36f."D.BHST"', 'numeric(6,0)', 'hbtkfb');
 
--- Workshop order heads (GHEAD, open) and invoice heads and lines (GHHD, GHDT), for dtp063r.
-create table if not exists qs36f."D.GHEAD" (pon2fg numeric(7,0) not null default 0);
-create table if not exists qs36f."D.GHHD" (pon2fg numeric(7,0) not null default 0);
-select pg_temp.vh_cols(t, 'numeric(7,0)', 'pfnrfg pkmsfg'), pg_temp.vh_cols(t, 'numeric(8,0)', 'pfdtfg'),
-  pg_temp.vh_cols(t, 'numeric(6,0)', 'pknrfg pcnrfg'), pg_temp.vh_cols(t, 'char(1)', 'pitpfg pftpfg pstsfg'),
-  pg_temp.vh_cols(t, 'char(3)', 'psnrfg pbkdfg'), pg_temp.vh_cols(t, 'char(10)', 'pregfg'), pg_temp.vh_cols(t, 'numeric(11,2)', 'ptotfg')
-from unnest(array['qs36f."D.GHEAD"', 'qs36f."D.GHHD"']) t;
-alter table qs36f."D.GHEAD" add column if not exists podtfg date not null default current_date,
-  add column if not exists poklfg time(0) not null default localtime(0);
-create table if not exists qs36f."D.GHDT" (qon2fg numeric(7,0) not null default 0);
-select pg_temp.vh_cols('qs36f."D.GHDT"', 'numeric(3,0)', 'qseqfg'), pg_temp.vh_cols('qs36f."D.GHDT"', 'char(30)', 'qtxtfg qtx2fg'),
-  pg_temp.vh_cols('qs36f."D.GHDT"', 'char(15)', 'qvnrfg'), pg_temp.vh_cols('qs36f."D.GHDT"', 'char(1)', 'qltpfg'),
-  pg_temp.vh_cols('qs36f."D.GHDT"', 'numeric(11,2)', 'qtotfg');
-
 -- This stand-in's own keeping: the PKK marked on a workshop order (dtp230cl), campaign codes (dtp330r) and the
 -- next-service info with its twenty free fields (dbp224R).
 create table if not exists ixnera.pkkordre (regnr char(10) not null, ordrenr char(10) not null, primary key (regnr, ordrenr));

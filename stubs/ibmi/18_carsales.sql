@@ -75,7 +75,7 @@ begin
   if not found then return; end if;
   return query values ('Arbeidsordre ' || o.ordrenr), ('Kunde: ' || o.kundenr || ' ' || trim(o.navn)),
     ('Regnr: ' || o.regnr || ' ' || o.regnrbeskrivelse), (''), (o.beskrivelse), (''), (strek);
-  for l in select * from ixnera.ordrelinje x where x.ordrenr = o.ordrenr and x.tilbud = '' and not x.slettet
+  for l in select * from ixnera.ordrelinje x where x.ordrenr = o.ordrenr and x.tilbud = '' and x.slettet = ''
            order by x.sekvensnr, x.datalinjenr loop
     if l.opkode <> '' then linje := '  *Operasjon'; return next; end if;
     linje := rpad(l.tekst, 40) || case when l.linjetype like 'T%' then ''

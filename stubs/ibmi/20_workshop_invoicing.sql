@@ -1,5 +1,6 @@
 -- Stand-in for the IBM i programs and tables of workshop invoicing, workshop lists and printouts (issue 20, IN-J24 to IN-J39).
--- Builds on the workshop orders of 09_workshop_orders.sql (ixnera.ordre, ordrelinje, wo_* helpers, dtp292r's sums).
+-- Builds on the workshop orders of 09_workshop_orders.sql (GHEAD/GHHD and GDET/GHDT as ixnera.ordre and ordrelinje,
+-- wo_* helpers, dtp292r's sums).
 -- ixnera.betaler_overstyrt, fakturalogg, mvaflytting and rapportvalg are this stand-in's own keeping.
 set client_min_messages = warning;
 \o /dev/null
@@ -14,7 +15,7 @@ create or replace function ixnera.iv_ymd(s text) returns numeric language sql im
 -- A KID: the digits with a MOD10 (Luhn) check digit.
 
 -- Host tables: the journal's creation date, the offers' journal, the workshop price list, parts, sales channels and the
--- invoiced (GHHD/GHDT, DHHD/DHDT) and open (GHEAD/GDET, DHEAD/DDET) heads and lines of workshop and parts orders.
+-- invoiced (DHHD/DHDT) and open (DHEAD/DDET) heads and lines of parts orders (the workshop's are in 09_workshop_orders.sql).
 create table if not exists dagvdta.dsit001 (tdnrfs numeric(7) not null default 0);
 alter table dagvdta.dsit001 add column if not exists tknrfs numeric(6) not null default 0,
   add column if not exists tregfs char(10) not null default '', add column if not exists tsn1fs char(3) not null default '',
@@ -41,22 +42,10 @@ begin
       case when typ like 'char%' then '''''' else '0' end);
   end loop;
 end $$;
-create table if not exists qs36f."D.GHHD" (pon2fg numeric(7) not null default 0);
-create table if not exists qs36f."D.GHEAD" (pon2fg numeric(7) not null default 0);
-create table if not exists qs36f."D.GHDT" (qon2fg numeric(7) not null default 0);
-create table if not exists qs36f."D.GDET" (qon2fg numeric(7) not null default 0);
 create table if not exists qs36f."D.DHHD" (ponrfv numeric(7) not null default 0);
 create table if not exists qs36f."D.DHEAD" (ponrfv numeric(7) not null default 0);
 create table if not exists qs36f."D.DHDT" (qonrfv numeric(7) not null default 0);
 create table if not exists qs36f."D.DDET" (qonrfv numeric(7) not null default 0);
-select pg_temp.iv_cols(t, 'char(1)', 'pkodfg'), pg_temp.iv_cols(t, 'numeric(8)', 'pfdtfg podtfg'),
-  pg_temp.iv_cols(t, 'numeric(7)', 'pfnrfg'), pg_temp.iv_cols(t, 'char(10)', 'pregfg')
-from unnest(array['qs36f."D.GHHD"', 'qs36f."D.GHEAD"']) t;
-select pg_temp.iv_cols(t, 'numeric(9,2)', 'qantfg qlevfg qrstfg'), pg_temp.iv_cols(t, 'char(15)', 'qvnrfg'),
-  pg_temp.iv_cols(t, 'numeric(11,2)', 'qbelfg qlsmfg qntifg'), pg_temp.iv_cols(t, 'numeric(5,2)', 'qrabfg'),
-  pg_temp.iv_cols(t, 'char(2)', 'qsknfg'), pg_temp.iv_cols(t, 'char(30)', 'qtx2fg'),
-  pg_temp.iv_cols(t, 'char(1)', 'qrecfg qkodfg qdprfg'), pg_temp.iv_cols(t, 'numeric(8)', 'qtdtfg')
-from unnest(array['qs36f."D.GHDT"', 'qs36f."D.GDET"']) t;
 select pg_temp.iv_cols(t, 'char(1)', 'pkodfv'), pg_temp.iv_cols(t, 'numeric(8)', 'pfdtfv podtfv'),
   pg_temp.iv_cols(t, 'numeric(7)', 'pfnrfv'), pg_temp.iv_cols(t, 'char(10)', 'pregfv')
 from unnest(array['qs36f."D.DHHD"', 'qs36f."D.DHEAD"']) t;
@@ -127,14 +116,14 @@ begin
   if h.status = 'F' then returkode := '52'; return; end if;
   select l.sekvensnr, l.tekst, case when k.kode is null or l.mvakode = '' then '53' else '81' end kode into f
   from ixnera.ordrelinje l left join ixnera.salgskanal k on k.kode = l.salgskanal
-  where l.ordrenr = h.ordrenr and l.tilbud = '' and not l.slettet and l.linjetype not like 'T%'
+  where l.ordrenr = h.ordrenr and l.tilbud = '' and l.slettet = '' and l.linjetype not like 'T%'
     and (k.kode is null or l.mvakode = '' or l.mvakode <> trim(k.mva))
   order by l.sekvensnr, l.datalinjenr limit 1;
   if found then
     linjenr := f.sekvensnr::text; feilkode := f.kode; linjetekst := f.tekst; returkode := f.kode; return;
   end if;
   returkode := case when h.intern = 'I' and not exists (select from ixnera.mvaflytting m where m.fraordre = h.ordrenr)
-    and exists (select from ixnera.ordrelinje l where l.ordrenr = h.ordrenr and l.tilbud = '' and not l.slettet
+    and exists (select from ixnera.ordrelinje l where l.ordrenr = h.ordrenr and l.tilbud = '' and l.slettet = ''
                 and l.mvakode not in ('', '0')) then '54' else '00' end;
 end $$;
 
@@ -168,7 +157,8 @@ begin
 end $$;
 
 -- dtp280r: the invoice run that dtp225cl "08" starts, done at once: an open order with lines is invoiced (status F,
--- the next invoice number, invoice date today unless set, due date the invoice date unless set), then "85";
+-- the order and its lines move to GHHD/GHDT; the next invoice number, invoice date today unless set, due date the
+-- invoice date unless set), then "85";
 -- an invoiced order "85"; "52" no order; "99" an open order without lines.
 create or replace procedure ixnera.dtp280r(inout ordrenr text, inout retur text) language plpgsql as $$
 #variable_conflict use_variable
@@ -177,12 +167,14 @@ begin
   select * into h from ixnera.ordre x where x.ordrenr = ixnera.wo_nr(ordrenr);
   if not found then retur := '52'; return; end if;
   if h.status <> 'F' then
-    if not exists (select from ixnera.ordrelinje l where l.ordrenr = h.ordrenr and l.tilbud = '' and not l.slettet) then
+    if not exists (select from ixnera.ordrelinje l where l.ordrenr = h.ordrenr and l.tilbud = '' and l.slettet = '') then
       retur := '99'; return;
     end if;
     update ixnera.ordre x set status = 'F', fakturanr = (select coalesce(max(y.fakturanr), 0) + 1 from ixnera.ordre y),
-      fakturadato = coalesce(x.fakturadato, current_date), forfallsdato = coalesce(x.forfallsdato, x.fakturadato, current_date)
+      fakturadato = coalesce(nullif(x.fakturadato, 0), ixnera.wo_ymd(current_date)),
+      forfallsdato = coalesce(x.forfallsdato, ixnera.wo_dato(x.fakturadato::text), current_date)
     where x.ordrenr = h.ordrenr;
+    update ixnera.ordrelinje x set status = 'F' where x.ordrenr = h.ordrenr and x.tilbud = '';
   end if;
   retur := '85';
 end $$;
@@ -263,7 +255,7 @@ begin
           left(l.tekst, 48) text48, case when l.linjetype like 'T%' then '' else ixnera.iv_belop(ixnera.wo_belop(l)) end linjesum,
           l.delenr varenr, case when l.linjetype like 'T%' then '' else ixnera.iv_belop(l.pris) end pris, l.tekst datalinje,
           l.sekvensnr, l.datalinjenr
-        from ixnera.ordrelinje l where l.ordrenr = h.ordrenr and l.tilbud = '' and not l.slettet
+        from ixnera.ordrelinje l where l.ordrenr = h.ordrenr and l.tilbud = '' and l.slettet = ''
         union all
         select 'TFF', '', '', '', '', '', '', concat_ws('  ', trim(firmanavn), trim(firmaadresse1), trim(firmapostadresse),
           nullif(trim(firmatelefon), ''), nullif(trim(firmabankgiro), '')), 2147483647, 0) x
