@@ -1,6 +1,9 @@
 Imports RentaTec.Verksted
 Imports RentaTec.Verksted.VerkstedRapport
 Imports RentaTec.Verkstedordre
+Imports RentaTec.WorkShop
+Imports RentaTec.WorkShop.WorkshopOrder
+Imports RentaTec.Faktura
 
 ''' <summary>Workshop lists and printouts, IN-J32 to IN-J39.</summary>
 Public Class WorkshopListTests
@@ -81,6 +84,36 @@ Public Class WorkshopListTests
         Exec(s, "delete from qs36f.""D.SKAN"" where kasdfg = 77")
         Exec(s, "insert into qs36f.""D.SKAN"" values ('Q1', 'Disk', 77), ('Q2', 'Verksted', 77)")
         Assert.Equal({"Q1 Disk 77", "Q2 Verksted 77"}, SalgsrapportDelerV2.HentSalgskanalerForAvdelingDelesalg(77, s).Select(Function(k) k.Kode & " " & k.Tekst & " " & k.AvdelingSalgDeler))
+        s.Close()
+    End Sub
+
+    ' An order made through the library (a journal made into an order, its header, a part line and a work line) and
+    ' invoiced: its part line is in the sales report and in the invoices' text search, and its payment type, set while
+    ' it was open, moved with it to the invoiced heads.
+    <Fact>
+    Public Sub IN_J34_WO_J28_J37_AnOrderMadeAndInvoicedThroughTheLibrary()
+        Dim s = Connect()
+        Kunde(s, 920034, "Rapport Kunde")
+        Exec(s, "delete from ixnera.dagbok where f[1] = '920034'")
+        Exec(s, "delete from dagvdta.dsit001 where tknrfs = 920034")
+        Dim j As New OrderJournal With {.Customer = New Customer.Customer With {.ID = "920034"}, .Car = New Car With {.RegNr = "IN34100"},
+            .InDate = New Date(2001, 2, 12), .InTime = New Date(1, 1, 1, 8, 0, 0), .NoOutDate = True}
+        Assert.True(j.TransferToOrder(s))
+        Dim nr = j.OrderId
+        Assert.Equal(ExecuteOrderReturnCode.Success_00, New WorkshopOrder().ExecuteOrder(New OrderSaveItem With {.Ordernr = nr, .Invoicedate = "14/02/2001"}, s))
+        Assert.Equal(PartReturnCode.Success_00, AddPartLine(nr, "Bremseskive foran", "BS34", "850", "2", " ", "", "DLD", s,
+                                                            New PartRequestInfo With {.DeliveredAmount = "2"}, tax:="1"))
+        Dim arbeid As New WorkshopOrderlineData With {.amount = "1,5", .discount = "0", .price = "900", .text40 = "Skifte skiver"}
+        Assert.Equal(PriceReturnCode.Success_00, AddPriceLine(nr, arbeid, "", s))
+        SettBetalingstype(nr, "K", s)
+        Dim f = VerkstedRutiner.GenererFaktura(VerkstedRutiner.HentFakturaInfo(nr, s), s)
+        Assert.Equal("00", f.CmdRetur)
+        Dim r As New SalgsrapportDelerV2 With {.FraDato = New Date(2001, 2, 14), .TilDato = New Date(2001, 2, 14), .Ordrestatus = "Fakturert"}
+        Dim g = r.HentRapport(s).Single(Function(i) i.Ordrenr = nr)
+        Assert.Equal({"BS34", f.Fakturanr, "1700", "IN34100"}, {g.Delenr.Trim, g.Fakturanr, g.Linjesum.ToString, g.Regnr.Trim})
+        Dim h = ServiceOrder.OrderDetailsTextSearch("bremseskive foran", s).Single
+        Assert.Equal({nr, f.Fakturanr, "20010214", "920034"}, {h.ordrenr, h.fakturanr, h.fakturadato, h.betaler})
+        Assert.Equal("K", Scalar(s, "select pek1fg from qs36f.""D.GHHD"" where pon2fg = ?", nr))
         s.Close()
     End Sub
 
