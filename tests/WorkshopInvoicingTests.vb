@@ -131,7 +131,18 @@ Public Class WorkshopInvoicingTests
         Dagbok(s, 9202901, 9202900, 920029)
         Ordre(s, 9202902, 920029, "IN12346", "")
         Dagbok(s, 9202903, 9202902, 920029)
-        Dim f = VerkstedRutiner.GenererFaktura(VerkstedRutiner.HentFakturaInfo("9202900", s), s)
+        Exec(s, "delete from ixnera.fakturalayout where kode = 'Z8'")
+        Exec(s, "insert into ixnera.fakturalayout (kode, tekst) values ('Z8', 'Kreditt 14 dager')")
+        ' The invoice dates, due time and type sent are the invoice's.
+        Dim vfi = VerkstedRutiner.HentFakturaInfo("9202900", s)
+        vfi.fakturadato = "11/01/2022"
+        vfi.forfallsdato = "25/01/2022"
+        vfi.forfallstid = "14"
+        vfi.fakturatype = "Z8"
+        Dim f = VerkstedRutiner.GenererFaktura(vfi, s)
+        Assert.Equal({"11/01/2022", "25/01/2022", "Kreditt 14 dager"}, {f.Fakturadato, f.Forfallsdato, f.FakturatypeTekst})
+        vfi = VerkstedRutiner.HentFakturaInfo("9202900", s)
+        Assert.Equal({"14", "Z8"}, {vfi.forfallstid, vfi.fakturatype})
         Dim nr = Scalar(s, "select fakturanr from ixnera.ordre where ordrenr = 9202900").ToString
         Assert.Equal({"00", nr, "IN12346", "Faktura Kunde 920029", "0150 OSLO", "3.651,00", "912,75", "4.564,00", "0,25", "1.350,00", "2.301,00"},
                      {f.CmdRetur, f.Fakturanr, f.Regnr, f.Betalersnavn, f.Betalerspostadresse, f.SumNetto, f.SumMva, f.SumTotal, f.SumOre, f.SumArbeid, f.SumDeler})

@@ -655,7 +655,8 @@ begin
 end $$;
 -- dtp225cl "01": an order's invoice details ("51" no order); the form, copies and printer values go back as sent.
 -- "06" prints the order's invoice (and logs the copy form and printer for later copies, 12_journal_parts.sql), "07"
--- prints it as a test: "00", or "51" when the order is not in GHEAD. Other codes hand the parameters back.
+-- prints it as a test: "00", or "51" when the order is not in GHEAD. "08" keeps the invoice date, due date, due time
+-- and invoice type sent on the open order (for dtp280r's invoice). Other codes hand the parameters back.
 create or replace procedure ixnera.dtp225cl(inout ordrenr text, inout ordredato text, inout belop text,
   inout ordrestatus text, inout fakturatype text, inout formular_faktura text, inout kopier text, inout formular_kopi text,
   inout skriverid text, inout fakturadato text, inout forfallsdato text, inout forfallstid text, inout regnr text,
@@ -674,6 +675,11 @@ begin
     end if;
     returkode := '00';
     return;
+  end if;
+  if trim(coalesce(returkode, '')) = '08' then
+    update ixnera.ordre x set fakturadato = coalesce(ixnera.wo_ymd(ixnera.wo_dato(fakturadato)), x.fakturadato),
+      forfallsdato = coalesce(ixnera.wo_dato(forfallsdato), x.forfallsdato), forfallstid = trim(coalesce(forfallstid, '')),
+      fakturatype = trim(coalesce(fakturatype, '')) where x.ordrenr = ixnera.wo_nr(ordrenr) and x.status = 'A';
   end if;
   if trim(coalesce(returkode, '')) <> '01' then return; end if;
   select * into h from ixnera.ordre x where x.ordrenr = ixnera.wo_nr(ordrenr);
