@@ -215,6 +215,9 @@ Public Class WorkshopInvoicingTests
         Dim ingen = VerkstedRutiner.HentFakturaKopi("9203203", s)
         Assert.Equal("52", ingen.CmdRetur)
         Assert.Empty(ingen.Linjer)
+        ' In the same session the overriding payer's invoice prints again, as does the customer's.
+        Assert.Equal("Firma AS", VerkstedRutiner.HentFakturaKopi("9203200", s).Betalersnavn)
+        Assert.Equal("Faktura Kunde 920032", VerkstedRutiner.HentFakturaKopi("9203203", s, True).Betalersnavn)
         s.Close()
     End Sub
 

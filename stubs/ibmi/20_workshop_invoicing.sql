@@ -221,7 +221,7 @@ begin
   select o.navn, o.adr1, o.adr2, trim(o.postnr || ' ' || o.poststed) post into b
   from ixnera.betaler_overstyrt o where o.ordrenr = h.ordrenr and o.kode = '4';
   if not found then
-    select r.rnvnfr navn, r.radrfr adr1, r.rad2fr adr2, trim(r.rpnrfr || ' ' || r.rpadfr) post into b
+    select r.rnvnfr::text navn, r.radrfr::text adr1, r.rad2fr::text adr2, trim(r.rpnrfr || ' ' || r.rpadfr) post into b
     from qs36f."D.RESK" r where r.rktofr = h.betaler;
   end if;
   betalersnavn := coalesce(b.navn, ''); betalersadresse := coalesce(b.adr1, ''); betalersadresse2 := coalesce(b.adr2, '');
