@@ -34,7 +34,7 @@ Public Class WorkshopInvoicingTests
     Public Sub IN_J24_InvoiceLogSaveAndLoad()
         Dim s = Connect()
         Prepare(s, 920024)
-        Ordre(s, 9202400, 920024, "", "status = 'F', fakturanr = 9202401, fakturadato = '1999-03-16'")
+        Ordre(s, 9202400, 920024, "", "status = 'F', fakturanr = 9202401, fakturadato = 19990316")
         Exec(s, "delete from ixnera.fakturalogg where fakturanr in ('9202401', '9202402')")
         Call New FakturaLog With {.Avdeling = "V", .Lagernr = "01", .Fakturanr = "9202401", .Kundenr = "920024", .EpostAdresse = "kari@example.no", .Type = "E"}.Save(s)
         Call New FakturaLog With {.Avdeling = "V", .Lagernr = "01", .Fakturanr = "9202402", .Kundenr = "920024", .EpostAdresse = "per@example.no", .Type = "P"}.Save(s)
@@ -114,7 +114,7 @@ Public Class WorkshopInvoicingTests
     <Fact>
     Public Sub IN_J27_InvoiceDetails()
         Dim s = Prepare(Connect(), 920028)
-        Ordre(s, 9202800, 920028, "IN12345", "ordredato = '1999-03-15', regnrbeskrivelse = 'Toyota Corolla'")
+        Ordre(s, 9202800, 920028, "IN12345", "ordredato = 19990315, regnrbeskrivelse = 'Toyota Corolla'")
         Linjer(s, 9202800)
         Dim vfi = VerkstedRutiner.HentFakturaInfo("9202800", s)
         Assert.Equal({"9202800", "15/03/1999", "3651,00", "A", "IN12345", "Toyota Corolla", "920028", "Faktura Kunde 920028", "00"},
@@ -131,7 +131,18 @@ Public Class WorkshopInvoicingTests
         Dagbok(s, 9202901, 9202900, 920029)
         Ordre(s, 9202902, 920029, "IN12346", "")
         Dagbok(s, 9202903, 9202902, 920029)
-        Dim f = VerkstedRutiner.GenererFaktura(VerkstedRutiner.HentFakturaInfo("9202900", s), s)
+        Exec(s, "delete from ixnera.fakturalayout where kode = 'Z8'")
+        Exec(s, "insert into ixnera.fakturalayout (kode, tekst) values ('Z8', 'Kreditt 14 dager')")
+        ' The invoice dates, due time and type sent are the invoice's.
+        Dim vfi = VerkstedRutiner.HentFakturaInfo("9202900", s)
+        vfi.fakturadato = "11/01/2022"
+        vfi.forfallsdato = "25/01/2022"
+        vfi.forfallstid = "14"
+        vfi.fakturatype = "Z8"
+        Dim f = VerkstedRutiner.GenererFaktura(vfi, s)
+        Assert.Equal({"11/01/2022", "25/01/2022", "Kreditt 14 dager"}, {f.Fakturadato, f.Forfallsdato, f.FakturatypeTekst})
+        vfi = VerkstedRutiner.HentFakturaInfo("9202900", s)
+        Assert.Equal({"14", "Z8"}, {vfi.forfallstid, vfi.fakturatype})
         Dim nr = Scalar(s, "select fakturanr from ixnera.ordre where ordrenr = 9202900").ToString
         Assert.Equal({"00", nr, "IN12346", "Faktura Kunde 920029", "0150 OSLO", "3.651,00", "912,75", "4.564,00", "0,25", "1.350,00", "2.301,00"},
                      {f.CmdRetur, f.Fakturanr, f.Regnr, f.Betalersnavn, f.Betalerspostadresse, f.SumNetto, f.SumMva, f.SumTotal, f.SumOre, f.SumArbeid, f.SumDeler})
@@ -185,7 +196,7 @@ Public Class WorkshopInvoicingTests
     <Fact>
     Public Sub IN_J29_InvoiceCopyAndTestInvoice()
         Dim s = Prepare(Connect(), 920032)
-        Ordre(s, 9203200, 920032, "IN12347", "status = 'F', fakturanr = 9203201, fakturadato = '1999-03-16', forfallsdato = '1999-03-30'")
+        Ordre(s, 9203200, 920032, "IN12347", "status = 'F', fakturanr = 9203201, fakturadato = 19990316, forfallsdato = '1999-03-30'")
         Linjer(s, 9203200)
         Dagbok(s, 9203202, 9203200, 920032)
         Ordre(s, 9203203, 920032, "IN12347", "")
@@ -204,6 +215,9 @@ Public Class WorkshopInvoicingTests
         Dim ingen = VerkstedRutiner.HentFakturaKopi("9203203", s)
         Assert.Equal("52", ingen.CmdRetur)
         Assert.Empty(ingen.Linjer)
+        ' In the same session the overriding payer's invoice prints again, as does the customer's.
+        Assert.Equal("Firma AS", VerkstedRutiner.HentFakturaKopi("9203200", s).Betalersnavn)
+        Assert.Equal("Faktura Kunde 920032", VerkstedRutiner.HentFakturaKopi("9203203", s, True).Betalersnavn)
         s.Close()
     End Sub
 
