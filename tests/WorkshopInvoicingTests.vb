@@ -194,7 +194,7 @@ Public Class WorkshopInvoicingTests
     End Sub
 
     <Fact>
-    Public Sub IN_J29_InvoiceCopyAndTestInvoice()
+    Public Sub IN_J29_J30_J31_InvoiceCopyTestInvoiceAndEhf()
         Dim s = Prepare(Connect(), 920032)
         Ordre(s, 9203200, 920032, "IN12347", "status = 'F', fakturanr = 9203201, fakturadato = 19990316, forfallsdato = '1999-03-30'")
         Linjer(s, 9203200)
@@ -202,6 +202,9 @@ Public Class WorkshopInvoicingTests
         Ordre(s, 9203203, 920032, "IN12347", "")
         Linjer(s, 9203203)
         Dagbok(s, 9203204, 9203203, 920032)
+        ' IN-J30/J31: EHF processing and the EHF document of the invoiced order; the code reads nothing back.
+        VerkstedRutiner.StartEhfBehandling("9203200", s)
+        VerkstedRutiner.LagEhfFaktura("9203200", s)
         VerkstedRutiner.OverstyrBetalerOrdre2("9203200", "Firma AS", "Gate 1", "", "0150", "OSLO", "NO", "", s)
         Dim k = VerkstedRutiner.HentFakturaKopi("9203200", s)
         Assert.Equal({"00", "9203201", "92032010", "16/03/1999", "30/03/1999", "Firma AS", "4.564,00", "Ref 9"},
@@ -218,17 +221,6 @@ Public Class WorkshopInvoicingTests
         ' In the same session the overriding payer's invoice prints again, as does the customer's.
         Assert.Equal("Firma AS", VerkstedRutiner.HentFakturaKopi("9203200", s).Betalersnavn)
         Assert.Equal("Faktura Kunde 920032", VerkstedRutiner.HentFakturaKopi("9203203", s, True).Betalersnavn)
-        s.Close()
-    End Sub
-
-    <Fact>
-    Public Sub IN_J30_J31_EhfProcessingAndXml()
-        Dim s = Prepare(Connect(), 920033)
-        Ordre(s, 9203300, 920033, "", "status = 'F', fakturanr = 9203301")
-        Linjer(s, 9203300)
-        Dagbok(s, 9203302, 9203300, 920033)
-        VerkstedRutiner.StartEhfBehandling("9203300", s)
-        VerkstedRutiner.LagEhfFaktura("9203300", s)
         s.Close()
     End Sub
 End Class
