@@ -4,16 +4,17 @@ Imports RentaTec.WorkShop
 ''' <summary>The order journal (dagbok), WJ-J16 to WJ-J29.</summary>
 Public Class JournalTests
 
-    ' Customers 990042 and 990043, car JT99042, employees 905-907 (906 stamped in on order 990024,
-    ' 907 too but with code U) and an empty schedule for them.
+    ' Customers 990042 and 990043, car JT99042, employees 905-907 (907 with code U, its order 990024 left
+    ' behind) with no clockings and an empty schedule.
     Private Shared Function Prepare(server As Server) As Server
         Exec(server, "delete from qs36f.""D.RESK"" where rktofr in (990042, 990043)")
         Exec(server, "insert into qs36f.""D.RESK"" (rktofr, rnvnfr, radrfr, rpnrfr, rpadfr) values (990042, 'Kari Kunde', 'Bakken 2', '0150', 'OSLO'), (990043, 'Ola Bruker', '', '', '')")
         Exec(server, "delete from qs36f.""D.BREG"" where bregfb = 'JT99042'")
         Exec(server, "insert into qs36f.""D.BREG"" (bregfb, bmrkfb, bmkdfb) values ('JT99042', 'TOYOTA', 'COROLLA')")
         Exec(server, "delete from tidrdta.dtia001 where aansft::text in ('905','906','907')")
-        Exec(server, "insert into tidrdta.dtia001 (aansft, anvnft, aavdft, akodft, aaonft) values ('905', 'Jon Mekaniker', 5, '', 0), ('906', 'Siv Mekaniker', 5, '', 990024), ('907', 'Tor Sluttet', 5, 'U', 990024)")
+        Exec(server, "insert into tidrdta.dtia001 (aansft, anvnft, aavdft, akodft, aaonft) values ('905', 'Jon Mekaniker', 5, '', 0), ('906', 'Siv Mekaniker', 5, '', 0), ('907', 'Tor Sluttet', 5, 'U', 990024)")
         Exec(server, "delete from tidrdta.dtiq001 where qansft between 905 and 907")
+        Exec(server, "delete from tidrdta.dtds001 where sansft between 905 and 907")
         Return server
     End Function
 
@@ -221,6 +222,10 @@ Public Class JournalTests
     <Fact>
     Public Sub WJ_J24_MechanicsOnAnOrderOrJournal()
         Dim server = Prepare(Connect())
+        Dim t As New Tidreg.Tidreg
+        t.StempleInn("990024", "905", "RE", "F", "5", Nothing, server)
+        t.StempleInn("990024", "906", "RE", "F", "5", Nothing, server)
+        t.StempleUt("905", server)
         Assert.Equal({"906 Siv Mekaniker"}, OrderJournal.GetStampedInMecList("990024", server).Select(Function(m) m.Id & " " & m.Name.Trim))
         Dim oj As New OrderJournal With {.OrderId = "990024"}
         Assert.Equal("906", oj.StampedInMec(server).Single.Id)

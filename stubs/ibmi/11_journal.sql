@@ -208,10 +208,11 @@ returns table (mekaniker numeric, dagbok numeric, seq numeric, dato date, kl tim
   select qansft, qdnrft, qseqft, qidtft, qiklft, qtmnft from tidrdta.dtiq001
   where qdnrft = ixnera.dtp_nr(dagboknr) order by qidtft, qiklft $$;
 
--- dtp029R: the employees stamped in on the order (code, id, department, name).
+-- dtp029R: the employees whose state names the order (code, id, department, name); the code is blank for one
+-- stamped in on it (state I, 06_tidreg.sql), else the employee's state.
 create function ixnera.dtp029r(ordrenr text) returns table (kode text, id text, avdeling text, navn text)
 language sql as $$
-  select akodft::text, trim(aansft::text), aavdft::text, anvnft::text from tidrdta.dtia001
+  select case when akodft = 'I' then '' else akodft::text end, trim(aansft::text), aavdft::text, anvnft::text from tidrdta.dtia001
   where aaonft <> 0 and aaonft = ixnera.dtp_nr(ordrenr) order by 2 $$;
 
 -- dtp210cl: the journal. Return code "01" reads journal p1 ("00", or "51" when there is none);
