@@ -284,6 +284,8 @@ Public Class CalendarTests
             .InTime = New Date(1, 1, 1, 8, 30, 0), .NoOutDate = True}
         Assert.True(oj.Save(server) And oj.TransferToOrder(server))
         Assert.Equal("00", OrderJournal.EndreInntidspunktOrdre(oj.OrderId, "18/03/2030", "10:15", server))
+        Assert.Equal("63", OrderJournal.EndreInntidspunktOrdre(oj.OrderId, "31/02/2030", "10:15", server))
+        Assert.Equal("63", OrderJournal.EndreInntidspunktOrdre(oj.OrderId, "19/03/2030", "xx", server))
         Dim back As New OrderJournal
         Assert.True(back.Load(oj.JournalId, server))
         Assert.Equal("18.03.2030 10:15", back.InDate.ToString("dd.MM.yyyy") & " " & back.InTime.ToString("HH\:mm"))

@@ -443,13 +443,19 @@ begin
   retur := '00';
 end $$;
 
--- dtp288r: moves the arrival date and time (p2, p3) of the order's journal; "00", or "51" when no journal has the order.
+-- dtp288r: moves the arrival date and time (p2, p3) of the order's journal; "00", "63" (nothing changed) for a date or
+-- time that is not one, or "51" when no journal has the order.
 create procedure ixnera.dtp288r(inout ordrenr text, inout dato text, inout kl text, inout retur text) language plpgsql as $$
-declare o numeric := ixnera.dtp_nr(ordrenr);
+declare o numeric := ixnera.dtp_nr(ordrenr); d date; t time;
 begin
-  update ixnera.dagbok set f[3] = to_char(ixnera.dtp_dato(dato), 'FMDD/MM/YYYY'), f[5] = to_char(ixnera.dtp_tid(kl), 'HH24:MI')
+  begin
+    d := ixnera.dtp_dato(dato); t := ixnera.dtp_tid(kl);
+  exception when data_exception then d := null;
+  end;
+  if d is null or t is null then retur := '63'; return; end if;
+  update ixnera.dagbok set f[3] = to_char(d, 'FMDD/MM/YYYY'), f[5] = to_char(t, 'HH24:MI')
   where ixnera.dtp_nr(f[13]) = o and o <> 0;
-  update dagvdta.dsit001 set tsd3fs = ixnera.dtp_dato(dato), tsk3fs = ixnera.dtp_tid(kl) where ton2fs = o and o <> 0;
+  update dagvdta.dsit001 set tsd3fs = d, tsk3fs = t where ton2fs = o and o <> 0;
   retur := case when found then '00' else '51' end;
 end $$;
 
