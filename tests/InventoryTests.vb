@@ -180,6 +180,16 @@ Public Class InventoryTests
         Assert.Equal("51", reg.KjorBestNr("9164001", "F-77", server).Trim)
         Assert.Equal({"SP16-250 Støtdemper 12 0 12", "SP16-251 Fjær 4 3 1"},
                      reg.HentBestillingsNummer("9164001", server).Select(Function(r) String.Join(" ", r.Take(5).Select(Function(c) c.Trim))))
+        ' The rest arrives later: the line, read back and written with nothing outstanding, books the one left once;
+        ' written again unchanged, it books nothing.
+        Assert.Equal("00", reg.UpdateBestilling(best, server, True).Trim)
+        best.RestAnt = "0"
+        Assert.Equal("00", reg.UpdateBestilling(best, server).Trim)
+        Assert.Equal("00", reg.KjorBestNr("9164001", "F-78", server).Trim)
+        Assert.Equal("00", reg.UpdateBestilling(best, server).Trim)
+        Assert.Equal("51", reg.KjorBestNr("9164001", "F-78", server).Trim)
+        Assert.Equal("SP16-251 Fjær 4 4 0", String.Join(" ", reg.HentBestillingsNummer("9164001", server)(1).Take(5).Select(Function(c) c.Trim)))
+        Assert.Equal("5", Telling.LagerJustering.HentJuseringInfo("SP16-251", server).Beholdning)
         Assert.Equal("00", reg.DeleteBestilling("9164001", server))
         Assert.Equal("51", reg.DeleteBestilling("9164001", server))
         Assert.Empty(reg.HentBestillingsNummerList("91601", server))

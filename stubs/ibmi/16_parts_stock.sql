@@ -497,9 +497,9 @@ call ixnera.dtp_gjennom('dlp254cl', 4);
 
 -- Supplier orders and packing slips. dlp239R: whether net prices may change at goods receipt (the parts master
 -- register's flag, J/N). dlp209R: an order line (part, order): "21" with rest code "E" sets the ordered quantity to p4,
--- otherwise registers p4 as delivered, on a receipt line waiting for dlp212R, leaving p7 outstanding under rest code "R"
--- and nothing else, with the expected week from p10; "01" (and after "21") gives text, ordered, outstanding, delivered and
--- week; "00", or "51" without the line.
+-- otherwise takes p4 as the line's total delivered, booking what it adds to the delivered before on a receipt line waiting
+-- for dlp212R (nothing when unchanged), leaving p7 outstanding under rest code "R" and nothing else, with the expected week
+-- from p10; "01" (and after "21") gives text, ordered, outstanding, delivered and week; "00", or "51" without the line.
 -- dlp231R "24": deletes an order; "00", or "51". dlp013R: a supplier's orders (number, date, type, lines, store).
 -- dlp006R: an order's lines (18 columns).
 create or replace procedure ixnera.dlp239r(inout nettopriskode text, inout kode text) language plpgsql as $$
@@ -517,11 +517,11 @@ begin
     update qs36f."D.BESTR" set oantfv = ixnera.dtp_nr(a[4]), orstfv = greatest(ixnera.dtp_nr(a[4]) - olntfv, 0)
     where ovnrfv = nr and obnrfv = b and okodfv <> 'U';
   elsif a[11] = '21' then
-    update qs36f."D.BESTR" set olntfv = olntfv + ixnera.dtp_nr(a[4]),
+    insert into ixnera.lagerinngang (delenr, lagernr, antall, bestnr) select nr, o.olnrfv, ixnera.dtp_nr(a[4]) - o.olntfv, b::text
+    from qs36f."D.BESTR" o where o.ovnrfv = nr and o.obnrfv = b and o.okodfv <> 'U' and ixnera.dtp_nr(a[4]) <> o.olntfv;
+    update qs36f."D.BESTR" set olntfv = ixnera.dtp_nr(a[4]),
       orstfv = case when trim(a[6]) = 'R' then ixnera.dtp_nr(a[7]) else 0 end,
       olukfv = coalesce(nullif(ixnera.dtp_nr(a[10]), 0), olukfv) where ovnrfv = nr and obnrfv = b and okodfv <> 'U';
-    insert into ixnera.lagerinngang (delenr, lagernr, antall, bestnr)
-    select nr, o.olnrfv, ixnera.dtp_nr(a[4]), b::text from qs36f."D.BESTR" o where o.ovnrfv = nr and o.obnrfv = b and o.okodfv <> 'U';
   end if;
   select o.*, coalesce(v.vtxtff, '') vtxtff into r from qs36f."D.BESTR" o left join qs36f."D.VARE" v on v.vvnrff = o.ovnrfv
   where o.ovnrfv = nr and o.obnrfv = b and o.okodfv <> 'U';
