@@ -119,6 +119,26 @@ Public Class WorkshopOrderLineTests
         s.Close()
     End Sub
 
+    ' An order invoiced through the library takes no new part, work or text line: the order's lines stay as invoiced.
+    <Fact>
+    Public Sub WO_J13_J14_J15_NoNewLinesOnAnInvoicedOrder()
+        Dim s = Connect()
+        Kunde(s, 909113, "Fakturert Kunde")
+        Exec(s, "delete from ixnera.dagbok where f[1] = '909113'")
+        Exec(s, "delete from dagvdta.dsit001 where tknrfs = 909113")
+        Dim j As New OrderJournal With {.Customer = New Customer.Customer With {.ID = "909113"}, .Car = New Car With {.RegNr = "ZZ13002"},
+            .InDate = New Date(2001, 3, 12), .InTime = New Date(1, 1, 1, 8, 0, 0), .NoOutDate = True}
+        Assert.True(j.TransferToOrder(s))
+        Dim nr = j.OrderId
+        Assert.Equal(PartReturnCode.Success_00, AddPartLine(nr, "Tennplugg", "TP13", "95", "4", " ", "", "DLD", s, New PartRequestInfo, tax:="1"))
+        Assert.Equal("00", Faktura.VerkstedRutiner.GenererFaktura(Faktura.VerkstedRutiner.HentFakturaInfo(nr, s), s).CmdRetur)
+        Assert.Equal(PartReturnCode.NotAllowed_53, AddPartLine(nr, "", "DLD", "OL13", New PartRequestInfo, s))
+        Assert.Equal(PriceReturnCode.NotAllowed_53, AddPriceLine(nr, New WorkshopOrderlineData With {.amount = "1", .discount = "0", .price = "500", .text40 = "Arbeid"}, "", s))
+        AddTextLine("Etter faktura", "", nr, s)
+        Assert.Equal({"Tennplugg"}, Lines(s, nr).Select(Function(i) i.Txt))
+        s.Close()
+    End Sub
+
     <Fact>
     Public Sub WO_J15_TextLines()
         Dim s = Connect()

@@ -118,6 +118,9 @@ create table if not exists ixnera.pkkordre (regnr char(10) not null, ordrenr cha
 create or replace function ixnera.wo_finnes(o numeric, t text) returns boolean language sql stable as $$
   select case when t = 'A' then exists (select from ixnera.tilbud x where x.tilbudsnr = o)
     else exists (select from ixnera.ordre x where x.ordrenr = o) end $$;
+-- Whether the order (not an offer) is invoiced: its lines are then kept with it in GHDT, and none is added or changed.
+create or replace function ixnera.wo_fakturert(o numeric, t text) returns boolean language sql stable as $$
+  select t = '' and exists (select from ixnera.ordre x where x.ordrenr = o and x.status = 'F') $$;
 -- A new line's data line number, and its sequence number: s moves the lines from s on down one, 0 puts it last.
 create or replace function ixnera.wo_ny_linje(o numeric, t text, s int, out dl int, out sq int) language plpgsql as $$
 begin
@@ -179,9 +182,9 @@ begin
   text40 := left(l.tekst, 40); opkode := l.opkode; opnr := l.opnr; retkode := '00';
 end $$;
 
--- dtp219CL: part lines, behkode 22 add, 21 edit, 23 delete. Codes: 51 no order/line, 56 line deleted before,
--- 54 no line type, 63 no part number, 64 amount, 66 price; 84 when the part carries an environmental fee, whose part
--- number comes back in programdata.
+-- dtp219CL: part lines, behkode 22 add, 21 edit, 23 delete. Codes: 51 no order/line, 53 an invoiced order, 56 line
+-- deleted before, 54 no line type, 63 no part number, 64 amount, 66 price; 84 when the part carries an environmental
+-- fee, whose part number comes back in programdata.
 create or replace procedure ixnera.dtp219cl(inout ordrenr text, inout datalinjenr text, inout sekvensnr text,
   inout linjetype text, inout kunpaafaktura text, inout skaffekode text, inout delenummer text, inout antall text,
   inout antalllevert text, inout antallrestnotert text, inout bestillingskode text, inout restkode text, inout rabatt text,
@@ -193,6 +196,7 @@ declare o numeric := ixnera.wo_nr(ordrenr); t text := upper(trim(coalesce(tilbud
   n record; b text := trim(coalesce(behkode, '')); m text;
 begin
   if not ixnera.wo_finnes(o, t) then retkode := '51'; return; end if;
+  if ixnera.wo_fakturert(o, t) then retkode := '53'; return; end if;
   if not ixnera.wo_ok(antall) or not ixnera.wo_ok(antalllevert) or not ixnera.wo_ok(antallrestnotert) then retkode := '64'; return; end if;
   if not ixnera.wo_ok(pris) or not ixnera.wo_ok(rabatt) then retkode := '66'; return; end if;
   if b = '22' then
@@ -243,7 +247,7 @@ begin
 end $$;
 
 -- dtp220CL: price lines, behkode 22 add, 21 edit, 23 delete. A user barred from the operation (linjesperre) gets
--- behkode 31/32/33 and returkode 53. Other codes as dtp219CL (66 price or amount).
+-- behkode 31/32/33 and returkode 53. Other codes as dtp219CL (53 an invoiced order, 66 price or amount).
 create or replace procedure ixnera.dtp220cl(inout ordrenr text, inout datalinjenr text, inout sekvensnr text,
   inout linjetype text, inout kunpaafaktura text, inout antall text, inout rabatt text, inout pris text,
   inout salgskanal text, inout momskode text, inout tekst text, inout opkode text, inout opnr text, inout tilbud text,
@@ -253,6 +257,7 @@ declare o numeric := ixnera.wo_nr(ordrenr); t text := upper(trim(coalesce(tilbud
   n record; b text := trim(coalesce(behkode, ''));
 begin
   if not ixnera.wo_finnes(o, t) then returkode := '51'; return; end if;
+  if ixnera.wo_fakturert(o, t) then returkode := '53'; return; end if;
   if exists (select from ixnera.linjesperre s where s.brukerid = upper(current_user) and s.behkode = b) then
     behkode := case b when '22' then '31' when '21' then '32' else '33' end; returkode := '53'; return;
   end if;
@@ -291,7 +296,7 @@ begin
   salgskanal := l.salgskanal; momskode := l.mvakode; tekst := l.tekst; opkode := l.opkode; opnr := l.opnr; returkode := '00';
 end $$;
 
--- dtp218CL: text lines, behkode 22 add, 21 edit, 23 delete (codes as dtp219CL; 54 no line type).
+-- dtp218CL: text lines, behkode 22 add, 21 edit, 23 delete (codes as dtp219CL: 53 an invoiced order; 54 no line type).
 create or replace procedure ixnera.dtp218cl(inout ordrenr text, inout datalinjenr text, inout sekvensnr text,
   inout linjetype text, inout kunpaafaktura text, inout tekst text, inout erstatttxt text, inout tilbud text,
   inout opnr text, inout behkode text, inout returkode text) language plpgsql as $$
@@ -300,6 +305,7 @@ declare o numeric := ixnera.wo_nr(ordrenr); t text := upper(trim(coalesce(tilbud
   n record; b text := trim(coalesce(behkode, ''));
 begin
   if not ixnera.wo_finnes(o, t) then returkode := '51'; return; end if;
+  if ixnera.wo_fakturert(o, t) then returkode := '53'; return; end if;
   if b = '22' then
     if trim(coalesce(linjetype, '')) = '' then returkode := '54'; return; end if;
     n := ixnera.wo_ny_linje(o, t, ixnera.wo_nr(sekvensnr)::int);
@@ -347,7 +353,8 @@ end $$;
 
 -- dtp278R: moves (flyttkode F: the source line is deleted) or copies (K) the line at sequence fralinje of one order
 -- to sequence tillinje of another (0 = last), with the sales channel and VAT code given (9 parameters) and the line
--- type given, where not blank. "51" when the line or the target order is not there.
+-- type given, where not blank, as an open order's line. "51" when the line or the target order is not there; "53"
+-- when the target order, or in a move the source order, is invoiced.
 create or replace procedure ixnera.dtp278r(inout fraordre text, inout fralinje text, inout tilordre text,
   inout tillinje text, inout tilsalgskanal text, inout tilmvakode text, inout linjetype text, inout flyttkode text,
   inout retur text) language plpgsql as $$
@@ -357,11 +364,14 @@ begin
   select * into l from ixnera.ordrelinje x where x.ordrenr = ixnera.wo_nr(fraordre) and x.tilbud = ''
     and x.sekvensnr = ixnera.wo_nr(fralinje) and x.slettet = '' order by x.datalinjenr limit 1;
   if not found or not ixnera.wo_finnes(o, '') then retur := '51'; return; end if;
+  if ixnera.wo_fakturert(o, '') or upper(trim(coalesce(flyttkode, ''))) = 'F' and ixnera.wo_fakturert(l.ordrenr, '') then
+    retur := '53'; return;
+  end if;
   if upper(trim(coalesce(flyttkode, ''))) = 'F' then
     update ixnera.ordrelinje x set slettet = 'U' where x.ordrenr = l.ordrenr and x.tilbud = '' and x.datalinjenr = l.datalinjenr;
   end if;
   n := ixnera.wo_ny_linje(o, '', ixnera.wo_nr(tillinje)::int);
-  l.ordrenr := o; l.datalinjenr := n.dl; l.sekvensnr := n.sq;
+  l.ordrenr := o; l.datalinjenr := n.dl; l.sekvensnr := n.sq; l.status := 'A';
   l.salgskanal := coalesce(nullif(trim(tilsalgskanal), ''), l.salgskanal);
   l.mvakode := coalesce(nullif(trim(tilmvakode), ''), l.mvakode);
   l.linjetype := coalesce(nullif(trim(linjetype), ''), l.linjetype);
