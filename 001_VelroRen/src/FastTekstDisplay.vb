@@ -8,17 +8,21 @@ Public Class FastTekstDisplay
     Private _mldtxt As String
     Private _id As Integer
     Private Sub btnVelg_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnVelg.Click
-        Using server As New RentaTec.Iseries.Server
-            With server
-                .Userid = LoginHelper.UserName
-                .Password = LoginHelper.Password
-                .Serveraddress = LoginHelper.ServerAdr
-                .Connect(True)
-                Dim mc As New RentaTec.Customer.MessageCenter
-                mc.OppdaterFastMeldingstekstBrukt(Me.ID, server)
-                .Close()
-            End With
-        End Using
+        Try
+            Using server As New RentaTec.Iseries.Server
+                With server
+                    .Userid = LoginHelper.UserName
+                    .Password = LoginHelper.Password
+                    .Serveraddress = LoginHelper.ServerAdr
+                    .Connect(True)
+                    Dim mc As New RentaTec.Customer.MessageCenter
+                    mc.OppdaterFastMeldingstekstBrukt(Me.ID, server)
+                    .Close()
+                End With
+            End Using
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
         RaiseEvent OnValgt(Me)
     End Sub
     Private Sub btnEndre_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEndre.Click
