@@ -93,7 +93,7 @@ Public Class VelroRenTests
         Dim form As New Form1
         Using d As New Dialogs(SetUserAnswer(Address, UserId, Password, DialogResult.OK))
             Handle(form, "Form1_Load")
-            Assert.Equal({"Pålogging", "Kunne ikke logge inn"}, d.Captions)
+            Assert.Equal({"Pålogging", "Kunne ikke logge inn", "Omstart kreves"}, d.Captions)
         End Using
         Assert.Equal(Address & vbNewLine & UserId & vbNewLine & Password & vbNewLine & "Yes", File.ReadAllText(SettingsFile))
 
@@ -118,10 +118,10 @@ Public Class VelroRenTests
             Handle(form, "lnkSendSms_LinkClicked")
             Assert.Equal({"Melding sendt"}, d.Captions)
             Assert.Equal({"", ""}, {form.tbSmsNumbers.Text, form.tbSmsMsg.Text})
-            ' An empty number is not queued: dtp239r hands "22" back, and the form says nothing.
+            ' An empty number is not queued: dtp239r hands "22" back, and the form says so.
             form.tbSmsMsg.Text = "Uten nummer"
             Handle(form, "lnkSendSms_LinkClicked")
-            Assert.Single(d.Captions)
+            Assert.Equal({"Melding sendt", "Melding ikke sendt"}, d.Captions)
             Assert.Equal("Uten nummer", form.tbSmsMsg.Text)
         End Using
         Dim today = Date.Today.ToString("yyyyMMdd")

@@ -37,8 +37,10 @@ Public Class Form1
                 .Userid = LoginHelper.UserName
                 .Password = LoginHelper.Password
                 .Serveraddress = LoginHelper.ServerAdr
+                Dim connected As Boolean = False
                 Try
                     .Connect(True)
+                    connected = True
                     Dim rfc As New RentaTec.Customer.MessageCenter
                     Dim Ms As New RentaTec.Customer.SmsMessage
                     Ms.Msg = tbSmsMsg.Text
@@ -48,9 +50,15 @@ Public Class Form1
                         MsgBox("Meldingen ble sendt", MsgBoxStyle.Information, "Melding sendt")
                         tbSmsMsg.Text = ""
                         tbSmsNumbers.Text = ""
+                    Else
+                        MsgBox("Meldingen ble ikke sendt.", MsgBoxStyle.Critical, "Melding ikke sendt")
                     End If
                     .Close()
                 Catch ex As Exception
+                    If connected Then
+                        MsgBox("Meldingen ble ikke sendt: " & ex.Message, MsgBoxStyle.Critical, "Melding ikke sendt")
+                        Exit Sub
+                    End If
                     MsgBox("Kunne ikke koble til LordeVan. Vennligst legg inn serveradresse og brukerinformasjon.", MsgBoxStyle.Critical, "Kunne ikke logge inn")
                     Dim fb As New SetUser
                     If fb.ShowDialog = DialogResult.Cancel Then
@@ -99,6 +107,8 @@ Public Class Form1
             Else
                 Dim usrconnect As String = "" & fb.tbServerAdr.Text & vbNewLine & fb.tbUserId.Text & vbNewLine & fb.tbPassword.Text & vbNewLine & "Yes"
                 IO.File.WriteAllText(configpath & "\UserSettings.txt", usrconnect)
+                MsgBox("Programmet må startes på nytt for at de nye innstillingene skal tre i kraft. Trykk OK og start deretter programmet på nytt.", MsgBoxStyle.Information, "Omstart kreves")
+                Me.Close()
             End If
         End Try
     End Sub
@@ -125,6 +135,7 @@ Public Class Form1
         If MeldingsTekstValg.ShowDialog = DialogResult.OK Then
             tbSmsMsg.Text = MeldingsTekstValg.ValgtFastTekst
         End If
+        MeldingsTekstValg.Dispose()
 
     End Sub
 End Class
