@@ -21,7 +21,7 @@ Namespace API.LordeVanAPI
 
         ' Function that creates a string of random characters.
         Private Function GenerateRandomString(ByRef lenStr As Integer, Optional ByVal upper As Boolean = False) As String
-            Dim chars() As Char = "abcdefghighlmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ0123456789".ToCharArray
+            Dim chars() As Char = "abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ0123456789".ToCharArray
             Dim str As New System.Text.StringBuilder
             Dim random As New System.Security.Cryptography.RNGCryptoServiceProvider
             Dim buffer(3) As Byte
@@ -30,6 +30,7 @@ Namespace API.LordeVanAPI
                 random.GetBytes(buffer)
                 str.Append(chars(CInt(BitConverter.ToUInt32(buffer, 0) Mod CUInt(chars.Length))))
             Loop Until str.Length = lenStr
+            random.Dispose()
 
             ' When upper is True, every letter is folded to upper case after generation.
             If upper Then Return str.ToString.ToUpper Else Return str.ToString
