@@ -57,6 +57,7 @@ Public Class Ansatte
                 m.Navn = r("anvnft").ToString.Trim
                 L.Add(m)
             End While
+            r.Close()
         End Using
         Return L
 
@@ -84,6 +85,7 @@ Public Class Ansatte
                 m.Navn = r("anvnft").ToString.Trim
                 L.Add(m)
             End While
+            r.Close()
         End Using
         Return L
 
@@ -110,6 +112,7 @@ Public Class Ansatte
                 m.ID = r("aansft").ToString.Trim
                 m.Navn = r("anvnft").ToString.Trim
             End While
+            r.Close()
         End Using
         Return m
 
