@@ -226,22 +226,25 @@ Public Class Bestillingsforslag
 
             Dim dr As iDB2DataReader = cmd.ExecuteReader()
 
-            ' Columns 0 and 1 are skipped. Columns 2 to 5 must hold date or time values, because
-            ' they go straight into Date fields with no trimming or null handling.
-            If dr.Read Then
-                obj = New GenererBestillingsForslagStatus
-                obj.datostartet = dr(2)
-                obj.klokkenstartet = dr(3)
-                obj.datosistlaget = dr(4)
-                obj.klokkensistlaget = dr(5)
-                obj.startetav = dr(6).ToString.Trim
-                obj.melding = dr(7).ToString.Trim
-            Else
-                obj = Nothing
-            End If
+            Try
+                ' Columns 0 and 1 are skipped. Columns 2 to 5 must hold date or time values, because
+                ' they go straight into Date fields with no trimming or null handling.
+                If dr.Read Then
+                    obj = New GenererBestillingsForslagStatus
+                    obj.datostartet = dr(2)
+                    obj.klokkenstartet = dr(3)
+                    obj.datosistlaget = dr(4)
+                    obj.klokkensistlaget = dr(5)
+                    obj.startetav = dr(6).ToString.Trim
+                    obj.melding = dr(7).ToString.Trim
+                Else
+                    obj = Nothing
+                End If
 
-            dr.Close()
-            dr = Nothing
+            Finally
+                dr.Close()
+                dr = Nothing
+            End Try
 
         End Using
 
