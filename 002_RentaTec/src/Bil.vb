@@ -175,20 +175,23 @@ Partial Public Class Biladministrasjon
                 Dim dr As iDB2DataReader
                 dr = cmd.ExecuteReader()
 
-                While dr.Read = True
-                    Merknad = New Merknad
+                Try
+                    While dr.Read = True
+                        Merknad = New Merknad
 
 
-                    ' CStr and CInt throw on DBNull, so one row with a null text or sequence
-                    ' aborts the whole read.
-                    Merknad.Tekst = CStr(dr("manmfb"))
-                    Merknad.ID = CInt(dr("mseqfb"))
+                        ' CStr and CInt throw on DBNull, so one row with a null text or sequence
+                        ' aborts the whole read.
+                        Merknad.Tekst = CStr(dr("manmfb"))
+                        Merknad.ID = CInt(dr("mseqfb"))
 
-                    liste.Add(Merknad)
+                        liste.Add(Merknad)
 
-                End While
+                    End While
 
-                dr.Close()
+                Finally
+                    dr.Close()
+                End Try
                 dr = Nothing
             End Using
 
