@@ -261,8 +261,8 @@ Partial Public Class Biladministrasjon
 
         ''' <summary>
         ''' Sets the insurance company column bfslfb on the BREG row for regnr. Nothing in either
-        ''' argument is sent as "". Any exception from the update is caught and dropped, so the
-        ''' caller gets no sign of whether a row changed.
+        ''' argument is sent as "". Any exception from the update is passed on to the caller; the
+        ''' affected-row count is not reported.
         ''' </summary>
         Public Sub OppdaterSalgdataBilreg(ByVal regnr As String, ByVal forsikringsselskap As String, ByVal server As Iseries.Server)
             ' The literal ends with a double quote, so the table name only parses if
@@ -286,11 +286,7 @@ Partial Public Class Biladministrasjon
                 comm.Parameters.Add(In_Forsikringsselskap)
                 comm.Parameters.Add(In_Regnr)
 
-                Try
-                    comm.ExecuteNonQuery()
-                Catch ex As Exception
-
-                End Try
+                comm.ExecuteNonQuery()
 
             End Using
         End Sub
