@@ -44,143 +44,146 @@ Partial Public Class Biladministrasjon
                 command.Parameters.Add(ParRegnr)
                 Dim rs As iDB2DataReader = command.ExecuteReader
                 Dim i As Integer = 0
-                While rs.Read
-                    ' Sale and head fields are the same on every joined row, so they are read only
-                    ' from the first row.
-                    If i = 0 Then
-                        With Return_SolgtSekvens
-                            .Kode = rs("skodfb")
-                            .Regnr = rs("sregfb")
-                            .Sekvens = rs("sseqfb")
-                            .SolgtAv = rs("ssasfb")
-                            .SolgtDato = rs("ssdtfb")
-                            .InnbytteRegnr = rs("sibnfb")
-                            .RegistrertDato = rs("srgdfb")
-                            .KjoperKode = rs("skjkfb")
-                            .BetalingsBetingelse = rs("sbbkfb")
-                            .Forsikringselskap = rs("sfslfb")
-                            .LovetLevertDato = rs("slldfb")
-                            .EkstrautstyrLevert = rs("sexkfb")
-                            .FakturaKode = rs("sfkdfb")
-                            .Kontraktnr = rs("sktnfb")
-                            .KontraktDato = rs("skdtfb")
-                            .KontraktKundenr = rs("sfknfb")
-                            .KommisjonFakturanr = rs("skfnfb")
-                            .KommisjonDato = rs("smdtfb")
-                            .KommisjonFakturaKundenr = rs("skokfb")
-                            .Fakturanr = rs("sefnfb")
-                            .FakturaDato = rs("sedtfb")
-                            .FakturaKundenr = rs("sfakfb")
-                            .Kreditnotanr = rs("sknnfb")
-                            .KreditnotaDato = rs("sndtfb")
-                            .KreditnotaKundenr = rs("skrkfb")
-                            .Innbyttkode = rs("sinbfb")
-                            .Status = rs("sskifb")
-                            .SisteForfall = rs("ssfffb")
-                            .KmstandVedLevering = rs("skvlfb")
-                            .Fakturatype = rs("sftpfb")
-                            .Salgsted = rs("ssstfb")
-                            .InnbytteRegnrSekvens = rs("sibsfb")
-                        End With
-                        With Return_Faktura
-                            Dim head As New FakturaInfo.Head
-                            With head
-                                .Kode = rs("pkodfb")
-                                .Type = rs("ptypfb")
-                                .Ordrenr = rs("ponrfb")
-                                .Regnr = rs("pregfb")
-                                .Kundenr = rs("pknrfb")
-                                .Vareadressekode = rs("pvadfb")
-                                .Selgernr = rs("psnrfb")
-                                .Momskode = rs("pmvafb")
-                                .Rekvnr = rs("prekfb")
-                                .Fakturadato = rs("pfdtfb")
-                                .Fakturanr = rs("pfnrfb")
-                                .Salgskanal = rs("psknfb")
-                                .Telefonnr = rs("ptlffb")
-                                .Status = rs("pstsfb")
-                                .Pslqfb = rs("pslqfb")
-                                .Pqutfb = rs("pqutfb")
-                                .Lagernr = rs("plnrfb")
-                                .Lagersekvens = rs("pslsfb")
-                                .Solgtsekvens = rs("psssfb")
-                                .Ordredato = rs("podtfb")
-                                .Psqsfb = rs("psqsfb")
-                                .Sumlinjenr = rs("psqtfb")
-                                .Fakturatype = rs("pftpfb")
-                                .Hovedordrenr = rs("phonfb")
-                                .Betalingsmaatekode = rs("pbbkfb")
-                                .Salgstedkode = rs("psstfb")
-                                .Innbytteregnr = rs("pibnfb")
-                                .Bilkode = rs("pbkdfb")
-                                .Forfallsdato = rs("pffdfb")
-                                .Bilpris = rs("pb01fb")
-                                .Engangsavgift = rs("pb02fb")
-                                .Belop3 = rs("pb03fb")
-                                .Belop4 = rs("pb04fb")
-                                .Belop5 = rs("pb05fb")
-                                .Belop6 = rs("pb06fb")
-                                .Belop7 = rs("pb07fb")
-                                .Belop8 = rs("pb08fb")
-                                .Belop9 = rs("pb09fb")
-                                .Belop10 = rs("pb10fb")
+                Try
+                    While rs.Read
+                        ' Sale and head fields are the same on every joined row, so they are read only
+                        ' from the first row.
+                        If i = 0 Then
+                            With Return_SolgtSekvens
+                                .Kode = rs("skodfb")
+                                .Regnr = rs("sregfb")
+                                .Sekvens = rs("sseqfb")
+                                .SolgtAv = rs("ssasfb")
+                                .SolgtDato = rs("ssdtfb")
+                                .InnbytteRegnr = rs("sibnfb")
+                                .RegistrertDato = rs("srgdfb")
+                                .KjoperKode = rs("skjkfb")
+                                .BetalingsBetingelse = rs("sbbkfb")
+                                .Forsikringselskap = rs("sfslfb")
+                                .LovetLevertDato = rs("slldfb")
+                                .EkstrautstyrLevert = rs("sexkfb")
+                                .FakturaKode = rs("sfkdfb")
+                                .Kontraktnr = rs("sktnfb")
+                                .KontraktDato = rs("skdtfb")
+                                .KontraktKundenr = rs("sfknfb")
+                                .KommisjonFakturanr = rs("skfnfb")
+                                .KommisjonDato = rs("smdtfb")
+                                .KommisjonFakturaKundenr = rs("skokfb")
+                                .Fakturanr = rs("sefnfb")
+                                .FakturaDato = rs("sedtfb")
+                                .FakturaKundenr = rs("sfakfb")
+                                .Kreditnotanr = rs("sknnfb")
+                                .KreditnotaDato = rs("sndtfb")
+                                .KreditnotaKundenr = rs("skrkfb")
+                                .Innbyttkode = rs("sinbfb")
+                                .Status = rs("sskifb")
+                                .SisteForfall = rs("ssfffb")
+                                .KmstandVedLevering = rs("skvlfb")
+                                .Fakturatype = rs("sftpfb")
+                                .Salgsted = rs("ssstfb")
+                                .InnbytteRegnrSekvens = rs("sibsfb")
                             End With
-                            .Heading = head
-                        End With
-                    End If
-
-                    With Return_Faktura
-                        Dim Linje As New FakturaInfo.FakturaLinje
-                        With Linje
-                            .Kode = rs("qkodfb")
-                            .Ordrenr = rs("qonrfb")
-                            .Sekvensnr = rs("qseqfb")
-                            .Linjenr = rs("qlinfb")
-                            .Linjetypekode = rs("qltpfb")
-                            .Recordtype = rs("qrecfb")
-                            .Fritekst = rs("qtxtfb")
-                            .MvaLinje = rs("qmvlfb")
-                            .Netto = rs("qntofb")
-                            .Mvabelop = rs("qmvbfb")
-                            .Totalbelop = rs("qtotfb")
-                            .Mvagrunnlag = rs("qgrlfb")
-                            .Oresavrunding = rs("qorefb")
-                            .FaktiskMvagrunnlag = rs("qfgrfb")
-                            .Beloptekst = rs("qtx2fb")
-                            .Varenr = rs("qvnrfb")
-                            .Antall = rs("qantfb")
-                            .Enhetspris = rs("qbelfb")
-                            .Rabattprosent = rs("qrabfb")
-                            .Linjesum = rs("qlsmfb")
-                            .Momskode = rs("qmvafb")
-                            .Varegrnr = rs("qvgrfb")
-                            .Skaffekode = rs("qskdfb")
-                            .Nettopris = rs("qntifb")
-                            .Enhet = rs("qenhfb")
-                            .Salgskanal = rs("qsknfb")
-                            .Lagernr = rs("qlnrfb")
-                            .Transdato = rs("qtrdfb")
-                            .Tilbudskode = rs("qspkfb")
-                            .Selgernr = rs("qsnrfb")
-                            .AntallSumlinjer = rs("qaslfb")
-                            .DatafeltkodeLayout = rs("qdatfb")
-                        End With
-                        ' The line whose Sekvensnr equals the head's Sumlinjenr becomes Sumlinje.
-                        ' Heading is always set here, because the first row assigns it before any
-                        ' line is compared. The sum line is also kept in Linjer.
-                        If Linje.Sekvensnr = .Heading.Sumlinjenr Then
-                            .Sumlinje = Linje
+                            With Return_Faktura
+                                Dim head As New FakturaInfo.Head
+                                With head
+                                    .Kode = rs("pkodfb")
+                                    .Type = rs("ptypfb")
+                                    .Ordrenr = rs("ponrfb")
+                                    .Regnr = rs("pregfb")
+                                    .Kundenr = rs("pknrfb")
+                                    .Vareadressekode = rs("pvadfb")
+                                    .Selgernr = rs("psnrfb")
+                                    .Momskode = rs("pmvafb")
+                                    .Rekvnr = rs("prekfb")
+                                    .Fakturadato = rs("pfdtfb")
+                                    .Fakturanr = rs("pfnrfb")
+                                    .Salgskanal = rs("psknfb")
+                                    .Telefonnr = rs("ptlffb")
+                                    .Status = rs("pstsfb")
+                                    .Pslqfb = rs("pslqfb")
+                                    .Pqutfb = rs("pqutfb")
+                                    .Lagernr = rs("plnrfb")
+                                    .Lagersekvens = rs("pslsfb")
+                                    .Solgtsekvens = rs("psssfb")
+                                    .Ordredato = rs("podtfb")
+                                    .Psqsfb = rs("psqsfb")
+                                    .Sumlinjenr = rs("psqtfb")
+                                    .Fakturatype = rs("pftpfb")
+                                    .Hovedordrenr = rs("phonfb")
+                                    .Betalingsmaatekode = rs("pbbkfb")
+                                    .Salgstedkode = rs("psstfb")
+                                    .Innbytteregnr = rs("pibnfb")
+                                    .Bilkode = rs("pbkdfb")
+                                    .Forfallsdato = rs("pffdfb")
+                                    .Bilpris = rs("pb01fb")
+                                    .Engangsavgift = rs("pb02fb")
+                                    .Belop3 = rs("pb03fb")
+                                    .Belop4 = rs("pb04fb")
+                                    .Belop5 = rs("pb05fb")
+                                    .Belop6 = rs("pb06fb")
+                                    .Belop7 = rs("pb07fb")
+                                    .Belop8 = rs("pb08fb")
+                                    .Belop9 = rs("pb09fb")
+                                    .Belop10 = rs("pb10fb")
+                                End With
+                                .Heading = head
+                            End With
                         End If
 
-                        .Linjer.Add(Linje)
-                    End With
-                    i += 1
-                End While
-                Return_Solgt.SolgtSekvens = Return_SolgtSekvens
-                Return_Solgt.Faktura = Return_Faktura
+                        With Return_Faktura
+                            Dim Linje As New FakturaInfo.FakturaLinje
+                            With Linje
+                                .Kode = rs("qkodfb")
+                                .Ordrenr = rs("qonrfb")
+                                .Sekvensnr = rs("qseqfb")
+                                .Linjenr = rs("qlinfb")
+                                .Linjetypekode = rs("qltpfb")
+                                .Recordtype = rs("qrecfb")
+                                .Fritekst = rs("qtxtfb")
+                                .MvaLinje = rs("qmvlfb")
+                                .Netto = rs("qntofb")
+                                .Mvabelop = rs("qmvbfb")
+                                .Totalbelop = rs("qtotfb")
+                                .Mvagrunnlag = rs("qgrlfb")
+                                .Oresavrunding = rs("qorefb")
+                                .FaktiskMvagrunnlag = rs("qfgrfb")
+                                .Beloptekst = rs("qtx2fb")
+                                .Varenr = rs("qvnrfb")
+                                .Antall = rs("qantfb")
+                                .Enhetspris = rs("qbelfb")
+                                .Rabattprosent = rs("qrabfb")
+                                .Linjesum = rs("qlsmfb")
+                                .Momskode = rs("qmvafb")
+                                .Varegrnr = rs("qvgrfb")
+                                .Skaffekode = rs("qskdfb")
+                                .Nettopris = rs("qntifb")
+                                .Enhet = rs("qenhfb")
+                                .Salgskanal = rs("qsknfb")
+                                .Lagernr = rs("qlnrfb")
+                                .Transdato = rs("qtrdfb")
+                                .Tilbudskode = rs("qspkfb")
+                                .Selgernr = rs("qsnrfb")
+                                .AntallSumlinjer = rs("qaslfb")
+                                .DatafeltkodeLayout = rs("qdatfb")
+                            End With
+                            ' The line whose Sekvensnr equals the head's Sumlinjenr becomes Sumlinje.
+                            ' Heading is always set here, because the first row assigns it before any
+                            ' line is compared. The sum line is also kept in Linjer.
+                            If Linje.Sekvensnr = .Heading.Sumlinjenr Then
+                                .Sumlinje = Linje
+                            End If
 
-                rs.Close()
-                rs = Nothing
+                            .Linjer.Add(Linje)
+                        End With
+                        i += 1
+                    End While
+                    Return_Solgt.SolgtSekvens = Return_SolgtSekvens
+                    Return_Solgt.Faktura = Return_Faktura
+
+                Finally
+                    rs.Close()
+                    rs = Nothing
+                End Try
             End Using
 
             Return Return_Solgt
@@ -218,60 +221,63 @@ Partial Public Class Biladministrasjon
                 ' amount and 9 the customer number. The procedure must keep that column order.
                 Dim drx As iDB2DataReader = command.ExecuteReader
                 Dim sum As Decimal = 0
-                While drx.Read
-                    Dim Kode = drx.Item(0).ToString.Trim
-                    Dim beløp As String = drx.Item(3).ToString.Trim
-                    ' Dots are stripped before the Decimal conversion, so "1.250" becomes "1250".
-                    ' An empty amount counts as 0.
-                    beløp = beløp.Replace(".", "")
-                    If beløp = "" Then
-                        beløp = "0"
-                    End If
-                    Dim bearbeider = drx.Item(7).ToString.Trim 'telefon felt
-                    ' The date column must convert to Date, or the loop throws.
-                    Dim dato As Date = drx.Item(1)
-                    If dato >= fradato Then
-                        Dim innenforKoder As Boolean = False
-                        Dim minus As Boolean = False
-                        If sjekkKoder Then
-                            ' Only the first entry whose trimmed Kode matches is used. A later
-                            ' duplicate cannot change the sign. Belopbehandling "-" makes the
-                            ' amount negative, so "250" adds -250.
-                            For Each k In kodelist
-                                If k.Kode.Trim = Kode.Trim Then
-                                    innenforKoder = True
-                                    If k.Belopbehandling = "-" Then
-                                        minus = True
+                Try
+                    While drx.Read
+                        Dim Kode = drx.Item(0).ToString.Trim
+                        Dim beløp As String = drx.Item(3).ToString.Trim
+                        ' Dots are stripped before the Decimal conversion, so "1.250" becomes "1250".
+                        ' An empty amount counts as 0.
+                        beløp = beløp.Replace(".", "")
+                        If beløp = "" Then
+                            beløp = "0"
+                        End If
+                        Dim bearbeider = drx.Item(7).ToString.Trim 'telefon felt
+                        ' The date column must convert to Date, or the loop throws.
+                        Dim dato As Date = drx.Item(1)
+                        If dato >= fradato Then
+                            Dim innenforKoder As Boolean = False
+                            Dim minus As Boolean = False
+                            If sjekkKoder Then
+                                ' Only the first entry whose trimmed Kode matches is used. A later
+                                ' duplicate cannot change the sign. Belopbehandling "-" makes the
+                                ' amount negative, so "250" adds -250.
+                                For Each k In kodelist
+                                    If k.Kode.Trim = Kode.Trim Then
+                                        innenforKoder = True
+                                        If k.Belopbehandling = "-" Then
+                                            minus = True
+                                        End If
+                                        Exit For
                                     End If
-                                    Exit For
-                                End If
-                            Next
-                        End If
-                        ' With no internal customer numbers, only code "VI" or a listed code is
-                        ' counted.
-                        If interneKundNr.Count = 0 Then
-                            If Kode = "VI" Or innenforKoder Then
-                                If minus Then
-                                    beløp = CType(beløp, Decimal) * -1
-                                End If
-                                sum = sum + CType(beløp, Decimal)
+                                Next
                             End If
-                        Else
-                            ' And binds tighter than Or, so this reads as (internal customer And
-                            ' code VE or VI) Or listed code. A listed code is counted whatever the
-                            ' customer is. And and Or do not short-circuit, so column 9 is read on
-                            ' every dated row.
-                            If interneKundNr.Contains(drx.Item(9).ToString.Trim) And (Kode = "VE" Or Kode = "VI") Or innenforKoder Then 'For intern kostpris
-                                If minus Then
-                                    beløp = CType(beløp, Decimal) * -1
+                            ' With no internal customer numbers, only code "VI" or a listed code is
+                            ' counted.
+                            If interneKundNr.Count = 0 Then
+                                If Kode = "VI" Or innenforKoder Then
+                                    If minus Then
+                                        beløp = CType(beløp, Decimal) * -1
+                                    End If
+                                    sum = sum + CType(beløp, Decimal)
                                 End If
-                                sum = sum + CType(beløp, Decimal)
+                            Else
+                                ' And binds tighter than Or, so this reads as (internal customer And
+                                ' code VE or VI) Or listed code. A listed code is counted whatever the
+                                ' customer is. And and Or do not short-circuit, so column 9 is read on
+                                ' every dated row.
+                                If interneKundNr.Contains(drx.Item(9).ToString.Trim) And (Kode = "VE" Or Kode = "VI") Or innenforKoder Then 'For intern kostpris
+                                    If minus Then
+                                        beløp = CType(beløp, Decimal) * -1
+                                    End If
+                                    sum = sum + CType(beløp, Decimal)
+                                End If
                             End If
                         End If
-                    End If
-                End While
-                drx.Close()
-                drx = Nothing
+                    End While
+                Finally
+                    drx.Close()
+                    drx = Nothing
+                End Try
                 'Hent verdi fra ordre
                 Dim wsOrder As New WorkShop.WorkshopOrder
                 ' Open workshop orders for the vehicle are added without the fradato check.
@@ -321,55 +327,58 @@ Partial Public Class Biladministrasjon
                 command.Parameters.Add(ParReturkode)
                 Dim drx As iDB2DataReader = command.ExecuteReader
                 Dim sum As Decimal = 0
-                While drx.Read
-                    Dim Kode = drx.Item(0).ToString.Trim
-                    Dim beløp As String = drx.Item(3).ToString.Trim
-                    ' Dots are stripped before the Decimal conversion, so "1.250" becomes "1250".
-                    ' An empty amount counts as 0.
-                    beløp = beløp.Replace(".", "")
-                    If beløp = "" Then
-                        beløp = "0"
-                    End If
-                    Dim bearbeider = drx.Item(7).ToString.Trim 'telefon felt
-                    Dim dato As Date = drx.Item(1)
-                    If dato >= fradato Then
-                        Dim innenforKoder As Boolean = False
-                        Dim minus As Boolean = False
-                        If sjekkKoder Then
-                            ' The first matching code decides the result. Belopbehandling "-"
-                            ' negates the amount.
-                            For Each k In kodelist
-                                If k.Kode.Trim = Kode.Trim Then
-                                    innenforKoder = True
-                                    If k.Belopbehandling = "-" Then
-                                        minus = True
+                Try
+                    While drx.Read
+                        Dim Kode = drx.Item(0).ToString.Trim
+                        Dim beløp As String = drx.Item(3).ToString.Trim
+                        ' Dots are stripped before the Decimal conversion, so "1.250" becomes "1250".
+                        ' An empty amount counts as 0.
+                        beløp = beløp.Replace(".", "")
+                        If beløp = "" Then
+                            beløp = "0"
+                        End If
+                        Dim bearbeider = drx.Item(7).ToString.Trim 'telefon felt
+                        Dim dato As Date = drx.Item(1)
+                        If dato >= fradato Then
+                            Dim innenforKoder As Boolean = False
+                            Dim minus As Boolean = False
+                            If sjekkKoder Then
+                                ' The first matching code decides the result. Belopbehandling "-"
+                                ' negates the amount.
+                                For Each k In kodelist
+                                    If k.Kode.Trim = Kode.Trim Then
+                                        innenforKoder = True
+                                        If k.Belopbehandling = "-" Then
+                                            minus = True
+                                        End If
+                                        Exit For
                                     End If
-                                    Exit For
-                                End If
-                            Next
-                        End If
-                        If interneKundNr.Count = 0 Then
-                            If Kode = "VI" Or innenforKoder Then
-                                If minus Then
-                                    beløp = CType(beløp, Decimal) * -1
-                                End If
-                                sum = sum + CType(beløp, Decimal)
+                                Next
                             End If
-                        Else
-                            ' This reads as (internal customer And code VE or VI) Or listed code,
-                            ' because And binds tighter than Or. Listed codes count for any
-                            ' customer.
-                            If interneKundNr.Contains(drx.Item(9).ToString.Trim) And (Kode = "VE" Or Kode = "VI") Or innenforKoder Then 'For intern kostpris
-                                If minus Then
-                                    beløp = CType(beløp, Decimal) * -1
+                            If interneKundNr.Count = 0 Then
+                                If Kode = "VI" Or innenforKoder Then
+                                    If minus Then
+                                        beløp = CType(beløp, Decimal) * -1
+                                    End If
+                                    sum = sum + CType(beløp, Decimal)
                                 End If
-                                sum = sum + CType(beløp, Decimal)
+                            Else
+                                ' This reads as (internal customer And code VE or VI) Or listed code,
+                                ' because And binds tighter than Or. Listed codes count for any
+                                ' customer.
+                                If interneKundNr.Contains(drx.Item(9).ToString.Trim) And (Kode = "VE" Or Kode = "VI") Or innenforKoder Then 'For intern kostpris
+                                    If minus Then
+                                        beløp = CType(beløp, Decimal) * -1
+                                    End If
+                                    sum = sum + CType(beløp, Decimal)
+                                End If
                             End If
                         End If
-                    End If
-                End While
-                drx.Close()
-                drx = Nothing
+                    End While
+                Finally
+                    drx.Close()
+                    drx = Nothing
+                End Try
                 'Hent verdi fra ordre
                 Dim wsOrder As New WorkShop.WorkshopOrder
                 ' Order sums are added regardless of fradato.
