@@ -28,70 +28,73 @@ Partial Public Class Biladministrasjon
                 cmd.Parameters.AddWithValue("@regnr", If(regnr, ""))
                 Dim dr As IBM.Data.DB2.iSeries.iDB2DataReader
                 dr = cmd.ExecuteReader
-                Do While dr.Read
-                    Dim TmpLS As New LagerSekvens
-                    With TmpLS
-                        .Regnr = dr("LREGFB").ToString.Trim
-                        .Sekvens = dr("LSEQFB").ToString.Trim
-                        ' This runs another lookup for every row while this reader is still open
-                        ' on the same connection.
-                        .Solgtrapport = Biladministrasjon.Bil.HentSolgtRapport(.Regnr, .Sekvens, server)
-                        .Lagersted = dr("LLSTFB").ToString.Trim
+                Try
+                    Do While dr.Read
+                        Dim TmpLS As New LagerSekvens
+                        With TmpLS
+                            .Regnr = dr("LREGFB").ToString.Trim
+                            .Sekvens = dr("LSEQFB").ToString.Trim
+                            ' This runs another lookup for every row while this reader is still open
+                            ' on the same connection.
+                            .Solgtrapport = Biladministrasjon.Bil.HentSolgtRapport(.Regnr, .Sekvens, server)
+                            .Lagersted = dr("LLSTFB").ToString.Trim
 
-                        .Ansvarlig_selger = dr("LASLFB").ToString.Trim
-                        ' The name is the first 24 characters of the code text. If the join found
-                        ' no code row, or the text is shorter than 24 characters, Substring throws
-                        ' and the name is left empty.
-                        Try
-                            .Ansvarlig_selger_navn = dr("XTXTFB").ToString.Substring(0, 24).Trim
-                        Catch ex As Exception
-                            .Ansvarlig_selger_navn = ""
-                        End Try
-                        .BestNrImportor = dr("LBFIFB").ToString.Trim
-                        .BestiltDato = dr("LBDIFB").ToString.Trim
-                        ' Only a trimmed value of exactly six characters is used, and its last two
-                        ' characters are moved to the front. For example, "123456" becomes
-                        ' "561234". Any other length gives an empty string.
-                        If dr("lfpufb").ToString.Trim.Length = 6 Then
-                            .ForventetProduksjonsuke = dr("lfpufb").ToString.Trim.Substring(4, 2) & dr("lfpufb").ToString.Trim.Substring(0, 4)
-                        Else
-                            .ForventetProduksjonsuke = ""
-                        End If
-                        .ForventetLevertDato = dr("LFLIFB").ToString.Trim
-                        .FakturanrImportor = dr("LFNIFB").ToString.Trim
-                        .InngaendeFakturaDato = dr("LFIDFB").ToString.Trim
-                        .AnkommetLagerDato = dr("LIDTFB").ToString.Trim
-                        .FortolletDato = dr("LTDTFB").ToString.Trim
-                        .Tollnotatnr = dr("LTNTFB").ToString.Trim
-                        .ReservertTilDato = dr("LRTDFB").ToString.Trim
-                        .ReservertAv = dr("LRASFB").ToString.Trim
-                        .Status = dr("LSKIFB").ToString.Trim
-                        .Klargjoringskode = dr("LKKDFB").ToString.Trim
-                        .Lokalisering = dr("LLOKFB").ToString.Trim
-                        .ForventetSalgspris = dr("LFPRFB").ToString.Trim
-                        .SalgsmeldingSendDato = dr("LSMDFB").ToString.Trim
-                        .AvgittDato = dr("LADTFB").ToString.Trim
-                        .AvgittTilForhandlernr = dr("LAFNFB").ToString.Trim
-                        .AvbestiltDato = dr("LABDFB").ToString.Trim
-                        .ProdusertDato = dr("LPDTFB").ToString.Trim
+                            .Ansvarlig_selger = dr("LASLFB").ToString.Trim
+                            ' The name is the first 24 characters of the code text. If the join found
+                            ' no code row, or the text is shorter than 24 characters, Substring throws
+                            ' and the name is left empty.
+                            Try
+                                .Ansvarlig_selger_navn = dr("XTXTFB").ToString.Substring(0, 24).Trim
+                            Catch ex As Exception
+                                .Ansvarlig_selger_navn = ""
+                            End Try
+                            .BestNrImportor = dr("LBFIFB").ToString.Trim
+                            .BestiltDato = dr("LBDIFB").ToString.Trim
+                            ' Only a trimmed value of exactly six characters is used, and its last two
+                            ' characters are moved to the front. For example, "123456" becomes
+                            ' "561234". Any other length gives an empty string.
+                            If dr("lfpufb").ToString.Trim.Length = 6 Then
+                                .ForventetProduksjonsuke = dr("lfpufb").ToString.Trim.Substring(4, 2) & dr("lfpufb").ToString.Trim.Substring(0, 4)
+                            Else
+                                .ForventetProduksjonsuke = ""
+                            End If
+                            .ForventetLevertDato = dr("LFLIFB").ToString.Trim
+                            .FakturanrImportor = dr("LFNIFB").ToString.Trim
+                            .InngaendeFakturaDato = dr("LFIDFB").ToString.Trim
+                            .AnkommetLagerDato = dr("LIDTFB").ToString.Trim
+                            .FortolletDato = dr("LTDTFB").ToString.Trim
+                            .Tollnotatnr = dr("LTNTFB").ToString.Trim
+                            .ReservertTilDato = dr("LRTDFB").ToString.Trim
+                            .ReservertAv = dr("LRASFB").ToString.Trim
+                            .Status = dr("LSKIFB").ToString.Trim
+                            .Klargjoringskode = dr("LKKDFB").ToString.Trim
+                            .Lokalisering = dr("LLOKFB").ToString.Trim
+                            .ForventetSalgspris = dr("LFPRFB").ToString.Trim
+                            .SalgsmeldingSendDato = dr("LSMDFB").ToString.Trim
+                            .AvgittDato = dr("LADTFB").ToString.Trim
+                            .AvgittTilForhandlernr = dr("LAFNFB").ToString.Trim
+                            .AvbestiltDato = dr("LABDFB").ToString.Trim
+                            .ProdusertDato = dr("LPDTFB").ToString.Trim
 
-                        .Innpris = dr("LINPFB").ToString.Trim
-                        .BonusFraImportor = dr("LINBFB").ToString.Trim
-                        .Engangsavgift = dr("LB01FB").ToString.Trim
-                        .Ekstra1 = dr("LB02FB").ToString.Trim
-                        .Ekstra2 = dr("LB03FB").ToString.Trim
-                        .Ekstra3 = dr("LB04FB").ToString.Trim
-                        .Ekstra4 = dr("LB05FB").ToString.Trim
-                        .Ekstra5 = dr("LB06FB").ToString.Trim
-                        .Ekstra6 = dr("LB07FB").ToString.Trim
-                        .Ekstra7 = dr("LB08FB").ToString.Trim
-                        .Ekstra8 = dr("LB09FB").ToString.Trim
+                            .Innpris = dr("LINPFB").ToString.Trim
+                            .BonusFraImportor = dr("LINBFB").ToString.Trim
+                            .Engangsavgift = dr("LB01FB").ToString.Trim
+                            .Ekstra1 = dr("LB02FB").ToString.Trim
+                            .Ekstra2 = dr("LB03FB").ToString.Trim
+                            .Ekstra3 = dr("LB04FB").ToString.Trim
+                            .Ekstra4 = dr("LB05FB").ToString.Trim
+                            .Ekstra5 = dr("LB06FB").ToString.Trim
+                            .Ekstra6 = dr("LB07FB").ToString.Trim
+                            .Ekstra7 = dr("LB08FB").ToString.Trim
+                            .Ekstra8 = dr("LB09FB").ToString.Trim
 
-                    End With
-                    LagerSekvensListe.Add(TmpLS)
+                        End With
+                        LagerSekvensListe.Add(TmpLS)
 
-                Loop
-                dr.Close()
+                    Loop
+                Finally
+                    dr.Close()
+                End Try
                 dr = Nothing
 
             End Using
