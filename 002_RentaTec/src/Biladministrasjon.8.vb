@@ -122,85 +122,86 @@ Partial Public Class Biladministrasjon
                 DBCommand.Parameters.AddWithValue("@regnr", If(regnr, ""))
                 DBCommand.Connection = server.Connection
                 Dim DBReader As iDB2DataReader = DBCommand.ExecuteReader
+                Try
+                    Do While DBReader.Read
+                        With Opplysninger
+                            .Finnes = True
+                            ' The flag is only raised, so an earlier True survives a later row that
+                            ' has a different code.
+                            If DBReader("bkodfb").ToString.Trim = "U" Then
+                                .Utmeldt = True
+                            End If
+                            .Regnr = DBReader("bregfb")
+                            .Kundenr_eier = DBReader("benrfb")
+                            .Kundenavn_eier = DBReader("kundenavn_eier")
+                            .Kundenr_leaser = DBReader("bdnrfb")
+                            .Kundenavn_leaser = DBReader("kundenavn_leaser")
+                            .Kundenr_bruker = DBReader("bbnrfb")
+                            .Kundenavn_bruker = DBReader("kundenavn_bruker")
+                            .Kundenr_betaler = DBReader("bcnrfb")
+                            .Kundenavn_betaler = DBReader("kundenavn_betaler")
+                            .Motorvolum = DBReader("bvolfb")
+                            .Motornr = DBReader("bmnrfb")
+                            .Geartype = DBReader("bgarfb")
+                            .Drivhjulskode = DBReader("bathfb")
+                            .Biltype = DBReader("bbtpfb")
+                            .Bilkode = DBReader("bbkdfb")
+                            .utstyr_fra_imp = DBReader("befifb")
+                            .Chassisnr = DBReader("bchnfb")
+                            .Modellkode = DBReader("bmkdfb")
+                            .Modellbetegnelse = DBReader("bmbtfb")
+                            .Modellkodetekst = DBReader("modellkodetekst")
+                            .Teknisk_modellkode = DBReader("bmk2fb")
+                            .Teknisk_modellbetegnelse = DBReader("bmb2fb")
+                            .Siste_kmstand = DBReader("bkmsfb")
+                            .Dekkdimensjon = DBReader("bgumfb")
+                            .Forste_regdato = DBReader("bfrgfb")
+                            ' srgdfb comes from the joined sale row at bsssfb. It is the same column
+                            ' that OppdaterSistRegdato writes. With no sale row it is empty.
+                            .Siste_regdato = DBReader("srgdfb").ToString
+                            .Aarsmodell = DBReader("bmarfb")
+                            .Nokkelnr = DBReader("bnnrfb")
+                            .Siste_verkstedbesok = DBReader("bsvbfb")
+                            .Serviceavtalekode = DBReader("bsakfb")
+                            .Leasingkode = DBReader("bklbfb")
+                            .Serviceavtale_til_dato = DBReader("bavufb")
+                            ' The stored value 10101 is treated as no date and shown as empty.
+                            If .Serviceavtale_til_dato = "10101" Then .Serviceavtale_til_dato = ""
+                            .Internnr = DBReader("binrfb")
+                            .Utv_farge = DBReader("bfkufb")
+                            .Utv_farge_tekstFraKode = DBReader("fargekode_u")
+                            .Innv_farge = DBReader("bfkifb")
+                            .Innv_farge_tekstFraKode = DBReader("fargekode_i")
+                            .Typegodkjennelse = DBReader("btgkfb")
+                            .Bilmerke = DBReader("bmrkfb")
+                            .Forsikringsselskap = DBReader("bfslfb")
+                            .LagerSekvensGjeldende = DBReader("bslsfb")
+                            .SolgtSekvensGjeldende = DBReader("bsssfb")
+                            .Brukerkode_1 = DBReader("bbk1fb")
+                            .Brukerkode_2 = DBReader("bbk2fb")
+                            .Brukerkode_3 = DBReader("bbk3fb")
+                            .Brukerkode_4 = DBReader("bbk4fb")
+                            .Brukerkode_5 = DBReader("bbk5fb")
+                            .Statuskode = DBReader("bskdfb")
+                            .Vekt = DBReader("bvktfb")
+                            .Servicetabellkode = DBReader("bkvtfb")
+                            .Leasing_utlopsdato = DBReader("bldufb")
+                            ' The same 10101 value is cleared here as well.
+                            If .Leasing_utlopsdato = "10101" Then .Leasing_utlopsdato = ""
+                            .Gjenjkopsverdi = DBReader("bgkvfb")
+                            .PrisKmOverkjort = DBReader("bpkofb")
+                            .PrisKmUnderkjort = DBReader("bpkufb")
+                            .Klassifiseringskode_EU = DBReader("bklkfb")
+                            .Innkallingskode = DBReader("bklsfb")
+                            .PKKGjort = DBReader("bksdfb")
+                            .LeasingVerdikode = DBReader("bvkdfb")
 
-                Do While DBReader.Read
-                    With Opplysninger
-                        .Finnes = True
-                        ' The flag is only raised, so an earlier True survives a later row that
-                        ' has a different code.
-                        If DBReader("bkodfb").ToString.Trim = "U" Then
-                            .Utmeldt = True
-                        End If
-                        .Regnr = DBReader("bregfb")
-                        .Kundenr_eier = DBReader("benrfb")
-                        .Kundenavn_eier = DBReader("kundenavn_eier")
-                        .Kundenr_leaser = DBReader("bdnrfb")
-                        .Kundenavn_leaser = DBReader("kundenavn_leaser")
-                        .Kundenr_bruker = DBReader("bbnrfb")
-                        .Kundenavn_bruker = DBReader("kundenavn_bruker")
-                        .Kundenr_betaler = DBReader("bcnrfb")
-                        .Kundenavn_betaler = DBReader("kundenavn_betaler")
-                        .Motorvolum = DBReader("bvolfb")
-                        .Motornr = DBReader("bmnrfb")
-                        .Geartype = DBReader("bgarfb")
-                        .Drivhjulskode = DBReader("bathfb")
-                        .Biltype = DBReader("bbtpfb")
-                        .Bilkode = DBReader("bbkdfb")
-                        .utstyr_fra_imp = DBReader("befifb")
-                        .Chassisnr = DBReader("bchnfb")
-                        .Modellkode = DBReader("bmkdfb")
-                        .Modellbetegnelse = DBReader("bmbtfb")
-                        .Modellkodetekst = DBReader("modellkodetekst")
-                        .Teknisk_modellkode = DBReader("bmk2fb")
-                        .Teknisk_modellbetegnelse = DBReader("bmb2fb")
-                        .Siste_kmstand = DBReader("bkmsfb")
-                        .Dekkdimensjon = DBReader("bgumfb")
-                        .Forste_regdato = DBReader("bfrgfb")
-                        ' srgdfb comes from the joined sale row at bsssfb. It is the same column
-                        ' that OppdaterSistRegdato writes. With no sale row it is empty.
-                        .Siste_regdato = DBReader("srgdfb").ToString
-                        .Aarsmodell = DBReader("bmarfb")
-                        .Nokkelnr = DBReader("bnnrfb")
-                        .Siste_verkstedbesok = DBReader("bsvbfb")
-                        .Serviceavtalekode = DBReader("bsakfb")
-                        .Leasingkode = DBReader("bklbfb")
-                        .Serviceavtale_til_dato = DBReader("bavufb")
-                        ' The stored value 10101 is treated as no date and shown as empty.
-                        If .Serviceavtale_til_dato = "10101" Then .Serviceavtale_til_dato = ""
-                        .Internnr = DBReader("binrfb")
-                        .Utv_farge = DBReader("bfkufb")
-                        .Utv_farge_tekstFraKode = DBReader("fargekode_u")
-                        .Innv_farge = DBReader("bfkifb")
-                        .Innv_farge_tekstFraKode = DBReader("fargekode_i")
-                        .Typegodkjennelse = DBReader("btgkfb")
-                        .Bilmerke = DBReader("bmrkfb")
-                        .Forsikringsselskap = DBReader("bfslfb")
-                        .LagerSekvensGjeldende = DBReader("bslsfb")
-                        .SolgtSekvensGjeldende = DBReader("bsssfb")
-                        .Brukerkode_1 = DBReader("bbk1fb")
-                        .Brukerkode_2 = DBReader("bbk2fb")
-                        .Brukerkode_3 = DBReader("bbk3fb")
-                        .Brukerkode_4 = DBReader("bbk4fb")
-                        .Brukerkode_5 = DBReader("bbk5fb")
-                        .Statuskode = DBReader("bskdfb")
-                        .Vekt = DBReader("bvktfb")
-                        .Servicetabellkode = DBReader("bkvtfb")
-                        .Leasing_utlopsdato = DBReader("bldufb")
-                        ' The same 10101 value is cleared here as well.
-                        If .Leasing_utlopsdato = "10101" Then .Leasing_utlopsdato = ""
-                        .Gjenjkopsverdi = DBReader("bgkvfb")
-                        .PrisKmOverkjort = DBReader("bpkofb")
-                        .PrisKmUnderkjort = DBReader("bpkufb")
-                        .Klassifiseringskode_EU = DBReader("bklkfb")
-                        .Innkallingskode = DBReader("bklsfb")
-                        .PKKGjort = DBReader("bksdfb")
-                        .LeasingVerdikode = DBReader("bvkdfb")
-
-                    End With
-                Loop
-
-                ' The reader must be closed before the same command is executed again.
-                DBReader.Close()
+                        End With
+                    Loop
+                Finally
+                    ' The reader must be closed before the same command is executed again.
+                    DBReader.Close()
+                End Try
 
                 If Not Opplysninger.LagerSekvensGjeldende.Trim = "" Then
 
