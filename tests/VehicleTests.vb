@@ -15,10 +15,12 @@ Public Class VehicleTests
     <Fact>
     Public Sub VH_J1_TranslateAndRegisterBrandAndModelCodes()
         Dim server = Connect()
-        Exec(server, "delete from qs36f.""D.BKOD"" where xtypfb in ('A', 'J') and (xtxtfb in ('Passat GTE', 'Mercedes Benz Trucks', 'VOLVO') or xkeyfb in ('MERCEDESBENZ', 'VOLVO'))")
+        Exec(server, "delete from qs36f.""D.BKOD"" where xtypfb in ('A', 'J') and (xtxtfb in ('Passat GTE', 'Passat GTE Sport', 'Mercedes Benz Trucks', 'VOLVO') or xkeyfb in ('MERCEDESBENZ', 'VOLVO'))")
         Dim modell = Admin.RegistrerModellkoden("Passat GTE", server)
         Assert.Matches("^[A-J]{4}\d{4}[A-J]{4}$", modell)
         Assert.Equal("Passat GTE", Admin.HentModellteksten(modell, server))
+        ' A second model in the same second gets a key of its own.
+        Assert.Equal("Passat GTE Sport", Admin.HentModellteksten(Admin.RegistrerModellkoden("Passat GTE Sport", server), server))
         Assert.Equal("", Admin.HentModellkoden("Passat GTE", server)) ' matched upper-cased, stored as given
         Assert.Equal("", Admin.HentModellteksten("UKJENT", server))
 

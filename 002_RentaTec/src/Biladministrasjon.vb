@@ -136,8 +136,7 @@ Partial Public Class Biladministrasjon
 
         ''' <summary>
         ''' Creates a new model code row of type 'A' and returns its key. When the generated key
-        ''' already exists no row is inserted, yet that key is still returned, so it then points at
-        ''' the existing row's text.
+        ''' already exists, a new key is generated a second later until an unused one is found.
         ''' </summary>
         Public Shared Function RegistrerModellkoden(ByVal modelltekst As String, ByVal server As Iseries.Server) As String
             Dim libKode As String = SystemSettings.LibPath & ".BKOD"""
@@ -148,6 +147,8 @@ Partial Public Class Biladministrasjon
             Using comm As New iDB2.iDB2Command
                 comm.Connection = server.Connection
 
+                Do
+                    eksisterendeModell = False
                 comm.CommandText = "select * from " & libKode & " where xkeyfb='" & modellkode & "' and xtypfb='A'"
                 Dim r As iDB2.iDB2DataReader = comm.ExecuteReader
 
@@ -157,6 +158,11 @@ Partial Public Class Biladministrasjon
 
                 r.Close()
                 r = Nothing
+                    If eksisterendeModell = True Then
+                        System.Threading.Thread.Sleep(1000)
+                        modellkode = OpprettTilfeldigModellkode()
+                    End If
+                Loop While eksisterendeModell
                 ' The select bound no parameters, so @tekst is the only parameter on the reused
                 ' command.
                 If eksisterendeModell = False Then
@@ -627,31 +633,34 @@ Partial Public Class Biladministrasjon
                         command.Connection = server.Connection
 
                         Dim r As iDB2.iDB2DataReader = command.ExecuteReader
+                        Try
 
-                        Do While r.Read
-                            Dim temInfo As New SynkBilInfo
-                            With temInfo
-                                .Aarsmodell = r.Item("aarsmodell").ToString.Trim
-                                .Biltype = r.Item("biltype").ToString.Trim
-                                .Chassisnr = r.Item("chassisnr").ToString.Trim
-                                .Dekkdimensjon = r.Item("dekkdim").ToString.Trim
-                                .Drivhjul = r.Item("drivhjul").ToString.Trim
-                                .ForsteGangRegistrert = r.Item("forstegangreg").ToString.Trim
-                                .Girkode = r.Item("girkode").ToString.Trim
-                                .Merke = r.Item("merke").ToString.Trim
-                                .Modell = r.Item("modell").ToString.Trim
-                                .Modellbeskrivelse = r.Item("modellbeskrivelse").ToString.Trim
-                                .Motorvolum = r.Item("motorvolum").ToString.Trim
-                                .Regnr = r.Item("regnr").ToString.Trim
-                                .Typegodkjenningskode = r.Item("typegodkjenning").ToString.Trim
-                                .UtvendigFarge = r.Item("utvfarge").ToString.Trim
-                                .Vekt = r.Item("vekt").ToString.Trim
-                            End With
+                            Do While r.Read
+                                Dim temInfo As New SynkBilInfo
+                                With temInfo
+                                    .Aarsmodell = r.Item("aarsmodell").ToString.Trim
+                                    .Biltype = r.Item("biltype").ToString.Trim
+                                    .Chassisnr = r.Item("chassisnr").ToString.Trim
+                                    .Dekkdimensjon = r.Item("dekkdim").ToString.Trim
+                                    .Drivhjul = r.Item("drivhjul").ToString.Trim
+                                    .ForsteGangRegistrert = r.Item("forstegangreg").ToString.Trim
+                                    .Girkode = r.Item("girkode").ToString.Trim
+                                    .Merke = r.Item("merke").ToString.Trim
+                                    .Modell = r.Item("modell").ToString.Trim
+                                    .Modellbeskrivelse = r.Item("modellbeskrivelse").ToString.Trim
+                                    .Motorvolum = r.Item("motorvolum").ToString.Trim
+                                    .Regnr = r.Item("regnr").ToString.Trim
+                                    .Typegodkjenningskode = r.Item("typegodkjenning").ToString.Trim
+                                    .UtvendigFarge = r.Item("utvfarge").ToString.Trim
+                                    .Vekt = r.Item("vekt").ToString.Trim
+                                End With
 
-                            returnValue.Add(temInfo)
-                        Loop
+                                returnValue.Add(temInfo)
+                            Loop
 
-                        r.Close()
+                        Finally
+                            r.Close()
+                        End Try
                         r = Nothing
 
 
