@@ -121,40 +121,35 @@ Public Class LagerBil
         Dim strMonth As String
         Dim StrParam As String
         Dim IntParam As Integer
-        ' Every exception is caught and discarded here, whether it comes from building the date or
-        ' from the database. The caller gets no signal whether the row was updated. A registration
-        ' number that matches no row also passes silently, because the row count from
-        ' ExecuteNonQuery is ignored.
-        Try
-            ' Year, Month and Day are Integers assigned to String variables. This relies on the
-            ' implicit conversion of Visual Basic and would not compile under Option Strict On.
-            strFullYear = regdato.Year
-            strMonth = regdato.Month
-            strDay = regdato.Day
-            ' Month and day are padded to two digits so the string always splits the same way.
-            ' Without the padding, month 1 day 13 and month 11 day 3 would both end in 113. The
-            ' year is not padded, so a year below 1000 gives fewer than eight digits: year 999,
-            ' month 3, day 5 gives 9990305.
-            If strMonth.Length = 1 Then strMonth = "0" + strMonth
-            If strDay.Length = 1 Then strDay = "0" + strDay
-            StrParam = strFullYear & strMonth & strDay
-            ' The eight-digit yyyymmdd value always fits an Integer. The largest Date, day 31 of
-            ' month 12 of year 9999, gives 99991231, well below 2147483647.
-            IntParam = CInt(StrParam)
-            Using cmd As New iDB2Command
-                ' The date goes into the statement text as an integer literal, while the
-                ' registration number is bound as a parameter. Rows whose bkodfb is 'U' are left
-                ' unchanged, and every other row for this registration number is updated.
-                cmd.CommandText = "update " & breg & " set bfrgfb =" & IntParam & " where bregfb=? and bkodfb <> 'U'"
-                Dim pRegnr As New iDB2Parameter("regnr", iDB2DbType.iDB2Char)
-                pRegnr.Value = If(Regnr, "")
-                cmd.Parameters.Add(pRegnr)
-                cmd.Connection = server.Connection
-                cmd.ExecuteNonQuery()
-            End Using
-        Catch ex As Exception
-
-        End Try
+        ' Every exception is passed on to the caller, whether it comes from building the date or
+        ' from the database. A registration number that matches no row passes silently, because
+        ' the row count from ExecuteNonQuery is ignored.
+        ' Year, Month and Day are Integers assigned to String variables. This relies on the
+        ' implicit conversion of Visual Basic and would not compile under Option Strict On.
+        strFullYear = regdato.Year
+        strMonth = regdato.Month
+        strDay = regdato.Day
+        ' Month and day are padded to two digits so the string always splits the same way.
+        ' Without the padding, month 1 day 13 and month 11 day 3 would both end in 113. The
+        ' year is not padded, so a year below 1000 gives fewer than eight digits: year 999,
+        ' month 3, day 5 gives 9990305.
+        If strMonth.Length = 1 Then strMonth = "0" + strMonth
+        If strDay.Length = 1 Then strDay = "0" + strDay
+        StrParam = strFullYear & strMonth & strDay
+        ' The eight-digit yyyymmdd value always fits an Integer. The largest Date, day 31 of
+        ' month 12 of year 9999, gives 99991231, well below 2147483647.
+        IntParam = CInt(StrParam)
+        Using cmd As New iDB2Command
+            ' The date goes into the statement text as an integer literal, while the
+            ' registration number is bound as a parameter. Rows whose bkodfb is 'U' are left
+            ' unchanged, and every other row for this registration number is updated.
+            cmd.CommandText = "update " & breg & " set bfrgfb =" & IntParam & " where bregfb=? and bkodfb <> 'U'"
+            Dim pRegnr As New iDB2Parameter("regnr", iDB2DbType.iDB2Char)
+            pRegnr.Value = If(Regnr, "")
+            cmd.Parameters.Add(pRegnr)
+            cmd.Connection = server.Connection
+            cmd.ExecuteNonQuery()
+        End Using
     End Sub
 
     ''' <summary>
