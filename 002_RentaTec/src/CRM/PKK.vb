@@ -453,8 +453,9 @@ Public Class PKK
 
                 .Parameters.Add(klass)
 
+                Dim re As iDB2DataReader = Nothing
                 Try
-                    Dim re As iDB2DataReader = .ExecuteReader
+                    re = .ExecuteReader
                     Do While re.Read
                         Dim pkki As New PKK_Regnr
                         With pkki
@@ -516,6 +517,8 @@ Public Class PKK
                     re = Nothing
                 Catch ex As Exception
 
+                Finally
+                    If re IsNot Nothing Then re.Close()
                 End Try
 
 
