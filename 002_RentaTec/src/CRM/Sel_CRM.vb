@@ -39,56 +39,59 @@ Namespace CRM
 				command.Connection = server.Connection
 
 				Dim reader As iDB2.iDB2DataReader = command.ExecuteReader()
+				Try
 
-				While (reader.Read())
-					Dim itm As New SelCrmListItem
-					With itm
-						' Except for the fields set inside and after the version check, values are
-						' not trimmed, so char columns keep their trailing blanks.
-						.regnr = reader.Item(0).ToString
-						.kundenr = reader.Item(1).ToString
-						.biltype = reader.Item(2).ToString
-						.bilkode = reader.Item(3).ToString
-						.km_siden_verkbes = reader.Item(4).ToString
-						.mnd_siden_verkbes = reader.Item(5).ToString
-						.siste_kmstand = reader.Item(6).ToString
-						.ber_km_pr_dag = reader.Item(7).ToString
-						.f_regdato = reader.Item(8).ToString
-						.aarsmod = reader.Item(9).ToString
-						.dato_siste_verkbes = reader.Item(10).ToString
-						.servavtkode = reader.Item(11).ToString
-						.servavtutl = reader.Item(12).ToString
-						.bilstatuskode = reader.Item(13).ToString
-						.servtabkode = reader.Item(14).ToString
-						.berkmstand = reader.Item(15).ToString
-						.tlfpriv = reader.Item(16).ToString
-						.modbet = reader.Item(17).ToString
-						.eiersnavn = reader.Item(18).ToString
-						.eiersadr = reader.Item(19).ToString
-						.eiersadr2 = reader.Item(20).ToString
-						.postadr = reader.Item(21).ToString
-						.bilmerke = reader.Item(22).ToString
-						.aktkode = reader.Item(23).ToString
-						.modellkode = reader.Item(24).ToString
-						.mobilnr = reader.Item(25).ToString
+					While (reader.Read())
+						Dim itm As New SelCrmListItem
+						With itm
+							' Except for the fields set inside and after the version check, values are
+							' not trimmed, so char columns keep their trailing blanks.
+							.regnr = reader.Item(0).ToString
+							.kundenr = reader.Item(1).ToString
+							.biltype = reader.Item(2).ToString
+							.bilkode = reader.Item(3).ToString
+							.km_siden_verkbes = reader.Item(4).ToString
+							.mnd_siden_verkbes = reader.Item(5).ToString
+							.siste_kmstand = reader.Item(6).ToString
+							.ber_km_pr_dag = reader.Item(7).ToString
+							.f_regdato = reader.Item(8).ToString
+							.aarsmod = reader.Item(9).ToString
+							.dato_siste_verkbes = reader.Item(10).ToString
+							.servavtkode = reader.Item(11).ToString
+							.servavtutl = reader.Item(12).ToString
+							.bilstatuskode = reader.Item(13).ToString
+							.servtabkode = reader.Item(14).ToString
+							.berkmstand = reader.Item(15).ToString
+							.tlfpriv = reader.Item(16).ToString
+							.modbet = reader.Item(17).ToString
+							.eiersnavn = reader.Item(18).ToString
+							.eiersadr = reader.Item(19).ToString
+							.eiersadr2 = reader.Item(20).ToString
+							.postadr = reader.Item(21).ToString
+							.bilmerke = reader.Item(22).ToString
+							.aktkode = reader.Item(23).ToString
+							.modellkode = reader.Item(24).ToString
+							.mobilnr = reader.Item(25).ToString
 
-						' This is a string comparison, so it only orders versions correctly when
-						' both are five-digit zero-padded values, such as 01949 < 01950 < 02000.
-						' Below that version, postnr, land and poststed stay empty.
-						If SystemSettings.i5_wg_version >= "01950" Then
-							.postnr = reader.Item(26).ToString.Trim
-							.land = reader.Item(27).ToString.Trim
-							.poststed = reader.Item(21).ToString.Trim
-						End If
-						.Samtykke_reklame = reader.Item(28).ToString.Trim
-						.Reservasjonskode = reader.Item(29).ToString.Trim
-					End With
+							' This is a string comparison, so it only orders versions correctly when
+							' both are five-digit zero-padded values, such as 01949 < 01950 < 02000.
+							' Below that version, postnr, land and poststed stay empty.
+							If SystemSettings.i5_wg_version >= "01950" Then
+								.postnr = reader.Item(26).ToString.Trim
+								.land = reader.Item(27).ToString.Trim
+								.poststed = reader.Item(21).ToString.Trim
+							End If
+							.Samtykke_reklame = reader.Item(28).ToString.Trim
+							.Reservasjonskode = reader.Item(29).ToString.Trim
+						End With
 
-					items.Add(itm)
-				End While
+						items.Add(itm)
+					End While
 
-				reader.Close()
-				reader = Nothing
+				Finally
+					reader.Close()
+					reader = Nothing
+				End Try
 
 			End Using
 
