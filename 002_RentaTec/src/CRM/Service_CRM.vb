@@ -38,58 +38,61 @@ Public Class Service_CRM
             kode.Value = aarsak
             cmd.Parameters.Add(kode)
             Dim rdr As iDB2DataReader = cmd.ExecuteReader()
-            While rdr.Read
-                Dim cust As New Service_Regnr
-                With cust
-                    ' Columns are read by position, so this mapping must follow the procedure's
-                    ' column order. Each value is turned into trimmed text, and a database null
-                    ' becomes "".
-                    .Regnr = (rdr(0)).ToString.Trim()
-                    .Kundenr = (rdr(1)).ToString.Trim()
-                    .BeregnetService = (rdr(2)).ToString.Trim()
-                    .BeregnetNesteServiceDato = (rdr(3)).ToString.Trim()
-                    .SisteVerkstedbesokKmstand = (rdr(4)).ToString.Trim()
-                    .SisteVerkstedbesokDato = (rdr(5)).ToString.Trim()
-                    .Aarsakskode = (rdr(6)).ToString.Trim()
-                    .Serviceavtalekode = (rdr(7)).ToString.Trim()
-                    .Serviceavtaledato = (rdr(8)).ToString.Trim()
-                    .Leasingkode = (rdr(9)).ToString.Trim()
-                    .Biltype = (rdr(10)).ToString.Trim()
-                    .Bilkode = (rdr(11)).ToString.Trim()
-                    .Navn = (rdr(12)).ToString.Trim()
-                    .Adresse1 = (rdr(13)).ToString.Trim()
-                    .Adresse2 = (rdr(14)).ToString.Trim()
-                    .Postadresse = (rdr(15)).ToString.Trim()
-                    .Mobilnr = (rdr(16)).ToString.Trim()
-                    .Merke = (rdr(17)).ToString.Trim()
-                    .Modellkode = (rdr(18)).ToString.Trim()
-                    .Modellbetegnelse = (rdr(19)).ToString.Trim()
-                    .Fregdato = (rdr(20)).ToString.Trim()
-                    .Aarsmodell = (rdr(21)).ToString.Trim()
-                    .BeregnetServiceTekst = (rdr(22)).ToString.Trim()
-                    .BeregnetKmStand() = (rdr(23)).ToString.Trim()
-                    ' Takes the last four characters of an eight-character date, for example
-                    ' "01022015" gives 2015. A date of any other length gives 0. CInt throws if
-                    ' those four characters are not digits.
-                    .FregDatoAar = CInt(fraar(.Fregdato))
-                    ' The version is compared as text. This orders versions correctly only while
-                    ' both sides are zero-padded to the same width, for example "01960" >=
-                    ' "01950".
-                    If SystemSettings.i5_wg_version >= "01950" Then
-                        .Postnr = (rdr(24)).ToString.Trim()
-                        .Poststed = (rdr(15)).ToString.Trim()
-                        .Land = (rdr(25)).ToString.Trim()
-                    End If
-                    ' These two columns are read whatever the version, so the procedure must
-                    ' always return at least 28 columns.
-                    .Samtykke = (rdr(26)).ToString.Trim()
-                    .Reservasjonskode = (rdr(27)).ToString.Trim()
+            Try
+                While rdr.Read
+                    Dim cust As New Service_Regnr
+                    With cust
+                        ' Columns are read by position, so this mapping must follow the procedure's
+                        ' column order. Each value is turned into trimmed text, and a database null
+                        ' becomes "".
+                        .Regnr = (rdr(0)).ToString.Trim()
+                        .Kundenr = (rdr(1)).ToString.Trim()
+                        .BeregnetService = (rdr(2)).ToString.Trim()
+                        .BeregnetNesteServiceDato = (rdr(3)).ToString.Trim()
+                        .SisteVerkstedbesokKmstand = (rdr(4)).ToString.Trim()
+                        .SisteVerkstedbesokDato = (rdr(5)).ToString.Trim()
+                        .Aarsakskode = (rdr(6)).ToString.Trim()
+                        .Serviceavtalekode = (rdr(7)).ToString.Trim()
+                        .Serviceavtaledato = (rdr(8)).ToString.Trim()
+                        .Leasingkode = (rdr(9)).ToString.Trim()
+                        .Biltype = (rdr(10)).ToString.Trim()
+                        .Bilkode = (rdr(11)).ToString.Trim()
+                        .Navn = (rdr(12)).ToString.Trim()
+                        .Adresse1 = (rdr(13)).ToString.Trim()
+                        .Adresse2 = (rdr(14)).ToString.Trim()
+                        .Postadresse = (rdr(15)).ToString.Trim()
+                        .Mobilnr = (rdr(16)).ToString.Trim()
+                        .Merke = (rdr(17)).ToString.Trim()
+                        .Modellkode = (rdr(18)).ToString.Trim()
+                        .Modellbetegnelse = (rdr(19)).ToString.Trim()
+                        .Fregdato = (rdr(20)).ToString.Trim()
+                        .Aarsmodell = (rdr(21)).ToString.Trim()
+                        .BeregnetServiceTekst = (rdr(22)).ToString.Trim()
+                        .BeregnetKmStand() = (rdr(23)).ToString.Trim()
+                        ' Takes the last four characters of an eight-character date, for example
+                        ' "01022015" gives 2015. A date of any other length gives 0. CInt throws if
+                        ' those four characters are not digits.
+                        .FregDatoAar = CInt(fraar(.Fregdato))
+                        ' The version is compared as text. This orders versions correctly only while
+                        ' both sides are zero-padded to the same width, for example "01960" >=
+                        ' "01950".
+                        If SystemSettings.i5_wg_version >= "01950" Then
+                            .Postnr = (rdr(24)).ToString.Trim()
+                            .Poststed = (rdr(15)).ToString.Trim()
+                            .Land = (rdr(25)).ToString.Trim()
+                        End If
+                        ' These two columns are read whatever the version, so the procedure must
+                        ' always return at least 28 columns.
+                        .Samtykke = (rdr(26)).ToString.Trim()
+                        .Reservasjonskode = (rdr(27)).ToString.Trim()
 
-                End With
-                list.Add(cust)
-            End While
-            rdr.Close()
-            rdr = Nothing
+                    End With
+                    list.Add(cust)
+                End While
+            Finally
+                rdr.Close()
+                rdr = Nothing
+            End Try
         End Using
         Return list
     End Function
