@@ -11,16 +11,17 @@ Public Class MessageCenter
     ''' one.
     ''' </summary>
     Public Sub OppdaterFastMeldingstekstBrukt(id As Integer, server As Iseries.Server)
-        Dim year As String = Date.Now.Year
-        Dim mnd As String = Date.Now.Month
+        Dim naa As Date = Date.Now
+        Dim year As String = naa.Year
+        Dim mnd As String = naa.Month
         ' Padding, e.g. hour 9 to 09, keeps the stamp at twelve digits, so "sistbrukt" ordering by
         ' number also orders by time.
         If mnd.Length = 1 Then mnd = "0" & mnd
-        Dim dag As String = Date.Now.Day
+        Dim dag As String = naa.Day
         If dag.Length = 1 Then dag = "0" & dag
-        Dim time As String = Date.Now.Hour
+        Dim time As String = naa.Hour
         If time.Length = 1 Then time = "0" & time
-        Dim minut As String = Date.Now.Minute
+        Dim minut As String = naa.Minute
         If minut.Length = 1 Then minut = "0" & minut
         Dim countvalue As Integer = 0
 
@@ -143,8 +144,9 @@ Public Class MessageCenter
             Dim pTil As New iDB2Parameter("tildato", iDB2DbType.iDB2Char)
             pTil.Value = tildato
             cmd.Parameters.Add(pTil)
+            Dim reader As iDB2DataReader = Nothing
             Try
-                Dim reader As iDB2DataReader = cmd.ExecuteReader
+                reader = cmd.ExecuteReader
                 Do While reader.Read
                     Dim itm As New MsgHistorikkItem
 
@@ -171,6 +173,8 @@ Public Class MessageCenter
                 reader = Nothing
             Catch ex As Exception
 
+            Finally
+                If reader IsNot Nothing AndAlso Not reader.IsClosed Then reader.Close()
             End Try
         End Using
 
@@ -272,14 +276,14 @@ Public Class MessageCenter
         End If
 
         If Subject <> "" Then
-            startup = startup & "?subject=" & Subject
+            startup = startup & "?subject=" & Uri.EscapeDataString(Subject)
         End If
 
         If Body <> "" Then
             ' Only the first query part takes "?", so the body uses "&" when a subject came before
             ' it.
             startup = startup & IIf(Subject = "", "?", "&")
-            startup = startup & "body=" & Body
+            startup = startup & "body=" & Uri.EscapeDataString(Body)
         End If
 
         Try
