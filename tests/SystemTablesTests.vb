@@ -12,6 +12,7 @@ Public Class SystemTablesTests
         Assert.False(SystemInfo.SjekkTabellFinnes(server, "BFAKTYPER"))
         SystemInfo.LagBfaktyperTabell(server)
         SystemInfo.LagOmregAvgTabell(server)
+        SystemInfo.LagOmregAvgTabell(server) ' on the existing table: no second set of rows
         SystemInfo.LagBilfaktEkstraTabell(server)
         SystemInfo.OppgraderBilfaktEkstraTabell(server)
         SystemInfo.LagFolinjerTabell(server)

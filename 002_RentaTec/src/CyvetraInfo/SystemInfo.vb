@@ -676,7 +676,7 @@ Public Class SystemInfo
     End Sub
     ''' <summary>
     ''' Creates OMREGAVG with every numeric column NOT NULL and no defaults, so each insert must
-    ''' supply all five numbers. It then always tries to insert the default rows.
+    ''' supply all five numbers. It then tries to insert the default rows when the create succeeded.
     ''' </summary>
     Public Shared Sub LagOmregAvgTabell(ByVal server As RentaTec.Iseries.Server)
         Dim sqlcreate As String = "CREATE TABLE " & SystemSettings.Sql_Write_Lib & ".OMREGAVG ( " & _
@@ -729,15 +729,16 @@ Public Class SystemInfo
                 End Try
 
             End If
-        End Using
-        ' This runs whether or not the create succeeded, and every error is swallowed. On an
-        ' existing OMREGAVG table the 20 default rows are inserted again, because the table has no
-        ' key to reject duplicates.
-        Try
-            SettInnDefaultOmregAvg(server)
-        Catch ex As Exception
+            ' This runs only when the create succeeded, and every error is swallowed. An existing
+            ' OMREGAVG table keeps its rows, because the table has no key to reject duplicates.
+            If ok Then
+                Try
+                    SettInnDefaultOmregAvg(server)
+                Catch ex As Exception
 
-        End Try
+                End Try
+            End If
+        End Using
 
     End Sub
     Public Shared Sub LagFolinjerTabell(ByVal server As RentaTec.Iseries.Server)
@@ -829,7 +830,7 @@ Public Class SystemInfo
 
         Dim sqllabel2 As String = "LABEL ON COLUMN " & SystemSettings.Sql_Write_Lib & ".SMSTEKSTER ( " & _
         "SMSTID TEXT IS 'ID' , " & _
-        "SMSTTXT TEXT IS 'ID' , " & _
+        "SMSTTXT TEXT IS 'TEKST' , " & _
         "SMSTRANK TEXT IS 'ANT BRUKT' , " & _
         "SMSTSBD TEXT IS 'SIST BRUKT TIMESTAMP' )"
 
