@@ -9,7 +9,7 @@ Public Class DeleOrdreFunksjoner
 
         Dim fakturanr As String = ""
 
-        Dim cmd As New iDB2Command()
+        Using cmd As New iDB2Command()
         cmd.Connection = server.Connection
 
         With cmd
@@ -20,11 +20,15 @@ Public Class DeleOrdreFunksjoner
 
         Dim rdr As iDB2DataReader = cmd.ExecuteReader
 
-        If rdr.Read Then
-            fakturanr = rdr.Item("PFNRFV").ToString.Trim
-        End If
-        rdr.Close()
+        Try
+            If rdr.Read Then
+                fakturanr = rdr.Item("PFNRFV").ToString.Trim
+            End If
+        Finally
+            rdr.Close()
+        End Try
         rdr = Nothing
+        End Using
 
         Return fakturanr
     End Function
