@@ -1022,186 +1022,192 @@ Namespace Faktura
                     ' The call returns output parameters and a result set. The output values are
                     ' copied first and the rows are read afterwards in the While loop.
                     dr = cmdFaktura.ExecuteReader()
-                    'VERKSTEDSFAKTURA SETT INN VERDIER
-                    With result
-                        .Ordrenr = prOrdrenr.Value.ToString().Trim()
-                        .AksjekapitalLedetekst = prAksjekapitalLedetekst.Value.ToString().Trim()
-                        .AksjekapitalBelop = prAksjekapitalBelop.Value.ToString().Trim()
-                        .HeravInnbetaltTekst = prHeravInnbetaltTekst.Value.ToString().Trim()
-                        .HeravInnbetaltBelop = prHeravInnbetaltBelop.Value.ToString().Trim()
-                        .SelskapsformLedetekst = prSelskapsformLedetekst.Value.ToString().Trim()
-                        .SelskapsformTekst = prSelskapsformTekst.Value.ToString().Trim()
-                        .ForetaksnummerLedetekst = prForetaksnummerLedetekst.Value.ToString().Trim()
-                        .Foretaksnummer = prForetaksnummer.Value.ToString().Trim()
-                        .Betalersnavn = prBetalersnavn.Value.ToString().Trim()
-                        .TekstFakturanr = prTekstFakturanr.Value.ToString().Trim()
-                        .Fakturanr = prFakturanr.Value.ToString().Trim()
-                        .Betalersadresse = prBetalersadresse.Value.ToString().Trim()
-                        .Betalersadresse2 = prBetalersadresse2.Value.ToString().Trim()
-                        .Fakturadato = prFakturadato.Value.ToString().Trim()
-                        .Utskriftsklokkeslett = prUtskriftsklokkeslett.Value.ToString().Trim()
-                        ' A four-character time such as "0930" is shown as "09:30". Any other
-                        ' length is kept unchanged, so "930" stays "930".
-                        If .Utskriftsklokkeslett.Length = 4 Then
-                            Dim utskriftsTid As String = ""
-                            utskriftsTid = .Utskriftsklokkeslett.Substring(0, 2) & ":" & .Utskriftsklokkeslett.Substring(2, 2)
-                            .Utskriftsklokkeslett = utskriftsTid
-                        End If
-                        .Betalerspostadresse = prBetalerspostadresse.Value.ToString().Trim()
-                        .Regnr = prRegnr.Value.ToString().Trim()
-                        .Betalerskundenr = prBetalerskundenr.Value.ToString().Trim()
-                        .Forfallsdato = prForfallsdato.Value.ToString().Trim()
-                        .FakturatypeTekst = prFakturatypeTekst.Value.ToString().Trim()
-                        .KID = prKID.Value.ToString().Trim()
-                        .LedetekstHovedkontor = prLedeteksthovedkontor.Value.ToString().Trim()
-                        .Hovedkontornavn = prHovedkontornavn.Value.ToString().Trim()
-                        .Hovedkontoradresse1 = prHovedkontoradresse1.Value.ToString().Trim()
-                        .Hovedkontoradresse2 = prHovedkontoradresse2.Value.ToString().Trim()
-                        .HovedkontorPostadresse = prHovedkontorPostadresse.Value.ToString().Trim()
-                        .Originalfaktura = prOriginalfaktura.Value.ToString().Trim()
-                        .SumOre = prSumOre.Value.ToString().Trim()
-                        .SumNetto = prSumNetto.Value.ToString().Trim()
-                        .SumGrunnlag = prSumGrunnlag.Value.ToString().Trim()
-                        .SumMva = prSumMva.Value.ToString().Trim()
-                        .SumTotal = prSumTotal.Value.ToString().Trim()
-                        .OrdrenrMva = prOrdrenrMva.Value.ToString().Trim()
-                        .OverfortMvaBelop = prOverfortMvaBelop.Value.ToString().Trim()
-                        .KodeOverfortMva = prKodeOverfortMva.Value.ToString().Trim()
-                        'Omkalkulering av sumbeløp dersom mva er flyttet
-                        OmkalkulerFlyttetMva(result)
-                        .SumArbeid = prSumArbeid.Value.ToString().Trim()
-                        .SumDeler = prSumDeler.Value.ToString().Trim()
-                        .Firmanavn = prFirmanavn.Value.ToString().Trim()
-                        .Firmaadresse1 = prFirmaadresse1.Value.ToString().Trim()
-                        .Firmaadresse2 = prFirmaadresse2.Value.ToString().Trim()
-                        .Firmapostadresse = prFirmapostadresse.Value.ToString().Trim()
-                        .Firmatelefon = prFirmatelefon.Value.ToString().Trim()
-                        .Firmabankgiro = prFirmabankgiro.Value.ToString().Trim()
-                        .Selgernavn = prSelgernavn.Value.ToString().Trim()
-                        .CmdRetur = prCmdReturfakt.Value.ToString().Trim()
+                    Try
+                        'VERKSTEDSFAKTURA SETT INN VERDIER
+                        With result
+                            .Ordrenr = prOrdrenr.Value.ToString().Trim()
+                            .AksjekapitalLedetekst = prAksjekapitalLedetekst.Value.ToString().Trim()
+                            .AksjekapitalBelop = prAksjekapitalBelop.Value.ToString().Trim()
+                            .HeravInnbetaltTekst = prHeravInnbetaltTekst.Value.ToString().Trim()
+                            .HeravInnbetaltBelop = prHeravInnbetaltBelop.Value.ToString().Trim()
+                            .SelskapsformLedetekst = prSelskapsformLedetekst.Value.ToString().Trim()
+                            .SelskapsformTekst = prSelskapsformTekst.Value.ToString().Trim()
+                            .ForetaksnummerLedetekst = prForetaksnummerLedetekst.Value.ToString().Trim()
+                            .Foretaksnummer = prForetaksnummer.Value.ToString().Trim()
+                            .Betalersnavn = prBetalersnavn.Value.ToString().Trim()
+                            .TekstFakturanr = prTekstFakturanr.Value.ToString().Trim()
+                            .Fakturanr = prFakturanr.Value.ToString().Trim()
+                            .Betalersadresse = prBetalersadresse.Value.ToString().Trim()
+                            .Betalersadresse2 = prBetalersadresse2.Value.ToString().Trim()
+                            .Fakturadato = prFakturadato.Value.ToString().Trim()
+                            .Utskriftsklokkeslett = prUtskriftsklokkeslett.Value.ToString().Trim()
+                            ' A four-character time such as "0930" is shown as "09:30". Any other
+                            ' length is kept unchanged, so "930" stays "930".
+                            If .Utskriftsklokkeslett.Length = 4 Then
+                                Dim utskriftsTid As String = ""
+                                utskriftsTid = .Utskriftsklokkeslett.Substring(0, 2) & ":" & .Utskriftsklokkeslett.Substring(2, 2)
+                                .Utskriftsklokkeslett = utskriftsTid
+                            End If
+                            .Betalerspostadresse = prBetalerspostadresse.Value.ToString().Trim()
+                            .Regnr = prRegnr.Value.ToString().Trim()
+                            .Betalerskundenr = prBetalerskundenr.Value.ToString().Trim()
+                            .Forfallsdato = prForfallsdato.Value.ToString().Trim()
+                            .FakturatypeTekst = prFakturatypeTekst.Value.ToString().Trim()
+                            .KID = prKID.Value.ToString().Trim()
+                            .LedetekstHovedkontor = prLedeteksthovedkontor.Value.ToString().Trim()
+                            .Hovedkontornavn = prHovedkontornavn.Value.ToString().Trim()
+                            .Hovedkontoradresse1 = prHovedkontoradresse1.Value.ToString().Trim()
+                            .Hovedkontoradresse2 = prHovedkontoradresse2.Value.ToString().Trim()
+                            .HovedkontorPostadresse = prHovedkontorPostadresse.Value.ToString().Trim()
+                            .Originalfaktura = prOriginalfaktura.Value.ToString().Trim()
+                            .SumOre = prSumOre.Value.ToString().Trim()
+                            .SumNetto = prSumNetto.Value.ToString().Trim()
+                            .SumGrunnlag = prSumGrunnlag.Value.ToString().Trim()
+                            .SumMva = prSumMva.Value.ToString().Trim()
+                            .SumTotal = prSumTotal.Value.ToString().Trim()
+                            .OrdrenrMva = prOrdrenrMva.Value.ToString().Trim()
+                            .OverfortMvaBelop = prOverfortMvaBelop.Value.ToString().Trim()
+                            .KodeOverfortMva = prKodeOverfortMva.Value.ToString().Trim()
+                            'Omkalkulering av sumbeløp dersom mva er flyttet
+                            OmkalkulerFlyttetMva(result)
+                            .SumArbeid = prSumArbeid.Value.ToString().Trim()
+                            .SumDeler = prSumDeler.Value.ToString().Trim()
+                            .Firmanavn = prFirmanavn.Value.ToString().Trim()
+                            .Firmaadresse1 = prFirmaadresse1.Value.ToString().Trim()
+                            .Firmaadresse2 = prFirmaadresse2.Value.ToString().Trim()
+                            .Firmapostadresse = prFirmapostadresse.Value.ToString().Trim()
+                            .Firmatelefon = prFirmatelefon.Value.ToString().Trim()
+                            .Firmabankgiro = prFirmabankgiro.Value.ToString().Trim()
+                            .Selgernavn = prSelgernavn.Value.ToString().Trim()
+                            .CmdRetur = prCmdReturfakt.Value.ToString().Trim()
 
 
-                        'VERKSTEDSFAKTURA LINJEVISNING
-                        While dr.Read()
-                            Dim linjetype As String
-                            Dim beløp As String
-                            ' Columns 0 and 1 are read by position and the rest by name. The first
-                            ' two columns of the result set must stay in their place, or both the
-                            ' line type and the raw lines in Linjer shift.
-                            linjetype = dr(0).ToString.Trim
-                            beløp = dr(1).ToString.Trim()
+                            'VERKSTEDSFAKTURA LINJEVISNING
+                            While dr.Read()
+                                Dim linjetype As String
+                                Dim beløp As String
+                                ' Columns 0 and 1 are read by position and the rest by name. The first
+                                ' two columns of the result set must stay in their place, or both the
+                                ' line type and the raw lines in Linjer shift.
+                                linjetype = dr(0).ToString.Trim
+                                beløp = dr(1).ToString.Trim()
 
-                            Select Case linjetype
-                                ' Work lines are added twice: to Arbeidslinjer, and with type "A"
-                                ' to Fakturalinjer. Fakturalinjer keeps every kind of line in
-                                ' result-set order.
-                                Case "BLB", "BOB", "BVB"
-                                    Dim fal As New Verkstedfaktura.ArbeidsLinje
-                                    With fal
-                                        .Antall = dr.Item("ANTALL").ToString.Trim
-                                        .Rabatt = dr.Item("RABATT").ToString.Trim
-                                        ' TrimEnd keeps leading spaces, so indentation in the text
-                                        ' survives.
-                                        .Tekst = dr.Item("TEXT48").ToString.TrimEnd
-                                        .Totalpris = dr.Item("LINJESUM").ToString.Trim
-                                    End With
-                                    .Arbeidslinjer.Add(fal)
-
-                                    'Vanlig fakturalinje
-                                    Dim flinje As New Verkstedfaktura.Fakturalinje
-                                    With flinje
-                                        .Linjetype = "A"
-                                        .Antall = dr.Item("ANTALL").ToString.Trim
-                                        .Rabatt = dr.Item("RABATT").ToString.Trim
-                                        .Tekst = dr.Item("TEXT48").ToString.TrimEnd
-                                        .Totalpris = dr.Item("LINJESUM").ToString.Trim
-                                    End With
-                                    .Fakturalinjer.Add(flinje)
-
-
-                                Case "BDD", "BDR"
-                                    Dim delelinje As New Verkstedfaktura.Delelinje
-                                    With delelinje
-                                        .Antall = dr.Item("ANTALL").ToString.Trim
-                                        .Delenr = dr.Item("VARENR").ToString.Trim
-                                        .Deletekst = dr.Item("TEXT48").ToString.TrimEnd
-                                        .Rabatt = dr.Item("RABATT").ToString.Trim
-                                        .Pris = dr.Item("PRIS").ToString.Trim
-                                        .Totalpris = dr.Item("LINJESUM").ToString.Trim
-                                        ' A part row without a line sum has its quantity blanked,
-                                        ' but only in Delelinjer. The Fakturalinje built below
-                                        ' still carries ANTALL.
-                                        If .Totalpris.Trim = "" Then
-                                            .Antall = ""
-                                        End If
-                                    End With
-                                    .Delelinjer.Add(delelinje)
-
-                                    'Vanlig fakturalinje
-                                    Dim flinje As New Verkstedfaktura.Fakturalinje
-                                    With flinje
-                                        .Linjetype = "D"
-                                        .Antall = dr.Item("ANTALL").ToString.Trim
-                                        .Delenr = dr.Item("VARENR").ToString.Trim
-                                        .Tekst = dr.Item("TEXT48").ToString.TrimEnd
-                                        .Rabatt = dr.Item("RABATT").ToString.Trim
-                                        .Pris = dr.Item("PRIS").ToString.Trim
-                                        .Totalpris = dr.Item("LINJESUM").ToString.Trim
-                                    End With
-                                    .Fakturalinjer.Add(flinje)
-
-                                Case "TXT"
-                                    ' Only rows with no layout code become text lines here. Rows
-                                    ' with any layout code appear only in Linjer.
-                                    If dr.Item("LAYOUTKODE").ToString.Trim = "" Then
-                                        Dim ftl As New Verkstedfaktura.Tekstlinje
-                                        With ftl
-                                            Dim tmpStr As String = ""
-                                            ' A non-blank VARENR is put in front of the text with
-                                            ' one space between.
-                                            If dr.Item("VARENR").ToString.Trim <> "" Then
-                                                tmpStr = dr.Item("VARENR").ToString.Trim & " "
-                                            End If
-                                            .Tekst = tmpStr & dr.Item("DATALINJE").ToString.TrimEnd
+                                Select Case linjetype
+                                    ' Work lines are added twice: to Arbeidslinjer, and with type "A"
+                                    ' to Fakturalinjer. Fakturalinjer keeps every kind of line in
+                                    ' result-set order.
+                                    Case "BLB", "BOB", "BVB"
+                                        Dim fal As New Verkstedfaktura.ArbeidsLinje
+                                        With fal
+                                            .Antall = dr.Item("ANTALL").ToString.Trim
+                                            .Rabatt = dr.Item("RABATT").ToString.Trim
+                                            ' TrimEnd keeps leading spaces, so indentation in the text
+                                            ' survives.
+                                            .Tekst = dr.Item("TEXT48").ToString.TrimEnd
+                                            .Totalpris = dr.Item("LINJESUM").ToString.Trim
                                         End With
-                                        .Tekstlinjer.Add(ftl)
+                                        .Arbeidslinjer.Add(fal)
 
                                         'Vanlig fakturalinje
                                         Dim flinje As New Verkstedfaktura.Fakturalinje
                                         With flinje
-                                            .Linjetype = "T"
-                                            .Tekst = ftl.Tekst
+                                            .Linjetype = "A"
+                                            .Antall = dr.Item("ANTALL").ToString.Trim
+                                            .Rabatt = dr.Item("RABATT").ToString.Trim
+                                            .Tekst = dr.Item("TEXT48").ToString.TrimEnd
+                                            .Totalpris = dr.Item("LINJESUM").ToString.Trim
                                         End With
                                         .Fakturalinjer.Add(flinje)
-                                    End If
-
-                                ' Footer rows go only to Footerlinjer and Linjer, as plain strings
-                                ' with leading spaces kept.
-                                Case "TFF"
-                                    Dim ftl As String
-                                    ftl = dr.Item("DATALINJE").ToString.TrimEnd
-                                    .Footerlinjer.Add(ftl)
-
-                            End Select
-
-                            ' Every row is also added raw to Linjer, whatever its type, including
-                            ' types not matched above and text rows skipped above.
-                            Dim flin As New Verkstedfaktura.VerkstedfakturaLinje
-                            flin.Type = dr(0).ToString.Trim
-                            flin.Linje = dr(1).ToString.Trim
-
-                            .Linjer.Add(flin)
-                        End While
-
-                        ' Read again after all rows have been consumed, so CmdRetur holds the
-                        ' value present once the reader is exhausted.
-                        .CmdRetur = prCmdReturfakt.Value.ToString().Trim()
 
 
-                        dr.Close()
-                        dr = Nothing
+                                    Case "BDD", "BDR"
+                                        Dim delelinje As New Verkstedfaktura.Delelinje
+                                        With delelinje
+                                            .Antall = dr.Item("ANTALL").ToString.Trim
+                                            .Delenr = dr.Item("VARENR").ToString.Trim
+                                            .Deletekst = dr.Item("TEXT48").ToString.TrimEnd
+                                            .Rabatt = dr.Item("RABATT").ToString.Trim
+                                            .Pris = dr.Item("PRIS").ToString.Trim
+                                            .Totalpris = dr.Item("LINJESUM").ToString.Trim
+                                            ' A part row without a line sum has its quantity blanked,
+                                            ' but only in Delelinjer. The Fakturalinje built below
+                                            ' still carries ANTALL.
+                                            If .Totalpris.Trim = "" Then
+                                                .Antall = ""
+                                            End If
+                                        End With
+                                        .Delelinjer.Add(delelinje)
 
-                    End With
+                                        'Vanlig fakturalinje
+                                        Dim flinje As New Verkstedfaktura.Fakturalinje
+                                        With flinje
+                                            .Linjetype = "D"
+                                            .Antall = dr.Item("ANTALL").ToString.Trim
+                                            .Delenr = dr.Item("VARENR").ToString.Trim
+                                            .Tekst = dr.Item("TEXT48").ToString.TrimEnd
+                                            .Rabatt = dr.Item("RABATT").ToString.Trim
+                                            .Pris = dr.Item("PRIS").ToString.Trim
+                                            .Totalpris = dr.Item("LINJESUM").ToString.Trim
+                                        End With
+                                        .Fakturalinjer.Add(flinje)
+
+                                    Case "TXT"
+                                        ' Only rows with no layout code become text lines here. Rows
+                                        ' with any layout code appear only in Linjer.
+                                        If dr.Item("LAYOUTKODE").ToString.Trim = "" Then
+                                            Dim ftl As New Verkstedfaktura.Tekstlinje
+                                            With ftl
+                                                Dim tmpStr As String = ""
+                                                ' A non-blank VARENR is put in front of the text with
+                                                ' one space between.
+                                                If dr.Item("VARENR").ToString.Trim <> "" Then
+                                                    tmpStr = dr.Item("VARENR").ToString.Trim & " "
+                                                End If
+                                                .Tekst = tmpStr & dr.Item("DATALINJE").ToString.TrimEnd
+                                            End With
+                                            .Tekstlinjer.Add(ftl)
+
+                                            'Vanlig fakturalinje
+                                            Dim flinje As New Verkstedfaktura.Fakturalinje
+                                            With flinje
+                                                .Linjetype = "T"
+                                                .Tekst = ftl.Tekst
+                                            End With
+                                            .Fakturalinjer.Add(flinje)
+                                        End If
+
+                                    ' Footer rows go only to Footerlinjer and Linjer, as plain strings
+                                    ' with leading spaces kept.
+                                    Case "TFF"
+                                        Dim ftl As String
+                                        ftl = dr.Item("DATALINJE").ToString.TrimEnd
+                                        .Footerlinjer.Add(ftl)
+
+                                End Select
+
+                                ' Every row is also added raw to Linjer, whatever its type, including
+                                ' types not matched above and text rows skipped above.
+                                Dim flin As New Verkstedfaktura.VerkstedfakturaLinje
+                                flin.Type = dr(0).ToString.Trim
+                                flin.Linje = dr(1).ToString.Trim
+
+                                .Linjer.Add(flin)
+                            End While
+
+                            ' Read again after all rows have been consumed, so CmdRetur holds the
+                            ' value present once the reader is exhausted.
+                            .CmdRetur = prCmdReturfakt.Value.ToString().Trim()
+
+
+                            dr.Close()
+                            dr = Nothing
+
+                        End With
+                    Finally
+                        If Not dr Is Nothing Then
+                            dr.Close()
+                        End If
+                    End Try
                 End Using
             End If
 
@@ -1590,184 +1596,190 @@ Namespace Faktura
                 ' As in GenererFaktura, the output values are copied before the rows are read.
                 Dim dr As iDB2DataReader
                 dr = cmd.ExecuteReader()
-                'VERKSTEDSFAKTURA SETT INN VERDIER
-                With result
-                    .Ordrenr = prOrdrenr.Value.ToString().Trim()
-                    .AksjekapitalLedetekst = prAksjekapitalLedetekst.Value.ToString().Trim()
-                    .AksjekapitalBelop = prAksjekapitalBelop.Value.ToString().Trim()
-                    .HeravInnbetaltTekst = prHeravInnbetaltTekst.Value.ToString().Trim()
-                    .HeravInnbetaltBelop = prHeravInnbetaltBelop.Value.ToString().Trim()
-                    .SelskapsformLedetekst = prSelskapsformLedetekst.Value.ToString().Trim()
-                    .SelskapsformTekst = prSelskapsformTekst.Value.ToString().Trim()
-                    .ForetaksnummerLedetekst = prForetaksnummerLedetekst.Value.ToString().Trim()
-                    .Foretaksnummer = prForetaksnummer.Value.ToString().Trim()
-                    .Betalersnavn = prBetalersnavn.Value.ToString().Trim()
-                    .TekstFakturanr = prTekstFakturanr.Value.ToString().Trim()
-                    ' For a test invoice, the invoice number, invoice date and due date show "**"
-                    ' whatever the procedure returned.
-                    If testfaktura = True Then
-                        .Fakturanr = "**"
-                    Else
-                        .Fakturanr = prFakturanr.Value.ToString().Trim()
-                    End If
-                    .Betalersadresse = prBetalersadresse.Value.ToString().Trim()
-                    .Betalersadresse2 = prBetalersadresse2.Value.ToString().Trim()
-                    If testfaktura = True Then
-                        .Fakturadato = "**"
-                    Else
-                        .Fakturadato = prFakturadato.Value.ToString().Trim()
-                    End If
-                    .Utskriftsklokkeslett = prUtskriftsklokkeslett.Value.ToString().Trim()
-                    If .Utskriftsklokkeslett.Length = 4 Then
-                        Dim utskriftsTid As String
-                        utskriftsTid = .Utskriftsklokkeslett.Substring(0, 2) & ":" & .Utskriftsklokkeslett.Substring(2, 2)
-                        .Utskriftsklokkeslett = utskriftsTid
-                    End If
-                    .Betalerspostadresse = prBetalerspostadresse.Value.ToString().Trim()
-                    .Regnr = prRegnr.Value.ToString().Trim()
-                    .Betalerskundenr = prBetalerskundenr.Value.ToString().Trim()
-                    If testfaktura = True Then
-                        .Forfallsdato = "**"
-                    Else
-                        .Forfallsdato = prForfallsdato.Value.ToString().Trim()
-                    End If
-                    .FakturatypeTekst = prFakturatypeTekst.Value.ToString().Trim()
-                    .KID = prKID.Value.ToString().Trim()
-                    .LedetekstHovedkontor = prLedeteksthovedkontor.Value.ToString().Trim()
-                    .Hovedkontornavn = prHovedkontornavn.Value.ToString().Trim()
-                    .Hovedkontoradresse1 = prHovedkontoradresse1.Value.ToString().Trim()
-                    .Hovedkontoradresse2 = prHovedkontoradresse2.Value.ToString().Trim()
-                    .HovedkontorPostadresse = prHovedkontorPostadresse.Value.ToString().Trim()
-                    .Originalfaktura = prOriginalfaktura.Value.ToString().Trim()
-                    .SumOre = prSumOre.Value.ToString().Trim()
-                    .SumNetto = prSumNetto.Value.ToString().Trim()
-                    .SumGrunnlag = prSumGrunnlag.Value.ToString().Trim()
-                    .SumMva = prSumMva.Value.ToString().Trim()
-                    .SumTotal = prSumTotal.Value.ToString().Trim()
-                    .OrdrenrMva = prOrdrenrMva.Value.ToString().Trim()
-                    .OverfortMvaBelop = prOverfortMvaBelop.Value.ToString().Trim()
-                    .KodeOverfortMva = prKodeOverfortMva.Value.ToString().Trim()
-                    'Omkalkulering av sumbeløp dersom mva er flyttet
-                    OmkalkulerFlyttetMva(result)
-                    .SumArbeid = prSumArbeid.Value.ToString().Trim()
-                    .SumDeler = prSumDeler.Value.ToString().Trim()
-                    .Firmanavn = prFirmanavn.Value.ToString().Trim()
-                    .Firmaadresse1 = prFirmaadresse1.Value.ToString().Trim()
-                    .Firmaadresse2 = prFirmaadresse2.Value.ToString().Trim()
-                    .Firmapostadresse = prFirmapostadresse.Value.ToString().Trim()
-                    .Firmatelefon = prFirmatelefon.Value.ToString().Trim()
-                    .Firmabankgiro = prFirmabankgiro.Value.ToString().Trim()
-                    .Selgernavn = prSelgernavn.Value.ToString().Trim()
-                    .CmdRetur = prCmdRetur.Value.ToString().Trim()
+                Try
+                    'VERKSTEDSFAKTURA SETT INN VERDIER
+                    With result
+                        .Ordrenr = prOrdrenr.Value.ToString().Trim()
+                        .AksjekapitalLedetekst = prAksjekapitalLedetekst.Value.ToString().Trim()
+                        .AksjekapitalBelop = prAksjekapitalBelop.Value.ToString().Trim()
+                        .HeravInnbetaltTekst = prHeravInnbetaltTekst.Value.ToString().Trim()
+                        .HeravInnbetaltBelop = prHeravInnbetaltBelop.Value.ToString().Trim()
+                        .SelskapsformLedetekst = prSelskapsformLedetekst.Value.ToString().Trim()
+                        .SelskapsformTekst = prSelskapsformTekst.Value.ToString().Trim()
+                        .ForetaksnummerLedetekst = prForetaksnummerLedetekst.Value.ToString().Trim()
+                        .Foretaksnummer = prForetaksnummer.Value.ToString().Trim()
+                        .Betalersnavn = prBetalersnavn.Value.ToString().Trim()
+                        .TekstFakturanr = prTekstFakturanr.Value.ToString().Trim()
+                        ' For a test invoice, the invoice number, invoice date and due date show "**"
+                        ' whatever the procedure returned.
+                        If testfaktura = True Then
+                            .Fakturanr = "**"
+                        Else
+                            .Fakturanr = prFakturanr.Value.ToString().Trim()
+                        End If
+                        .Betalersadresse = prBetalersadresse.Value.ToString().Trim()
+                        .Betalersadresse2 = prBetalersadresse2.Value.ToString().Trim()
+                        If testfaktura = True Then
+                            .Fakturadato = "**"
+                        Else
+                            .Fakturadato = prFakturadato.Value.ToString().Trim()
+                        End If
+                        .Utskriftsklokkeslett = prUtskriftsklokkeslett.Value.ToString().Trim()
+                        If .Utskriftsklokkeslett.Length = 4 Then
+                            Dim utskriftsTid As String
+                            utskriftsTid = .Utskriftsklokkeslett.Substring(0, 2) & ":" & .Utskriftsklokkeslett.Substring(2, 2)
+                            .Utskriftsklokkeslett = utskriftsTid
+                        End If
+                        .Betalerspostadresse = prBetalerspostadresse.Value.ToString().Trim()
+                        .Regnr = prRegnr.Value.ToString().Trim()
+                        .Betalerskundenr = prBetalerskundenr.Value.ToString().Trim()
+                        If testfaktura = True Then
+                            .Forfallsdato = "**"
+                        Else
+                            .Forfallsdato = prForfallsdato.Value.ToString().Trim()
+                        End If
+                        .FakturatypeTekst = prFakturatypeTekst.Value.ToString().Trim()
+                        .KID = prKID.Value.ToString().Trim()
+                        .LedetekstHovedkontor = prLedeteksthovedkontor.Value.ToString().Trim()
+                        .Hovedkontornavn = prHovedkontornavn.Value.ToString().Trim()
+                        .Hovedkontoradresse1 = prHovedkontoradresse1.Value.ToString().Trim()
+                        .Hovedkontoradresse2 = prHovedkontoradresse2.Value.ToString().Trim()
+                        .HovedkontorPostadresse = prHovedkontorPostadresse.Value.ToString().Trim()
+                        .Originalfaktura = prOriginalfaktura.Value.ToString().Trim()
+                        .SumOre = prSumOre.Value.ToString().Trim()
+                        .SumNetto = prSumNetto.Value.ToString().Trim()
+                        .SumGrunnlag = prSumGrunnlag.Value.ToString().Trim()
+                        .SumMva = prSumMva.Value.ToString().Trim()
+                        .SumTotal = prSumTotal.Value.ToString().Trim()
+                        .OrdrenrMva = prOrdrenrMva.Value.ToString().Trim()
+                        .OverfortMvaBelop = prOverfortMvaBelop.Value.ToString().Trim()
+                        .KodeOverfortMva = prKodeOverfortMva.Value.ToString().Trim()
+                        'Omkalkulering av sumbeløp dersom mva er flyttet
+                        OmkalkulerFlyttetMva(result)
+                        .SumArbeid = prSumArbeid.Value.ToString().Trim()
+                        .SumDeler = prSumDeler.Value.ToString().Trim()
+                        .Firmanavn = prFirmanavn.Value.ToString().Trim()
+                        .Firmaadresse1 = prFirmaadresse1.Value.ToString().Trim()
+                        .Firmaadresse2 = prFirmaadresse2.Value.ToString().Trim()
+                        .Firmapostadresse = prFirmapostadresse.Value.ToString().Trim()
+                        .Firmatelefon = prFirmatelefon.Value.ToString().Trim()
+                        .Firmabankgiro = prFirmabankgiro.Value.ToString().Trim()
+                        .Selgernavn = prSelgernavn.Value.ToString().Trim()
+                        .CmdRetur = prCmdRetur.Value.ToString().Trim()
 
 
-                    'VERKSTEDSFAKTURA LINJEVISNING
-                    While dr.Read()
-                        Dim linjetype As String
-                        Dim beløp As String
-                        linjetype = dr(0).ToString.Trim
-                        beløp = dr(1).ToString.Trim()
+                        'VERKSTEDSFAKTURA LINJEVISNING
+                        While dr.Read()
+                            Dim linjetype As String
+                            Dim beløp As String
+                            linjetype = dr(0).ToString.Trim
+                            beløp = dr(1).ToString.Trim()
 
-                        Select Case linjetype
-                            Case "BLB", "BOB", "BVB"
-                                Dim fal As New Verkstedfaktura.ArbeidsLinje
-                                With fal
-                                    .Antall = dr.Item("ANTALL").ToString.Trim
-                                    .Rabatt = dr.Item("RABATT").ToString.Trim
-                                    .Tekst = dr.Item("TEXT48").ToString.TrimEnd
-                                    .Totalpris = dr.Item("LINJESUM").ToString.Trim
-                                End With
-                                .Arbeidslinjer.Add(fal)
-
-                                'Vanlig fakturalinje
-                                Dim flinje As New Verkstedfaktura.Fakturalinje
-                                With flinje
-                                    .Linjetype = "A"
-                                    .Antall = dr.Item("ANTALL").ToString.Trim
-                                    .Rabatt = dr.Item("RABATT").ToString.Trim
-                                    .Tekst = dr.Item("TEXT48").ToString.TrimEnd
-                                    .Totalpris = dr.Item("LINJESUM").ToString.Trim
-                                End With
-                                .Fakturalinjer.Add(flinje)
-
-
-                            Case "BDD", "BDR"
-                                Dim delelinje As New Verkstedfaktura.Delelinje
-                                With delelinje
-                                    .Antall = dr.Item("ANTALL").ToString.Trim
-                                    .Delenr = dr.Item("VARENR").ToString.Trim
-                                    .Deletekst = dr.Item("TEXT48").ToString.TrimEnd
-                                    .Rabatt = dr.Item("RABATT").ToString.Trim
-                                    .Pris = dr.Item("PRIS").ToString.Trim
-                                    .Totalpris = dr.Item("LINJESUM").ToString.Trim
-                                    If .Totalpris.Trim = "" Then
-                                        .Antall = ""
-                                    End If
-                                End With
-                                .Delelinjer.Add(delelinje)
-
-                                'Vanlig fakturalinje
-                                Dim flinje As New Verkstedfaktura.Fakturalinje
-                                With flinje
-                                    .Linjetype = "D"
-                                    .Antall = dr.Item("ANTALL").ToString.Trim
-                                    .Delenr = dr.Item("VARENR").ToString.Trim
-                                    .Tekst = dr.Item("TEXT48").ToString.TrimEnd
-                                    .Rabatt = dr.Item("RABATT").ToString.Trim
-                                    .Pris = dr.Item("PRIS").ToString.Trim
-                                    .Totalpris = dr.Item("LINJESUM").ToString.Trim
-                                End With
-                                .Fakturalinjer.Add(flinje)
-
-                            Case "TXT"
-                                ' Unlike GenererFaktura, rows with layout code "##BOLD" are also
-                                ' taken as text lines here. The layout code itself is not stored
-                                ' in the line, so Tekstlinjer and Fakturalinjer cannot tell bold
-                                ' rows from plain ones.
-                                If dr.Item("LAYOUTKODE").ToString.Trim = "" Or dr.Item("LAYOUTKODE").ToString.Trim = "##BOLD" Then
-                                    Dim ftl As New Verkstedfaktura.Tekstlinje
-                                    With ftl
-                                        Dim tmpStr As String = ""
-                                        If dr.Item("VARENR").ToString.Trim <> "" Then
-                                            tmpStr = dr.Item("VARENR").ToString.Trim & " "
-                                        End If
-                                        .Tekst = tmpStr & dr.Item("DATALINJE").ToString.TrimEnd
+                            Select Case linjetype
+                                Case "BLB", "BOB", "BVB"
+                                    Dim fal As New Verkstedfaktura.ArbeidsLinje
+                                    With fal
+                                        .Antall = dr.Item("ANTALL").ToString.Trim
+                                        .Rabatt = dr.Item("RABATT").ToString.Trim
+                                        .Tekst = dr.Item("TEXT48").ToString.TrimEnd
+                                        .Totalpris = dr.Item("LINJESUM").ToString.Trim
                                     End With
-                                    .Tekstlinjer.Add(ftl)
+                                    .Arbeidslinjer.Add(fal)
 
                                     'Vanlig fakturalinje
                                     Dim flinje As New Verkstedfaktura.Fakturalinje
                                     With flinje
-                                        .Linjetype = "T"
-                                        .Tekst = ftl.Tekst
+                                        .Linjetype = "A"
+                                        .Antall = dr.Item("ANTALL").ToString.Trim
+                                        .Rabatt = dr.Item("RABATT").ToString.Trim
+                                        .Tekst = dr.Item("TEXT48").ToString.TrimEnd
+                                        .Totalpris = dr.Item("LINJESUM").ToString.Trim
                                     End With
                                     .Fakturalinjer.Add(flinje)
-                                End If
-
-                            Case "TFF"
-                                Dim ftl As String
-                                ftl = dr.Item("DATALINJE").ToString.TrimEnd
-                                .Footerlinjer.Add(ftl)
-
-                        End Select
-
-                        Dim flin As New Verkstedfaktura.VerkstedfakturaLinje
-                        flin.Type = dr(0).ToString.Trim
-                        flin.Linje = dr(1).ToString.Trim
-
-                        .Linjer.Add(flin)
-                    End While
 
 
-                    ' Read again after the rows are consumed, as in GenererFaktura.
-                    .CmdRetur = prCmdRetur.Value.ToString().Trim()
+                                Case "BDD", "BDR"
+                                    Dim delelinje As New Verkstedfaktura.Delelinje
+                                    With delelinje
+                                        .Antall = dr.Item("ANTALL").ToString.Trim
+                                        .Delenr = dr.Item("VARENR").ToString.Trim
+                                        .Deletekst = dr.Item("TEXT48").ToString.TrimEnd
+                                        .Rabatt = dr.Item("RABATT").ToString.Trim
+                                        .Pris = dr.Item("PRIS").ToString.Trim
+                                        .Totalpris = dr.Item("LINJESUM").ToString.Trim
+                                        If .Totalpris.Trim = "" Then
+                                            .Antall = ""
+                                        End If
+                                    End With
+                                    .Delelinjer.Add(delelinje)
+
+                                    'Vanlig fakturalinje
+                                    Dim flinje As New Verkstedfaktura.Fakturalinje
+                                    With flinje
+                                        .Linjetype = "D"
+                                        .Antall = dr.Item("ANTALL").ToString.Trim
+                                        .Delenr = dr.Item("VARENR").ToString.Trim
+                                        .Tekst = dr.Item("TEXT48").ToString.TrimEnd
+                                        .Rabatt = dr.Item("RABATT").ToString.Trim
+                                        .Pris = dr.Item("PRIS").ToString.Trim
+                                        .Totalpris = dr.Item("LINJESUM").ToString.Trim
+                                    End With
+                                    .Fakturalinjer.Add(flinje)
+
+                                Case "TXT"
+                                    ' Unlike GenererFaktura, rows with layout code "##BOLD" are also
+                                    ' taken as text lines here. The layout code itself is not stored
+                                    ' in the line, so Tekstlinjer and Fakturalinjer cannot tell bold
+                                    ' rows from plain ones.
+                                    If dr.Item("LAYOUTKODE").ToString.Trim = "" Or dr.Item("LAYOUTKODE").ToString.Trim = "##BOLD" Then
+                                        Dim ftl As New Verkstedfaktura.Tekstlinje
+                                        With ftl
+                                            Dim tmpStr As String = ""
+                                            If dr.Item("VARENR").ToString.Trim <> "" Then
+                                                tmpStr = dr.Item("VARENR").ToString.Trim & " "
+                                            End If
+                                            .Tekst = tmpStr & dr.Item("DATALINJE").ToString.TrimEnd
+                                        End With
+                                        .Tekstlinjer.Add(ftl)
+
+                                        'Vanlig fakturalinje
+                                        Dim flinje As New Verkstedfaktura.Fakturalinje
+                                        With flinje
+                                            .Linjetype = "T"
+                                            .Tekst = ftl.Tekst
+                                        End With
+                                        .Fakturalinjer.Add(flinje)
+                                    End If
+
+                                Case "TFF"
+                                    Dim ftl As String
+                                    ftl = dr.Item("DATALINJE").ToString.TrimEnd
+                                    .Footerlinjer.Add(ftl)
+
+                            End Select
+
+                            Dim flin As New Verkstedfaktura.VerkstedfakturaLinje
+                            flin.Type = dr(0).ToString.Trim
+                            flin.Linje = dr(1).ToString.Trim
+
+                            .Linjer.Add(flin)
+                        End While
 
 
-                    dr.Close()
-                    dr = Nothing
+                        ' Read again after the rows are consumed, as in GenererFaktura.
+                        .CmdRetur = prCmdRetur.Value.ToString().Trim()
 
 
-                End With
+                        dr.Close()
+                        dr = Nothing
+
+
+                    End With
+                Finally
+                    If Not dr Is Nothing Then
+                        dr.Close()
+                    End If
+                End Try
             Finally
                 If Not cmd Is Nothing Then
                     cmd.Dispose()
