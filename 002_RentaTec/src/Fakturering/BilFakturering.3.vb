@@ -283,10 +283,10 @@ Partial Public Class BilFakturering
                         .Tekst = reader("qtx2fb").ToString.Trim
 
 
-                        ' BelopTotal starts as the amount rounded to a whole number by CInt, with
-                        ' halves going to the even number. It is replaced below only when both
-                        ' Antall and Belop are filled in.
-                        .BelopTotal = CInt(.Belop).ToString
+                        ' When Belop is filled in, BelopTotal starts as the amount rounded to a whole
+                        ' number by CInt, with halves going to the even number. It is replaced below
+                        ' only when both Antall and Belop are filled in.
+                        If Not .Belop.Trim = "" Then .BelopTotal = CInt(.Belop).ToString
 
                         If Not .Antall.Trim = "" AndAlso Not .Belop.Trim = "" Then
 
