@@ -310,17 +310,15 @@ Partial Public Class BilFakturering
                     LeggTilVerdi(cmd, "bffnr", Fakturanr)
                     LeggTilVerdi(cmd, "bfbetmet", Betalingskode)
                     LeggTilVerdi(cmd, "bfavdtxt", Avdelingstekst)
-                    ' ToShortDateString follows the current culture, so the order of day, month
-                    ' and year depends on the machine. Only the separators "-" and "/" are turned
-                    ' into ".".
-                    LeggTilVerdi(cmd, "bffakdat", Fakturadato.ToShortDateString.Replace("-", ".").Replace("/", "."))
+                    ' The date is written as day.month.year, whatever the machine's culture.
+                    LeggTilVerdi(cmd, "bffakdat", Fakturadato.ToString("dd.MM.yyyy", System.Globalization.CultureInfo.InvariantCulture))
                 Else
                     ' Values bind by position, so the parameters below must be added in the same
                     ' order as the markers, with bfonr last.
                     oppdaterString = "update " + unikselect + " set bfbetmet=?, bfavdtxt=?, bffakdat=? where bfonr=?"
                     LeggTilVerdi(cmd, "bfbetmet", Betalingskode)
                     LeggTilVerdi(cmd, "bfavdtxt", Avdelingstekst)
-                    LeggTilVerdi(cmd, "bffakdat", Fakturadato.ToShortDateString.Replace("-", ".").Replace("/", "."))
+                    LeggTilVerdi(cmd, "bffakdat", Fakturadato.ToString("dd.MM.yyyy", System.Globalization.CultureInfo.InvariantCulture))
                     LeggTilVerdi(cmd, "bfonr", CStr(CInt(Bilsalgsordrenr)))
                 End If
                 cmd.CommandText = oppdaterString
@@ -356,13 +354,8 @@ Partial Public Class BilFakturering
                 cmd2.CommandText = "update " + unikSelect + " set bffnr=? where bfonr=?"
                 LeggTilVerdi(cmd2, "bffnr", fakturanr)
                 LeggTilVerdi(cmd2, "bfonr", CStr(CInt(Bilsalgsordrenr)))
-                ' Any database error is caught and discarded, so the caller cannot tell whether
-                ' the number was saved.
-                Try
-                    cmd2.ExecuteNonQuery()
-                Catch ex As Exception
-
-                End Try
+                ' Any database error is passed on to the caller.
+                cmd2.ExecuteNonQuery()
 
             End Using
 
