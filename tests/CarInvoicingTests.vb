@@ -94,6 +94,9 @@ Public Class CarInvoicingTests
         info.Innpris = "91000,50" : info.Takstpris = "96000,00" : info.AnsvarligSelgernr = "921" : info.Lagerdato = New Date(2024, 4, 2)
         BilFakturering.OppdaterInnbytteKjoretoyInfo(info, server)
         Assert.Equal("20240402 91000.50 96000.00 921 120000.00|0 1.00 2.00 920 3.00", Scalar(server, "select string_agg(concat_ws(' ', lidtfb, linpfb, lb02fb, laslfb, lfprfb), '|' order by lseqfb) from qs36f.""D.BLAG"" where lregfb = 'INJ2A1'"))
+        ' A row without a stock date is written back without one.
+        BilFakturering.OppdaterInnbytteKjoretoyInfo(BilFakturering.HentInnbytteKjoretoyInfo("INJ2A1", "2", server), server)
+        Assert.Equal(Date.MinValue, BilFakturering.HentInnbytteKjoretoyInfo("INJ2A1", "2", server).Lagerdato)
         server.Close()
     End Sub
 

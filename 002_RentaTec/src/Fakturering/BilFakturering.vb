@@ -136,7 +136,11 @@ Partial Public Class BilFakturering
         ' "07", then the number 20240307, the same form the reader parses.
         If strMND.Length = 1 Then strMND = "0" & strMND
         If strDAG.Length = 1 Then strDAG = "0" & strDAG
-        intLagerdato = strAAR & strMND & strDAG
+        If innbytteKjoretoyInfo.Lagerdato = Nothing Then
+            intLagerdato = 0
+        Else
+            intLagerdato = strAAR & strMND & strDAG
+        End If
         ' A comma decimal separator becomes a dot, so "125000,50" is sent as "125000.50".
         Dim strInnpris As String = innbytteKjoretoyInfo.Innpris.Replace(",", ".")
         Dim strTakstpris As String = innbytteKjoretoyInfo.Takstpris.Replace(",", ".")
