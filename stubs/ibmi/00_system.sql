@@ -21,6 +21,11 @@ create function public.ifnull(anycompatible, anycompatible) returns anycompatibl
 create function public.ucase(text) returns text language sql immutable as 'select upper($1)';
 create function public.days(date) returns integer
   language sql immutable as $$select ($1 - date '0001-01-01') + 1$$;
+-- The identity value that this session's last insert took, or null before any; and the one-row table.
+create function public.identity_val_local() returns bigint language plpgsql volatile as $$
+  begin return lastval(); exception when object_not_in_prerequisite_state then return null; end $$;
+create schema sysibm;
+create view sysibm.sysdummy1 as select 'Y'::char(1) ibmreqd;
 
 -- A KID: the digits given, then their MOD10 check digit.
 create function ixnera.mod10(s text) returns text language sql immutable as $$
