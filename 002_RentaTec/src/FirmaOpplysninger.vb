@@ -740,6 +740,7 @@ Public Class FirmaOpplysninger
                     Dim ms As New MemoryStream
                     Dim bin = DirectCast(rd("imgbin"), Byte())
                     ms.Write(bin, 0, bin.Length)
+                    ms.Position = 0
                     HentBilde = Image.FromStream(ms)
 
                 End If
@@ -786,7 +787,7 @@ Public Class FirmaOpplysninger
     Public Shared Function SettInnBildeFil(ByVal bildenavn As String, ByVal bildepath As String, ByVal server As iseries.Server) As String
         Dim ok As String = "ok"
         Dim sql_file As String = SystemSettings.Sql_Write_Lib & ".IMG"
-        Dim img As New FileStream(bildepath, FileMode.OpenOrCreate, FileAccess.Read)
+        Dim img As New FileStream(bildepath, FileMode.Open, FileAccess.Read)
         ' The upper bound is length minus one, so the array holds exactly the file's bytes. A
         ' 1024-byte file gives bin(1023), which is 1024 elements. A file longer than
         ' Integer.MaxValue bytes overflows CInt.
@@ -913,27 +914,26 @@ Public Class FirmaOpplysninger
     ''' <param name="server"></param>
     ''' <returns></returns>
     Public Shared Function HentInterneKundenummer(ByVal server As iseries.Server) As List(Of String)
-        ' Returns the internal customer numbers from INTERNKNR. Any failure gives back the list as
-        ' read up to that point, which may be empty.
+        ' Returns the internal customer numbers from INTERNKNR. Any failure is passed on to the
+        ' caller.
         Dim sql_file As String = SystemSettings.Sql_Write_Lib & ".INTERNKNR"
         HentInterneKundenummer = New List(Of String)
-        Try
-            Using cmd As New iDB2Command
-                ' The id column is selected but never read. Only kundenr goes into the list.
-                cmd.CommandText = "select intkndid id,intkndnr kundenr from " & sql_file
-                cmd.Connection = server.Connection
-                Dim rd As iDB2DataReader = cmd.ExecuteReader
+        Using cmd As New iDB2Command
+            ' The id column is selected but never read. Only kundenr goes into the list.
+            cmd.CommandText = "select intkndid id,intkndnr kundenr from " & sql_file
+            cmd.Connection = server.Connection
+            Dim rd As iDB2DataReader = cmd.ExecuteReader
+            Try
                 While rd.Read
-                    ' rd("kundenr") is converted implicitly to String. A null column throws, and
-                    ' the empty catch then returns the rows added so far.
+                    ' rd("kundenr") is converted implicitly to String. A null column throws,
+                    ' and the exception reaches the caller.
                     HentInterneKundenummer.Add(rd("kundenr"))
                 End While
+            Finally
                 rd.Close()
-                rd = Nothing
-            End Using
-        Catch ex As Exception
-
-        End Try
+            End Try
+            rd = Nothing
+        End Using
 
     End Function
     ''' <summary>
@@ -1185,8 +1185,7 @@ Public Class FirmaOpplysninger
     End Class
 
     ''' <summary>
-    ''' Returns internal customers with their names. Failures are swallowed, and the caller gets
-    ''' whatever was read before the error.
+    ''' Returns internal customers with their names. Failures reach the caller.
     ''' </summary>
     Public Shared Function HentInternkunder(ByVal server As iseries.Server) As List(Of InternKunde)
         Dim sql_file As String = SystemSettings.Sql_Write_Lib & ".INTERNKNR"
@@ -1195,30 +1194,29 @@ Public Class FirmaOpplysninger
         Dim lib_path As String = SystemSettings.LibPath & ".RESK" & Chr(34)
         HentInternkunder = New List(Of InternKunde)
         Dim myInternKunde As InternKunde
-        Try
-            Using cmd As New iDB2Command
-                ' The inner join keeps only internal numbers that have a matching rktofr in RESK.
-                ' A number with no match is left out, and a number matched by several RESK rows
-                ' comes back once per match.
-                cmd.CommandText = "select intkndid id,intkndnr kundenr,rnvnfr navn from " & sql_file & " inner join " & lib_path & " on rktofr=intkndnr"
-                cmd.Connection = server.Connection
-                Dim rd As iDB2DataReader
-                rd = cmd.ExecuteReader
+        Using cmd As New iDB2Command
+            ' The inner join keeps only internal numbers that have a matching rktofr in RESK.
+            ' A number with no match is left out, and a number matched by several RESK rows
+            ' comes back once per match.
+            cmd.CommandText = "select intkndid id,intkndnr kundenr,rnvnfr navn from " & sql_file & " inner join " & lib_path & " on rktofr=intkndnr"
+            cmd.Connection = server.Connection
+            Dim rd As iDB2DataReader
+            rd = cmd.ExecuteReader
+            Try
                 While rd.Read
                     myInternKunde = New InternKunde
-                    ' Both columns are read as Object and converted implicitly to String. A null
-                    ' column makes the conversion throw, the catch below takes it, and the caller
-                    ' gets only the rows read before it.
+                    ' Both columns are read as Object and converted implicitly to String. A
+                    ' null column makes the conversion throw, the reader is closed and the
+                    ' exception reaches the caller.
                     myInternKunde.Kundenr = rd("kundenr")
                     myInternKunde.Navn = rd("navn")
                     HentInternkunder.Add(myInternKunde)
                 End While
+            Finally
                 rd.Close()
-                rd = Nothing
-            End Using
-        Catch ex As Exception
-
-        End Try
+            End Try
+            rd = Nothing
+        End Using
     End Function
     Public Shared Sub LeggTilInternkunde(ByVal kundenr As String, ByVal server As iseries.Server)
         Try
@@ -1241,24 +1239,20 @@ Public Class FirmaOpplysninger
     End Sub
     ''' <summary>
     ''' Deletes every INTERNKNR row with this number. A number that is not present deletes nothing,
-    ''' and any failure is swallowed.
+    ''' and any failure reaches the caller.
     ''' </summary>
     Public Shared Sub SlettInternkunde(ByVal kundenr As String, ByVal server As iseries.Server)
-        Try
-            Dim sql_file As String = SystemSettings.Sql_Write_Lib & ".internknr"
-            Using cmd As New iDB2Command
-                ' A null number is sent as the empty string, so only rows stored with an empty
-                ' number would match.
-                cmd.CommandText = "delete from " & sql_file & " where intkndnr=?"
-                Dim knr As iDB2Parameter = New iDB2Parameter("intkndnr", IBM.Data.DB2.iSeries.iDB2DbType.iDB2VarChar)
-                knr.Direction = ParameterDirection.Input
-                knr.Value = If(kundenr, "")
-                cmd.Parameters.Add(knr)
-                cmd.Connection = server.Connection
-                cmd.ExecuteNonQuery()
-            End Using
-        Catch ex As Exception
-
-        End Try
+        Dim sql_file As String = SystemSettings.Sql_Write_Lib & ".internknr"
+        Using cmd As New iDB2Command
+            ' A null number is sent as the empty string, so only rows stored with an empty
+            ' number would match.
+            cmd.CommandText = "delete from " & sql_file & " where intkndnr=?"
+            Dim knr As iDB2Parameter = New iDB2Parameter("intkndnr", IBM.Data.DB2.iSeries.iDB2DbType.iDB2VarChar)
+            knr.Direction = ParameterDirection.Input
+            knr.Value = If(kundenr, "")
+            cmd.Parameters.Add(knr)
+            cmd.Connection = server.Connection
+            cmd.ExecuteNonQuery()
+        End Using
     End Sub
 End Class
