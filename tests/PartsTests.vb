@@ -153,6 +153,10 @@ Public Class PartsTests
         SetStock(server, "SP16-131", 1, 0.5D, "D-02", 150)
         SetPart(server, "SP16-132", "Bremseskive", "SPX", 900)
         SetStock(server, "SP16-132", 1, 2, "D-03", 612.5D)
+        For i = 1 To 50
+            SetPart(server, "SP16-2" & i.ToString("00"), "Filter", "SPY", 10)
+            SetStock(server, "SP16-2" & i.ToString("00"), 1, 1, "E-01", 5)
+        Next
         server.Close()
         Dim liste As New Liste With {.ServerAdresse = StandIn.Address, .ServerBrukernavn = StandIn.UserId,
             .ServerPassord = StandIn.Password, .MinBeholdning = "1", .Merke = "SPX"}
@@ -160,6 +164,10 @@ Public Class PartsTests
         Assert.Equal(2, liste.SkrivUt())
         Assert.True(liste.Viser("Selekterte/utskrevede varers verdi etter kostpris:" & vbTab & "2025,00" & vbTab & "Ekskl. mva.", 50))
         Assert.True(liste.Viser("Selekterte/utskrevede varers verdi etter utsalgspris:" & vbTab & "3600,00" & vbTab & "Ekskl. mva.", 80))
+        ' Exactly one full page of rows: the totals page still follows.
+        liste.Merke = "SPY"
+        Assert.Equal(2, liste.SkrivUt())
+        Assert.True(liste.Viser("Selekterte/utskrevede varers verdi etter kostpris:" & vbTab & "250,00" & vbTab & "Ekskl. mva.", 50))
     End Sub
 
     <Fact>

@@ -29,11 +29,16 @@ Public Class BeholdningslisteVarer
     Private kolonneFont As Font
 
     ''' <summary>
-    ''' Rows printed on the current page. It is reset to 0 when a page fills, so a nonzero value
+    ''' Rows printed on the current page. It is reset to 0 when a page fills and more rows follow, so a nonzero value
     ''' when a page starts means the previous page ran out of rows, and that page gets the totals
     ''' instead of rows.
     ''' </summary>
     Private teller As Integer = 0
+
+    ''' <summary>
+    ''' True when the reader already holds an unprinted row, read to check whether a full page was the last.
+    ''' </summary>
+    Private harNesteRad As Boolean = False
     ' Value at cost and at sale price of the rows printed so far.
     Private kostVerdi, utsalgVerdi As Decimal
 
@@ -63,6 +68,7 @@ Public Class BeholdningslisteVarer
     Private Sub _BeginPrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) Handles MyBase.BeginPrint
         ' Reset here so printing the same document again starts with the column page.
         teller = 0
+        harNesteRad = False
         kostVerdi = 0
         utsalgVerdi = 0
         'Sett p' font og brush
@@ -77,37 +83,48 @@ Public Class BeholdningslisteVarer
         'Koble til database
         server = New iDB2Connection("DataSource=" & ServerAdresse & ";UserID=" & ServerBrukernavn & ";Password=" & ServerPassord & ";datacompression=True;Connection Timeout=60;EnablePreFetch=true;")
         server.Open()
+        Try
 
-        Dim sql As String = "select lvnrfv varenr,vtxtff tekst,llplfv lokalisering,lbehfv beholdning, vvspff veilpris," _
-                       + "lkstfv kostpris,vsprff utsalgspris,lprgfv progkode,lsodfv sisttelledato from " + lagerLib + " right join " + vareLib _
-                       + " on vvnrff=lvnrfv and "
+            Dim sql As String = "select lvnrfv varenr,vtxtff tekst,llplfv lokalisering,lbehfv beholdning, vvspff veilpris," _
+                           + "lkstfv kostpris,vsprff utsalgspris,lprgfv progkode,lsodfv sisttelledato from " + lagerLib + " right join " + vareLib _
+                           + " on vvnrff=lvnrfv and "
 
-        ' The brand filter is part of the join condition, not the WHERE clause. Its ? is the only
-        ' placeholder in the statement.
-        If Me.Merke <> "" Then
-            sql += "vmrkff = ? and "
-        End If
-        sql += "vkodff <> 'U' "
-        'Bestem knad f.eks om vi banner behold < 0 / mer enn ett visst antall linjer
-        sql += "where "
+            ' The brand filter is part of the join condition, not the WHERE clause. Its ? is the only
+            ' placeholder in the statement.
+            If Me.Merke <> "" Then
+                sql += "vmrkff = ? and "
+            End If
+            sql += "vkodff <> 'U' "
+            'Bestem knad f.eks om vi banner behold < 0 / mer enn ett visst antall linjer
+            sql += "where "
 
-        ' Keeps rows with stock at or above MinBeholdning, e.g. 5 keeps 5 and 12 and drops 4.
-        If MinBeholdning > 0 Then
-            sql += "(lbehfv > " & CType(MinBeholdning, Decimal) & " or lbehfv = " & CType(MinBeholdning, Decimal) & ") and "
-        End If
-        sql += "lkodfv <> 'U' "
-        sql += "order by vsorff asc"
+            ' Keeps rows with stock at or above MinBeholdning, e.g. 5 keeps 5 and 12 and drops 4.
+            If MinBeholdning <> "" AndAlso MinBeholdning > 0 Then
+                sql += "(lbehfv > " & CType(MinBeholdning, Decimal) & " or lbehfv = " & CType(MinBeholdning, Decimal) & ") and "
+            End If
+            sql += "lkodfv <> 'U' "
+            sql += "order by vsorff asc"
 
 
-        cmd = New iDB2Command
-        cmd.Connection = server
-        cmd.CommandText = sql
-        ' Must match the condition that added "vmrkff = ?" above, so the number of parameters
-        ' equals the number of placeholders.
-        If Me.Merke <> "" Then
-            cmd.Parameters.AddWithValue("merke", Merke)
-        End If
-        rdr = cmd.ExecuteReader()
+            cmd = New iDB2Command
+            cmd.Connection = server
+            cmd.CommandText = sql
+            ' Must match the condition that added "vmrkff = ?" above, so the number of parameters
+            ' equals the number of placeholders.
+            If Me.Merke <> "" Then
+                cmd.Parameters.AddWithValue("merke", Merke)
+            End If
+            rdr = cmd.ExecuteReader()
+        Catch
+            If cmd IsNot Nothing Then
+                cmd.Dispose()
+            End If
+            cmd = Nothing
+            server.Close()
+            server.Dispose()
+            server = Nothing
+            Throw
+        End Try
 
 
     End Sub
@@ -145,7 +162,7 @@ Public Class BeholdningslisteVarer
 
         graphics.DrawString(doc_navn, overskriftFont, Brushes.Black, New PointF(0, 0))
 
-        ' Totals page, reached only after the last rows were printed on a page that was not full.
+        ' Totals page, reached only after the last rows were printed.
         If teller > 0 Then
             'Skriv ut selekterte/utskrevet varers verdi
             e.Graphics.DrawString("Selekterte/utskrevede varers verdi etter kostpris:" + vbTab + kostVerdi.ToString("0.00") + vbTab + "Ekskl. mva.", kolonneFont, Brushes.Black, New Point(0, 50))
@@ -257,7 +274,8 @@ Public Class BeholdningslisteVarer
 
             ' The header row takes 20 units and each row 15, so 50 rows start at y 50 and the last
             ' one sits at y 785.
-            While (rdr.Read())
+            While (harNesteRad OrElse rdr.Read())
+                harNesteRad = False
                 teller += 1
                 kostVerdi += rdr.Item("kostpris") * rdr.Item("beholdning")
                 utsalgVerdi += rdr.Item("utsalgspris") * rdr.Item("beholdning")
@@ -292,13 +310,16 @@ Public Class BeholdningslisteVarer
                 location9.Y += 15
                 'Vi kjorer 50 stk. pr. side...men kan endres hvis det f'r den til & 'gse bedre
                 If teller = 50 Then
-                    e.HasMorePages = True
-                    teller = 0
+                    harNesteRad = rdr.Read()
+                    If harNesteRad Then
+                        e.HasMorePages = True
+                        teller = 0
+                    End If
                     Exit While
                 End If
             End While
 
-            ' The rows ran out on a partial page. One more page is requested, and because teller
+            ' The rows ran out on this page. One more page is requested, and because teller
             ' is still above 0 it prints the totals branch.
             If teller > 0 Then
                 '  end ' ved at teller restarter for neste page ved 0 hvis man kort i while l,kka
