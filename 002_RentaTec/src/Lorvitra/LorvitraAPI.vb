@@ -61,7 +61,7 @@ Public Class LorvitraAPI
     Public Function Authorize(access_code As String, redirecturl As String) As JsonResponse
         ' A POST with an empty body is sent, so every parameter travels in the query string.
         Dim url As String = root_url & "/oauth/token?grant_type=authorization_code&code={0}&redirect_uri={1}"
-        url = String.Format(url, access_code, redirecturl)
+        url = String.Format(url, Uri.EscapeDataString(If(access_code, "")), Uri.EscapeDataString(If(redirecturl, "")))
         Dim clientConnector As Net.WebClient = New Net.WebClient
         ' Basic authentication takes client_id and secret joined by a colon, encoded as UTF-8 and
         ' then Base64.
@@ -123,7 +123,7 @@ Public Class LorvitraAPI
 
         'Henter ny token og refresh token
         '--------------------------------
-        Dim url As String = root_url & "/oauth/token?grant_type=refresh_token&refresh_token=" & refreshtoken
+        Dim url As String = root_url & "/oauth/token?grant_type=refresh_token&refresh_token=" & Uri.EscapeDataString(refreshtoken)
 
         Dim clientConnector As Net.WebClient = New Net.WebClient
         Dim auth = client_id & ":" & secret
@@ -172,16 +172,17 @@ Public Class LorvitraAPI
     Public Sub SaveApiAuth(server As Iseries.Server, user As String, forhnr As String, domain As String, token As String,
                            refreshtoken As String, expires_in As Integer)
         'Verdier for oppretting av recorden
-        Dim year As String = DateTime.Now.Year
-        Dim month As String = DateTime.Now.Month
+        Dim created As Date = DateTime.Now
+        Dim year As String = created.Year
+        Dim month As String = created.Month
         If month.Length = 1 Then month = "0" & month
-        Dim day As String = DateTime.Now.Day
+        Dim day As String = created.Day
         If day.Length = 1 Then day = "0" & day
-        Dim hour As String = DateTime.Now.Hour
+        Dim hour As String = created.Hour
         If hour.Length = 1 Then hour = "0" & hour
-        Dim minute As String = DateTime.Now.Minute
+        Dim minute As String = created.Minute
         If minute.Length = 1 Then minute = "0" & minute
-        Dim second As String = DateTime.Now.Second
+        Dim second As String = created.Second
         If second.Length = 1 Then second = "0" & second
         Dim date_created As String = year & "-" & month & "-" & day
         Dim time_created As String = hour & "." & minute & "." & second
