@@ -147,9 +147,9 @@ Public Class LorvitraKampanje
         Dim kampList As New KampanjeResponse
         ' A JSON error body becomes the response if it parses; otherwise the list stays empty.
         ' Without an HTTP response, the event is raised with no status code.
-        If e.Error IsNot Nothing AndAlso e.Error.GetType.Name = "WebException" Then
-            Dim exception As WebException = CType(e.Error, WebException)
-            Dim resp As HttpWebResponse = CType(exception.Response, HttpWebResponse)
+        If e.Error IsNot Nothing OrElse e.Cancelled Then
+            Dim exception As WebException = TryCast(e.Error, WebException)
+            Dim resp As HttpWebResponse = If(exception IsNot Nothing, TryCast(exception.Response, HttpWebResponse), Nothing)
             If resp IsNot Nothing Then
                 Try
                     Using errorReader As New IO.StreamReader(resp.GetResponseStream())
