@@ -26,21 +26,24 @@ Public Class OperationCodes
             com.Parameters.Add(sqlPara2)
             com.Connection = server.Connection
             Dim reader As IBM.Data.DB2.iSeries.iDB2DataReader = com.ExecuteReader()
-            Do While reader.Read() = True
-                ' The column order differs from the constructor: 1 code, 3 text, 0 brand, 2
-                ' model code. Unlike the other lists, values are not trimmed, so padding is
-                ' kept. CStr throws on a null brand, model or Mva column, while ToString turns
-                ' a null into an empty string.
-                Dim op As New OperationCode(reader(1).ToString(), _
-                                            reader(3).ToString(), _
-                                            CStr(reader(0)), _
-                                            CStr(reader(2)))
-                ' Columns 4 and 5 carry the Mva code and text.
-                op.MvaKode = CStr(reader(4))
-                op.MvaTekst = CStr(reader(5))
-                Me.Add(op)
-            Loop
-            reader.Close()
+            Try
+                Do While reader.Read() = True
+                    ' The column order differs from the constructor: 1 code, 3 text, 0 brand, 2
+                    ' model code. Unlike the other lists, values are not trimmed, so padding is
+                    ' kept. CStr throws on a null brand, model or Mva column, while ToString turns
+                    ' a null into an empty string.
+                    Dim op As New OperationCode(reader(1).ToString(), _
+                                                reader(3).ToString(), _
+                                                CStr(reader(0)), _
+                                                CStr(reader(2)))
+                    ' Columns 4 and 5 carry the Mva code and text.
+                    op.MvaKode = CStr(reader(4))
+                    op.MvaTekst = CStr(reader(5))
+                    Me.Add(op)
+                Loop
+            Finally
+                reader.Close()
+            End Try
             reader = Nothing
         End Using
 
