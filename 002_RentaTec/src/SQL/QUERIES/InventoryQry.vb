@@ -27,10 +27,13 @@ Namespace SQL.QUERIES
         cmd.Parameters.AddWithValue("@partnr", If(partnr, ""))
         Dim reader As IBM.Data.DB2.iSeries.iDB2DataReader
         reader = cmd.ExecuteReader
-        Do While reader.Read()
-          price = reader("VSPRFF").ToString.Trim
-        Loop
-        reader.Close()
+        Try
+          Do While reader.Read()
+            price = reader("VSPRFF").ToString.Trim
+          Loop
+        Finally
+          reader.Close()
+        End Try
         reader = Nothing
       End Using
       Return price
@@ -52,10 +55,13 @@ Namespace SQL.QUERIES
         cmd.Parameters.AddWithValue("@partnr", If(partnr, ""))
         Dim reader As IBM.Data.DB2.iSeries.iDB2DataReader
         reader = cmd.ExecuteReader
-        Do While reader.Read()
-          qty = reader("lbehfv").ToString.Trim
-        Loop
-        reader.Close()
+        Try
+          Do While reader.Read()
+            qty = reader("lbehfv").ToString.Trim
+          Loop
+        Finally
+          reader.Close()
+        End Try
         reader = Nothing
       End Using
       Return qty
@@ -72,15 +78,18 @@ Namespace SQL.QUERIES
         cmd.Parameters.AddWithValue("@partnr", If(searchPartNr, ""))
         Dim reader As IBM.Data.DB2.iSeries.iDB2DataReader
         reader = cmd.ExecuteReader
-        Do While reader.Read()
-          pq.Partnr = reader("VVNRFF").ToString.Trim
-          pq.Parttext = reader("VTXTFF").ToString.Trim
-          pq.Merke = reader("VMRKFF").ToString.Trim
-          pq.Salgspris = reader("VSPRFF").ToString.Trim
-          pq.SalgskanalEksternVerksted = reader("VVKAFF").ToString.Trim
-          pq.SalgskanalInternVerksted = reader("VVKIFF").ToString.Trim
-        Loop
-        reader.Close()
+        Try
+          Do While reader.Read()
+            pq.Partnr = reader("VVNRFF").ToString.Trim
+            pq.Parttext = reader("VTXTFF").ToString.Trim
+            pq.Merke = reader("VMRKFF").ToString.Trim
+            pq.Salgspris = reader("VSPRFF").ToString.Trim
+            pq.SalgskanalEksternVerksted = reader("VVKAFF").ToString.Trim
+            pq.SalgskanalInternVerksted = reader("VVKIFF").ToString.Trim
+          Loop
+        Finally
+          reader.Close()
+        End Try
         reader = Nothing
       End Using
       Return pq
