@@ -118,7 +118,7 @@ Namespace SQL.QUERIES
       ' firmakode is the single character at position 789 of o.F00002, read with CCSID 277. The R
       ' rows are matched on characters 8 to 13 of K00001 against the six-character customer
       ' number.
-      Dim sql As String = "select rktofr,rnvnfr,radrfr, RPNRFR, rad2fr,rpadfr,rtlffr,rtl3fr,rrrsfr,rsonfr,ztxtfr epost,cast(substr(o.F00002, 789, 1) as char(1)    ccsid 277) firmakode from " & sqlRegKunder & "  left join " & sqlKundeex & " e on zktofr=rktofr left join " & sqlKundeamp & " o on cast(substr(o.K00001, 8, 6) as char(6)    ccsid 277)=rktofr where rktofr not in(select benrfb from " & sqlBilreg & ") and rktofr not in(select bbnrfb from " & sqlBilreg & ") and RKODFR <> 'U'"
+      Dim sql As String = "select rktofr,rnvnfr,radrfr, RPNRFR, rad2fr,rpadfr,rtlffr,rtl3fr,rrrsfr,rsonfr,ztxtfr epost,cast(substr(o.F00002, 789, 1) as char(1)    ccsid 277) firmakode from " & sqlRegKunder & "  left join " & sqlKundeex & " e on zktofr=rktofr and zseqfr=1 left join " & sqlKundeamp & " o on cast(substr(o.K00001, 8, 6) as char(6)    ccsid 277)=rktofr where rktofr not in(select benrfb from " & sqlBilreg & ") and rktofr not in(select bbnrfb from " & sqlBilreg & ") and RKODFR <> 'U'"
       cmd.CommandText = sql
       cmd.Connection = server.Connection
       ' A timeout of 0 removes the time limit, so a large extract is not cut off.
@@ -279,10 +279,10 @@ Namespace SQL.QUERIES
         & " rtl3fr mobilnr," _
         & " bregfb regnr,bmrkfb merke,bmkdfb modell,modtekst modtekst, xtxtfb modtekst2,bfrgfb regdato,bsvbfb siste_verkstedbesok, rktpfr kundetype," _
         & "bmarfb aarsmodell, bchnfb chassisnr, bkmsfb sisteKm, bbdtfb nesteService, bgumfb dekkdimensjon,bsakfb serviceavtale, bavufb utlopService, bkvtfb servicetabell,bksdfb euUtfort,bdssfb sisteService, bklsfb innkalling, cast(substr(e.F00001, 1, 68) as char(68)    ccsid 277) epost,cast(substr(o.F00002, 789, 1) as char(1)    ccsid 277) firmakode "
-        ' AND binds tighter than OR here, so rkodfr <> 'U' is tied only to the bbnrfb match.
+        ' The OR is bracketed, so rkodfr <> 'U' applies to both the benrfb and the bbnrfb match.
         ' E-post comes from characters 1 to 68 of e.F00001, matched on characters 2 to 7 of
         ' e.K00001.
-        Dim sql As String = "select " & fra & " from " & sqlBilreg & " right join " & sqlRegKunder & " on benrfb=rktofr or bbnrfb=rktofr and rkodfr <> 'U' left join " & sqlKundeex & " e on cast(substr(e.K00001, 2, 6) as char(6)    ccsid 277)=rktofr left join " & sqlKundeamp & " o on cast(substr(o.K00001, 8, 6) as char(6)    ccsid 277)=rktofr left join " & sqlAutmodreg & " on modmkod=bmkdfb and modmkod <> '' left join " & sqlBkod & " on xkeyfb=bmkdfb and xtypfb='A' and xkeyfb <> '' where"
+        Dim sql As String = "select " & fra & " from " & sqlBilreg & " right join " & sqlRegKunder & " on (benrfb=rktofr or bbnrfb=rktofr) and rkodfr <> 'U' left join " & sqlKundeex & " e on cast(substr(e.K00001, 2, 6) as char(6)    ccsid 277)=rktofr left join " & sqlKundeamp & " o on cast(substr(o.K00001, 8, 6) as char(6)    ccsid 277)=rktofr left join " & sqlAutmodreg & " on modmkod=bmkdfb and modmkod <> '' left join " & sqlBkod & " on xkeyfb=bmkdfb and xtypfb='A' and xkeyfb <> '' where"
 
         If Merkeliste.Count > 0 Then
           Dim x As Integer = 0
