@@ -13,18 +13,22 @@ Namespace SQL.QUERIES
             Dim res As String = ""
             Dim descript As String = ""
             Dim comm As New iDB2.iDB2Command()
-            comm.CommandText = "select * from " & SystemSettings.Sql_Read_Lib & ".""" & SystemSettings.Sql_Read_Lib_Prefix & ".BREG"" where BCHNFB=@vin"
-            comm.Parameters.AddWithValue("@vin", If(vin, ""))
-            comm.Connection = server.Connection
-            Dim rd As iDB2.iDB2DataReader = comm.ExecuteReader()
-            Do While rd.Read
-                res = rd("BREGFB")
-                descript = rd("BMRKFB") & " " & rd("BMBTFB")
-            Loop
-            rd.Close()
-            rd = Nothing
-            comm.Dispose()
-            comm = Nothing
+            Dim rd As iDB2.iDB2DataReader = Nothing
+            Try
+                comm.CommandText = "select * from " & SystemSettings.Sql_Read_Lib & ".""" & SystemSettings.Sql_Read_Lib_Prefix & ".BREG"" where BCHNFB=@vin"
+                comm.Parameters.AddWithValue("@vin", If(vin, ""))
+                comm.Connection = server.Connection
+                rd = comm.ExecuteReader()
+                Do While rd.Read
+                    res = rd("BREGFB")
+                    descript = rd("BMRKFB") & " " & rd("BMBTFB")
+                Loop
+            Finally
+                If rd IsNot Nothing Then rd.Close()
+                rd = Nothing
+                comm.Dispose()
+                comm = Nothing
+            End Try
 
 
             Dim ret As VehicleQry.VinSearchResult = New VehicleQry.VinSearchResult
