@@ -259,16 +259,19 @@ Public Class LagerinngangStatistikk
             End With
 
             Dim rdr As iDB2DataReader = cmd.ExecuteReader()
+            Try
 
-            ' Only the first column of each row is kept. Every row, including the last, ends with
-            ' CRLF.
-            While rdr.Read()
-                svar &= rdr(0).ToString & vbCrLf
-            End While
+                ' Only the first column of each row is kept. Every row, including the last, ends with
+                ' CRLF.
+                While rdr.Read()
+                    svar &= rdr(0).ToString & vbCrLf
+                End While
 
-            ' Close the DataReader (free up server resources)
-            rdr.Close()
-            rdr = Nothing
+            Finally
+                ' Close the DataReader (free up server resources)
+                rdr.Close()
+                rdr = Nothing
+            End Try
 
         End Using
 
