@@ -26,9 +26,10 @@ Namespace SalesDesk
 
                 ' Day and month are padded to two digits so the date keeps a fixed width, e.g. day
                 ' 5 becomes "05".
-                Dim dagen As String = DateTime.Now.Day
+                Dim naa As DateTime = DateTime.Now
+                Dim dagen As String = naa.Day
                 If dagen.Length = 1 Then dagen = "0" & dagen
-                Dim mnd As String = DateTime.Now.Month
+                Dim mnd As String = naa.Month
                 If mnd.Length = 1 Then mnd = "0" & mnd
 
                 'Offerid
@@ -45,8 +46,8 @@ Namespace SalesDesk
                 'Offerdate
                 Dim offerdate As New iDB2Parameter("ordredato", CType(7, iDB2DbType))
                 offerdate.Direction = ParameterDirection.InputOutput
-                ' Gives the form dd/mm/yyyy, built from separate reads of DateTime.Now.
-                offerdate.Value = dagen & "/" & mnd & "/" & DateTime.Now.Year
+                ' Gives the form dd/mm/yyyy, built from one read of DateTime.Now.
+                offerdate.Value = dagen & "/" & mnd & "/" & naa.Year
                 'Offeramount
                 Dim offeramount As New iDB2Parameter("ordrebelop", CType(7, iDB2DbType))
                 offeramount.Direction = ParameterDirection.InputOutput
