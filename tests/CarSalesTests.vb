@@ -48,6 +48,7 @@ Public Class CarSalesTests
         Dim kjopere = Function(ds As DataSet) ds.Tables(0).Rows.Cast(Of DataRow).Where(Function(r) r("bregfs").ToString.StartsWith("SLJ23")).Select(Function(r) r("rnvnfr") & " " & r("bregfs") & " " & r("rpstfr"))
         Assert.Equal({"Anders Kjøper SLJ23B BERGEN", "Berit Kjøper SLJ23A OSLO"}, kjopere(b.BilsalgKunder(server, "ZJ23")))
         Assert.Equal({"Berit Kjøper SLJ23A OSLO"}, kjopere(b.BilsalgKunder(server, "ZJ23", "M1", "M1 Sport")))
+        Assert.Equal({"Anders Kjøper SLJ23B BERGEN"}, kjopere(b.BilsalgKunder(server, modellkode:="M2")))
         Assert.Equal(2, kjopere(b.BilsalgKunder(server)).Count)
         server.Close()
     End Sub

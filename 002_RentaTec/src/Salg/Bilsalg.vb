@@ -100,13 +100,13 @@ Public Class Bilsalg
 
     ''' <summary>
     ''' Returns the buyers of invoiced cars (ptypfb 'F') in a DataSet filled by the adapter.
-    ''' Supported filter sets are none, merke, merke with modellkode, and all three.
+    ''' Any combination of merke, modellkode and modellbet is supported.
     ''' </summary>
     Public Function BilsalgKunder(ByVal server As RentaTec.Iseries.Server, Optional ByVal merke As String = "", Optional ByVal modellkode As String = "", Optional ByVal modellbet As String = "") As DataSet
         Dim RetDs As New DataSet
         Dim sql As String = "select rktofr, rnvnfr, rad1fr, rpnrfr, rpstfr, rtl3fr, ztxtfr, bregfs, bmrkfs, bmdkfs, bmdtfs, merke, modellnavn from bilsalg.kunder,bilsalg.bilfakt, bilsalg.biler2 where"
 
-        ' The four conditions exclude each other, so at most one where clause is appended.
+        ' The conditions exclude each other, so at most one where clause is appended.
         If merke = "" And modellkode = "" And modellbet = "" Then
             sql = sql & " bilsalg.bilfakt.pregfb=bilsalg.biler2.bregfs and bilsalg.kunder.rktofr=bilsalg.bilfakt.pknrfb and bilsalg.bilfakt.ptypfb='F'"
         End If
@@ -119,6 +119,18 @@ Public Class Bilsalg
         End If
         If Not merke = "" And Not modellkode = "" And Not modellbet = "" Then
             sql = sql & " bilsalg.biler2.merke = @merke and bilsalg.biler2.modellnavn=@modellkode and bilsalg.biler2.bmdtfs=@modellbet and bilsalg.bilfakt.pregfb=bilsalg.biler2.bregfs and bilsalg.kunder.rktofr=bilsalg.bilfakt.pknrfb and bilsalg.bilfakt.ptypfb='F'"
+        End If
+        If merke = "" And Not modellkode = "" And modellbet = "" Then
+            sql = sql & " bilsalg.biler2.modellnavn=@modellkode and bilsalg.bilfakt.pregfb=bilsalg.biler2.bregfs and bilsalg.kunder.rktofr=bilsalg.bilfakt.pknrfb and bilsalg.bilfakt.ptypfb='F'"
+        End If
+        If merke = "" And modellkode = "" And Not modellbet = "" Then
+            sql = sql & " bilsalg.biler2.bmdtfs=@modellbet and bilsalg.bilfakt.pregfb=bilsalg.biler2.bregfs and bilsalg.kunder.rktofr=bilsalg.bilfakt.pknrfb and bilsalg.bilfakt.ptypfb='F'"
+        End If
+        If merke = "" And Not modellkode = "" And Not modellbet = "" Then
+            sql = sql & " bilsalg.biler2.modellnavn=@modellkode and bilsalg.biler2.bmdtfs=@modellbet and bilsalg.bilfakt.pregfb=bilsalg.biler2.bregfs and bilsalg.kunder.rktofr=bilsalg.bilfakt.pknrfb and bilsalg.bilfakt.ptypfb='F'"
+        End If
+        If Not merke = "" And modellkode = "" And Not modellbet = "" Then
+            sql = sql & " bilsalg.biler2.merke = @merke and bilsalg.biler2.bmdtfs=@modellbet and bilsalg.bilfakt.pregfb=bilsalg.biler2.bregfs and bilsalg.kunder.rktofr=bilsalg.bilfakt.pknrfb and bilsalg.bilfakt.ptypfb='F'"
         End If
         sql = sql & " order by rnvnfr asc"
 
