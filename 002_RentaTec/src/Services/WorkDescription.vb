@@ -95,7 +95,7 @@ Namespace Services
                     Dim o As iDB2Parameter
                     o = New iDB2Parameter("tilbud", iDB2DbType.iDB2Decimal)
                     o.Direction = ParameterDirection.InputOutput
-                    o.Value = offerPar
+                    o.Value = If(String.IsNullOrEmpty(offerPar), CObj(DBNull.Value), offerPar)
                     c.Parameters.Add(o)
 
                     Dim r As iDB2DataReader
