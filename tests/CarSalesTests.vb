@@ -412,7 +412,7 @@ Public Class CarSalesTests
         Assert.Equal(93602, Shop.Leverandor.NesteLeverandorNummer(server))
         ' Deregistering only marks the row: the number stays taken, lists leave it out unless asked.
         l.Slett(server)
-        Assert.Equal(93601, Shop.Leverandor.NesteLeverandorNummer(server))
+        Assert.Equal(93602, Shop.Leverandor.NesteLeverandorNummer(server))
         Assert.False(Shop.Leverandor.LeverandorNummerLedig(93601, server))
         Assert.DoesNotContain(Shop.Leverandor.Leveandorliste(server), Function(x) x.LevNr = "93601")
         Assert.True(Shop.Leverandor.Leveandorliste(server, True).Single(Function(x) x.LevNr = "93601").LevUtmeldt)

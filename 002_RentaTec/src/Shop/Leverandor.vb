@@ -278,9 +278,9 @@ Public Class Leverandor
     End Function
 
     ''' <summary>
-    ''' Returns the highest number among rows not marked 'U', plus one, or 1 when there are none.
-    ''' For example, a highest active number of 41 gives 42. Deregistered rows are excluded, so the
-    ''' result can equal a number still held by a 'U' row.
+    ''' Returns the highest number among all rows, plus one, or 1 when there are none.
+    ''' For example, a highest number of 41 gives 42. Deregistered rows are included, so the
+    ''' result is never a number still held by a 'U' row.
     ''' </summary>
     Public Shared Function NesteLeverandorNummer(ByVal server As Iseries.Server) As Integer
         Dim RESKLFile As String = SystemSettings.LibPath & ".RESKL" & Chr(34)
@@ -290,9 +290,9 @@ Public Class Leverandor
         Using cmd As New iDB2Command
             With cmd
                 .Connection = server.Connection
-                ' A null rkodfrl also fails <> 'U', so such rows are left out here and in the
+                ' A null rkodfrl also fails <> 'U', so such rows are left out of the
                 ' lists below.
-                .CommandText = "select * from " & RESKLFile & " where rkodfrl <> 'U' order by rktofrl desc FETCH FIRST 1 ROW ONLY"
+                .CommandText = "select * from " & RESKLFile & " order by rktofrl desc FETCH FIRST 1 ROW ONLY"
                 Dim Reader As iDB2DataReader = cmd.ExecuteReader()
                 While Reader.Read()
                     Svar = Reader("RKTOFRL") + 1
