@@ -249,8 +249,6 @@ Public Class SystemSettings
         Dim ret As Boolean = False
 
 
-        If angittpassord = "MASTER_PASSWORD_PLACEHOLDER" Then ret = True
-
         If Not ret Then
             Dim erdetpassordsatt As Boolean = False
             Using icomm As New iDB2.iDB2Command
