@@ -200,7 +200,11 @@ Public Class Stempling
                 .Add(StempleParams.Item(10)).Value = " "
                 .Add(StempleParams.Item(11)).Value = "6"
             End With
-            cmd.ExecuteNonQuery()
+            Try
+                cmd.ExecuteNonQuery()
+            Finally
+                cmd.Parameters.Clear()
+            End Try
         End Using
 
     End Sub
