@@ -22,24 +22,27 @@ Namespace Verksted
 
 
                 Dim res As IBM.Data.DB2.iSeries.iDB2DataReader = cmd.ExecuteReader
+                Try
 
-                While res.Read
+                    While res.Read
 
-                    result = New DagbokQry
+                        result = New DagbokQry
 
 
-                    ' Daboknr is always empty; the other fields are not trimmed.
-                    result.Daboknr = ""
-                    result.Ordrenr = res.Item("TON2FS")
-                    result.Inndato = res.Item("TSD3FS")
-                    result.Innkl = res.Item("TSK3FS")
+                        ' Daboknr is always empty; the other fields are not trimmed.
+                        result.Daboknr = ""
+                        result.Ordrenr = res.Item("TON2FS")
+                        result.Inndato = res.Item("TSD3FS")
+                        result.Innkl = res.Item("TSK3FS")
 
-                    resultList.Add(result)
+                        resultList.Add(result)
 
-                End While
+                    End While
 
-                res.Close()
-                res = Nothing
+                Finally
+                    res.Close()
+                    res = Nothing
+                End Try
             End Using
 
             Return resultList
