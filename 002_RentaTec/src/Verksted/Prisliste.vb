@@ -52,17 +52,20 @@ Public Class PrislisteVerksted
             sqlcmd.CommandText = "select * from " & table & " order by prlvtekst asc"
             sqlcmd.Connection = server.Connection
             Dim drd = sqlcmd.ExecuteReader
-            While drd.Read
-                Dim fastpris As New Fastpris
-                ' Column values are converted to String implicitly. A null in any of these columns
-                ' throws and ends the whole read.
-                fastpris.Antall = drd("prlvant")
-                fastpris.Pris = drd("prlvpris")
-                fastpris.Tekst = drd("prlvtekst")
+            Try
+                While drd.Read
+                    Dim fastpris As New Fastpris
+                    ' Column values are converted to String implicitly. A null in any of these columns
+                    ' throws and ends the whole read.
+                    fastpris.Antall = drd("prlvant")
+                    fastpris.Pris = drd("prlvpris")
+                    fastpris.Tekst = drd("prlvtekst")
 
-                retVal.Add(fastpris)
-            End While
-            drd.Close()
+                    retVal.Add(fastpris)
+                End While
+            Finally
+                drd.Close()
+            End Try
             drd = Nothing
 
         End Using
