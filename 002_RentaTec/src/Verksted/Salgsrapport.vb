@@ -159,94 +159,97 @@ Namespace Verksted
                     If Avdeling = "" Or Avdeling = "Verksted" Then
                         If Ordrestatus = "" Or Ordrestatus = "Fakturert" Then
                             dr = cmd.ExecuteReader()
-                            While (dr.Read)
-                                Dim item As New SalgsrapportDelerItem
-                                ' The numeric columns go through CDbl, and the text columns
-                                ' through CStr, and none of them may be null. Only merke and
-                                ' varegruppe get a fallback for a missing value.
-                                item.Antall = CDbl(dr("antall"))
-                                item.LevertAntall = CDbl(dr("levertantall"))
-                                item.Delenr = CStr(dr("varenr"))
-                                item.SalgsprisEnhet = CDbl(dr("salgspris"))
-                                item.Linjesum = CDbl(dr("linjesum"))
-                                ' Gross value is ordered minus remaining quantity times unit
-                                ' price, independent of the Linjesum sign test below. Example:
-                                ' salgspris 200, antall 5, restantall 2 gives Bruttoverdi 200 × 3
-                                ' = 600.
-                                item.Bruttoverdi = CDbl(dr("salgspris") * (dr("antall") - dr("restantall")))
-                                ' A negative line sum switches the basis to the ordered quantity;
-                                ' otherwise the delivered quantity is used. Example: unit price
-                                ' 100, Antall 3, LevertAntall 2. A positive line sum gives 200
-                                ' with AntallKjopt 2, a negative one gives 300 with AntallKjopt 3.
-                                If item.Linjesum < 0 Then
-                                    item.SalgsprisTotalBrutto = item.SalgsprisEnhet * item.Antall
-                                    item.AntallKjopt = item.Antall
-                                Else
-                                    item.SalgsprisTotalBrutto = item.SalgsprisEnhet * item.LevertAntall
-                                    item.AntallKjopt = item.LevertAntall
-                                End If
-                                ' Merke is null when the left join finds no VARE row; it is stored
-                                ' as "" instead.
-                                If IsDBNull(dr("merke")) Then
-                                    item.Merke = ""
-                                Else
-                                    item.Merke = CStr(dr("merke"))
-                                End If
-                                item.Rabatt = CDbl(dr("rabatt"))
-                                ' Rabatt is a percentage of SalgsprisTotalBrutto. Example: 200
-                                ' with Rabatt 15 gives RabattKr 30. Zero and negative percentages
-                                ' both give 0.
-                                If item.Rabatt > 0 Then
-                                    item.RabattKr = item.SalgsprisTotalBrutto * item.Rabatt / 100
-                                Else
-                                    item.RabattKr = 0
-                                End If
-                                ' Kostpris is filled from the column aliased nettopris. Netto is
-                                ' not assigned anywhere in this method and stays 0.
-                                item.Kostpris = CDbl(dr("nettopris"))
-                                item.Tekst = CStr(dr("tekst"))
-                                ' The invoice date arrives as a yyyyMMdd number. "0" marks a line
-                                ' with no invoice and maps to DateTime.MinValue. Any other value
-                                ' must have exactly eight digits: Substring(6, 2) throws on
-                                ' shorter text. A null, which ToString turns into "", throws the
-                                ' same way.
-                                Dim fakturadato As String = dr("fakturadato").ToString()
-                                If fakturadato <> "0" Then
-                                    Dim fDato As String = fakturadato
-                                    Dim fDag As String = fDato.Substring(6, 2)
-                                    Dim fMnd As String = fDato.Substring(4, 2)
-                                    Dim fAar As String = fDato.Substring(0, 4)
-                                    item.FakturaDato = New DateTime(CInt(fAar), CInt(fMnd), CInt(fDag))
-                                Else
-                                    item.FakturaDato = DateTime.MinValue
-                                End If
-                                item.Salgskanal = CStr(dr("salgskanal"))
-                                ' The order date has no zero check. Every row must carry a full
-                                ' eight-digit order date, or Substring or the DateTime constructor
-                                ' throws and nothing is returned from HentRapport.
-                                Dim ordredato As String = dr("ordredato").ToString()
-                                Dim oDato As String = ordredato
-                                Dim oDag As String = oDato.Substring(6, 2)
-                                Dim oMnd As String = oDato.Substring(4, 2)
-                                Dim oAar As String = oDato.Substring(0, 4)
-                                item.OrdreDato = New DateTime(CInt(oAar), CInt(oMnd), CInt(oDag))
-                                item.Fakturanr = CStr(dr("fakturanr"))
-                                item.Ordrenr = CStr(dr("ordrenr"))
-                                item.Regnr = CStr(dr("regnr"))
-                                ' ToString turns a null varegruppe from the VARE left join into
-                                ' "", so no IsDBNull test is needed. Trim removes the CHAR
-                                ' padding.
-                                item.Vareguppe = dr("varegruppe").ToString().Trim
-                                ' System tells the department apart: "V" here and "D" in the
-                                ' Delelager loops. Invoiced and uninvoiced rows of one department
-                                ' get the same value.
-                                item.System = "V"
-                                liste.Add(item)
-                            End While
-                            ' One command object runs up to four queries. Each reader is closed
-                            ' before CommandText changes and the next ExecuteReader is issued.
-                            dr.Close()
-                            dr = Nothing
+                            Try
+                                While (dr.Read)
+                                    Dim item As New SalgsrapportDelerItem
+                                    ' The numeric columns go through CDbl, and the text columns
+                                    ' through CStr, and none of them may be null. Only merke and
+                                    ' varegruppe get a fallback for a missing value.
+                                    item.Antall = CDbl(dr("antall"))
+                                    item.LevertAntall = CDbl(dr("levertantall"))
+                                    item.Delenr = CStr(dr("varenr"))
+                                    item.SalgsprisEnhet = CDbl(dr("salgspris"))
+                                    item.Linjesum = CDbl(dr("linjesum"))
+                                    ' Gross value is ordered minus remaining quantity times unit
+                                    ' price, independent of the Linjesum sign test below. Example:
+                                    ' salgspris 200, antall 5, restantall 2 gives Bruttoverdi 200 × 3
+                                    ' = 600.
+                                    item.Bruttoverdi = CDbl(dr("salgspris") * (dr("antall") - dr("restantall")))
+                                    ' A negative line sum switches the basis to the ordered quantity;
+                                    ' otherwise the delivered quantity is used. Example: unit price
+                                    ' 100, Antall 3, LevertAntall 2. A positive line sum gives 200
+                                    ' with AntallKjopt 2, a negative one gives 300 with AntallKjopt 3.
+                                    If item.Linjesum < 0 Then
+                                        item.SalgsprisTotalBrutto = item.SalgsprisEnhet * item.Antall
+                                        item.AntallKjopt = item.Antall
+                                    Else
+                                        item.SalgsprisTotalBrutto = item.SalgsprisEnhet * item.LevertAntall
+                                        item.AntallKjopt = item.LevertAntall
+                                    End If
+                                    ' Merke is null when the left join finds no VARE row; it is stored
+                                    ' as "" instead.
+                                    If IsDBNull(dr("merke")) Then
+                                        item.Merke = ""
+                                    Else
+                                        item.Merke = CStr(dr("merke"))
+                                    End If
+                                    item.Rabatt = CDbl(dr("rabatt"))
+                                    ' Rabatt is a percentage of SalgsprisTotalBrutto. Example: 200
+                                    ' with Rabatt 15 gives RabattKr 30. Zero and negative percentages
+                                    ' both give 0.
+                                    If item.Rabatt > 0 Then
+                                        item.RabattKr = item.SalgsprisTotalBrutto * item.Rabatt / 100
+                                    Else
+                                        item.RabattKr = 0
+                                    End If
+                                    ' Kostpris is filled from the column aliased nettopris. Netto is
+                                    ' not assigned anywhere in this method and stays 0.
+                                    item.Kostpris = CDbl(dr("nettopris"))
+                                    item.Tekst = CStr(dr("tekst"))
+                                    ' The invoice date arrives as a yyyyMMdd number. "0" marks a line
+                                    ' with no invoice and maps to DateTime.MinValue. Any other value
+                                    ' must have exactly eight digits: Substring(6, 2) throws on
+                                    ' shorter text. A null, which ToString turns into "", throws the
+                                    ' same way.
+                                    Dim fakturadato As String = dr("fakturadato").ToString()
+                                    If fakturadato <> "0" Then
+                                        Dim fDato As String = fakturadato
+                                        Dim fDag As String = fDato.Substring(6, 2)
+                                        Dim fMnd As String = fDato.Substring(4, 2)
+                                        Dim fAar As String = fDato.Substring(0, 4)
+                                        item.FakturaDato = New DateTime(CInt(fAar), CInt(fMnd), CInt(fDag))
+                                    Else
+                                        item.FakturaDato = DateTime.MinValue
+                                    End If
+                                    item.Salgskanal = CStr(dr("salgskanal"))
+                                    ' The order date has no zero check. Every row must carry a full
+                                    ' eight-digit order date, or Substring or the DateTime constructor
+                                    ' throws and nothing is returned from HentRapport.
+                                    Dim ordredato As String = dr("ordredato").ToString()
+                                    Dim oDato As String = ordredato
+                                    Dim oDag As String = oDato.Substring(6, 2)
+                                    Dim oMnd As String = oDato.Substring(4, 2)
+                                    Dim oAar As String = oDato.Substring(0, 4)
+                                    item.OrdreDato = New DateTime(CInt(oAar), CInt(oMnd), CInt(oDag))
+                                    item.Fakturanr = CStr(dr("fakturanr"))
+                                    item.Ordrenr = CStr(dr("ordrenr"))
+                                    item.Regnr = CStr(dr("regnr"))
+                                    ' ToString turns a null varegruppe from the VARE left join into
+                                    ' "", so no IsDBNull test is needed. Trim removes the CHAR
+                                    ' padding.
+                                    item.Vareguppe = dr("varegruppe").ToString().Trim
+                                    ' System tells the department apart: "V" here and "D" in the
+                                    ' Delelager loops. Invoiced and uninvoiced rows of one department
+                                    ' get the same value.
+                                    item.System = "V"
+                                    liste.Add(item)
+                                End While
+                            Finally
+                                ' One command object runs up to four queries. Each reader is closed
+                                ' before CommandText changes and the next ExecuteReader is issued.
+                                dr.Close()
+                                dr = Nothing
+                            End Try
                         End If
 
                         ' Runs for an empty or "Ufakturert" status. Its rows are appended after
@@ -674,7 +677,7 @@ Namespace Verksted
                     param31.Direction = ParameterDirection.InputOutput
                     param31.Value = ""
 
-                    Dim param32 = New iDB2.iDB2Parameter("skriv_merke", iDB2.iDB2DbType.iDB2Decimal)
+                    Dim param32 = New iDB2.iDB2Parameter("skriv_merke", iDB2.iDB2DbType.iDB2Char)
                     param32.Direction = ParameterDirection.InputOutput
                     param32.Value = ""
 
