@@ -44,6 +44,9 @@ Public Class CalendarTests
                      cc.CalendarDays(0).LunchStartMinute, cc.CalendarDays(0).LunchEndHour, cc.CalendarDays(0).LunchEndMinute})
         ' A lunch of "0" is no lunch.
         Assert.Equal({"14", "00", "00", "00"}, {cc.CalendarDays(4).EndHour, cc.CalendarDays(4).EndMinute, cc.CalendarDays(4).LunchStartHour, cc.CalendarDays(4).LunchEndHour})
+        ' Seven days adds Sunday only: the loaded Saturday stays at index 5.
+        cc.CountModus = CalendarConfig.DayCountModus.MondayToSunday
+        Assert.Equal({"Lørdag 09", "Søndag 08"}, cc.CalendarDays.Skip(5).Select(Function(d) d.Name & " " & d.StartHour))
         ' An unknown mode code keeps Monday to Friday.
         Calendar(server, "9")
         cc = New CalendarConfig(server)
@@ -67,6 +70,7 @@ Public Class CalendarTests
         Assert.Equal({"Søndag", "08", "16"}, {cc.CalendarDays(6).Name, cc.CalendarDays(6).StartHour, cc.CalendarDays(6).EndHour})
         ' Back to five days: the weekend goes out with its defaults and is not loaded again.
         cc.CountModus = CalendarConfig.DayCountModus.MondayToFriday
+        Assert.Equal(5, cc.CalendarDays.Count)
         Assert.True(cc.save(server))
         cc = New CalendarConfig(server)
         Assert.Equal(CalendarConfig.DayCountModus.MondayToFriday, cc.CountModus)

@@ -102,7 +102,7 @@ Namespace WorkShop.Calendar
 
         ''' <summary>
         ''' Assigning a mode also edits CalendarDays. Saturday and Sunday are appended at 08:00 to
-        ''' 16:00 with no lunch, and switching to five days removes a trailing entry. The appends
+        ''' 16:00 with no lunch, and switching to five days removes the weekend entries. The appends
         ''' expect the list to hold only the five weekdays, because save reads Saturday at index 5
         ''' and Sunday at index 6.
         ''' </summary>
@@ -129,13 +129,14 @@ Namespace WorkShop.Calendar
                     Dim n3 As DateTime = New DateTime(1, 1, 1, 0, 0, 0)
                     Dim s3 As DateTime = New DateTime(1, 1, 1, 0, 0, 0)
 
-                    CalendarDays.Add(New CalendarDaySetting("Lørdag", n, s, n2, s2))
+                    If CalendarDays.Count = 5 Then CalendarDays.Add(New CalendarDaySetting("Lørdag", n, s, n2, s2))
                     CalendarDays.Add(New CalendarDaySetting("Søndag", n1, s1, n3, s3))
                 ElseIf m_CountModus = DayCountModus.MondayToFriday Then
-                    ' Only the last entry goes: Sunday from a seven-day list, Saturday from a
-                    ' six-day list.
+                    ' The weekend entries go: Sunday and Saturday from a seven-day list, Saturday
+                    ' from a six-day list.
                     If CalendarDays.Count = 7 Then
                         CalendarDays.RemoveAt(6)
+                        CalendarDays.RemoveAt(5)
                     ElseIf CalendarDays.Count = 6 Then
                         CalendarDays.RemoveAt(5)
                     End If
@@ -153,8 +154,8 @@ Namespace WorkShop.Calendar
 
         ''' <summary>
         ''' Writes the mode, hours and lunches through dtp202r. Days outside the mode are sent with
-        ''' fixed defaults, so all thirty parameters are always filled. Returns False only when the
-        ''' procedure answers "99".
+        ''' fixed defaults, so all thirty parameters are always filled. Returns False when the
+        ''' procedure answers "99" or an exception is raised.
         ''' </summary>
         Public Function save(ByVal server As Server) As Boolean
 
@@ -365,9 +366,10 @@ Namespace WorkShop.Calendar
                     End If
                 End Using
             Catch ex As Exception
-                ' Any exception, including a missing day or a connection error, is only shown in a
-                ' message box, and execution then reaches Return True.
+                ' Any exception, including a missing day or a connection error, is shown in a
+                ' message box, and save then returns False.
                 MsgBox(ex.ToString)
+                Return False
             End Try
 
             Return True
@@ -390,50 +392,53 @@ Namespace WorkShop.Calendar
                 ' Only the first row is read. If there is none, CalendarDays stays empty and save
                 ' throws on CalendarDays(0).
                 Dim dtp As iDB2DataReader = cmd.ExecuteReader
-                dtp.Read()
-                If dtp.HasRows Then
-                    Dim type As String = dtp.Item(0).ToString.Trim
-                    If type = "1" Then
-                        ' The field is set instead of the property, so the setter does not append
-                        ' default weekend days before the stored ones are loaded.
-                        Me.m_CountModus = CalendarConfig.DayCountModus.MondayToFriday
-                    ElseIf type = "2" Then
-                        Me.m_CountModus = CalendarConfig.DayCountModus.MondayToSaturday
-                    ElseIf type = "3" Then
-                        Me.m_CountModus = CalendarConfig.DayCountModus.MondayToSunday
+                Try
+                    dtp.Read()
+                    If dtp.HasRows Then
+                        Dim type As String = dtp.Item(0).ToString.Trim
+                        If type = "1" Then
+                            ' The field is set instead of the property, so the setter does not append
+                            ' default weekend days before the stored ones are loaded.
+                            Me.m_CountModus = CalendarConfig.DayCountModus.MondayToFriday
+                        ElseIf type = "2" Then
+                            Me.m_CountModus = CalendarConfig.DayCountModus.MondayToSaturday
+                        ElseIf type = "3" Then
+                            Me.m_CountModus = CalendarConfig.DayCountModus.MondayToSunday
+                        End If
+
+                        With Me.CalendarDays
+                            If Me.CountModus = CalendarConfig.DayCountModus.MondayToSaturday Then
+                                .Add(New CalendarDaySetting("Mandag", dtp.Item(1).ToString.Trim, dtp.Item(2).ToString.Trim, dtp.Item(15).ToString.Trim, dtp.Item(16).ToString.Trim))
+                                .Add(New CalendarDaySetting("Tirsdag", dtp.Item(3).ToString.Trim, dtp.Item(4).ToString.Trim, dtp.Item(17).ToString.Trim, dtp.Item(18).ToString.Trim))
+                                .Add(New CalendarDaySetting("Onsdag", dtp.Item(5).ToString.Trim, dtp.Item(6).ToString.Trim, dtp.Item(19).ToString.Trim, dtp.Item(20).ToString.Trim))
+                                .Add(New CalendarDaySetting("Torsdag", dtp.Item(7).ToString.Trim, dtp.Item(8).ToString.Trim, dtp.Item(21).ToString.Trim, dtp.Item(22).ToString.Trim))
+                                .Add(New CalendarDaySetting("Fredag", dtp.Item(9).ToString.Trim, dtp.Item(10).ToString.Trim, dtp.Item(23).ToString.Trim, dtp.Item(24).ToString.Trim))
+                                .Add(New CalendarDaySetting("Lørdag", dtp.Item(11).ToString.Trim, dtp.Item(12).ToString.Trim, dtp.Item(25).ToString.Trim, dtp.Item(26).ToString.Trim))
+                            ElseIf Me.CountModus = CalendarConfig.DayCountModus.MondayToSunday Then
+                                .Add(New CalendarDaySetting("Mandag", dtp.Item(1).ToString.Trim, dtp.Item(2).ToString.Trim, dtp.Item(15).ToString.Trim, dtp.Item(16).ToString.Trim))
+                                .Add(New CalendarDaySetting("Tirsdag", dtp.Item(3).ToString.Trim, dtp.Item(4).ToString.Trim, dtp.Item(17).ToString.Trim, dtp.Item(18).ToString.Trim))
+                                .Add(New CalendarDaySetting("Onsdag", dtp.Item(5).ToString.Trim, dtp.Item(6).ToString.Trim, dtp.Item(19).ToString.Trim, dtp.Item(20).ToString.Trim))
+                                .Add(New CalendarDaySetting("Torsdag", dtp.Item(7).ToString.Trim, dtp.Item(8).ToString.Trim, dtp.Item(21).ToString.Trim, dtp.Item(22).ToString.Trim))
+                                .Add(New CalendarDaySetting("Fredag", dtp.Item(9).ToString.Trim, dtp.Item(10).ToString.Trim, dtp.Item(23).ToString.Trim, dtp.Item(24).ToString.Trim))
+                                .Add(New CalendarDaySetting("Lørdag", dtp.Item(11).ToString.Trim, dtp.Item(12).ToString.Trim, dtp.Item(25).ToString.Trim, dtp.Item(26).ToString.Trim))
+                                .Add(New CalendarDaySetting("Søndag", dtp.Item(13).ToString.Trim, dtp.Item(14).ToString.Trim, dtp.Item(27).ToString.Trim, dtp.Item(28).ToString.Trim))
+                            Else
+                                ' An unrecognised code keeps the default MondayToFriday, so only five
+                                ' days are loaded.
+                                .Add(New CalendarDaySetting("Mandag", dtp.Item(1).ToString.Trim, dtp.Item(2).ToString.Trim, dtp.Item(15).ToString.Trim, dtp.Item(16).ToString.Trim))
+                                .Add(New CalendarDaySetting("Tirsdag", dtp.Item(3).ToString.Trim, dtp.Item(4).ToString.Trim, dtp.Item(17).ToString.Trim, dtp.Item(18).ToString.Trim))
+                                .Add(New CalendarDaySetting("Onsdag", dtp.Item(5).ToString.Trim, dtp.Item(6).ToString.Trim, dtp.Item(19).ToString.Trim, dtp.Item(20).ToString.Trim))
+                                .Add(New CalendarDaySetting("Torsdag", dtp.Item(7).ToString.Trim, dtp.Item(8).ToString.Trim, dtp.Item(21).ToString.Trim, dtp.Item(22).ToString.Trim))
+                                .Add(New CalendarDaySetting("Fredag", dtp.Item(9).ToString.Trim, dtp.Item(10).ToString.Trim, dtp.Item(23).ToString.Trim, dtp.Item(24).ToString.Trim))
+                            End If
+                        End With
+
                     End If
 
-                    With Me.CalendarDays
-                        If Me.CountModus = CalendarConfig.DayCountModus.MondayToSaturday Then
-                            .Add(New CalendarDaySetting("Mandag", dtp.Item(1).ToString.Trim, dtp.Item(2).ToString.Trim, dtp.Item(15).ToString.Trim, dtp.Item(16).ToString.Trim))
-                            .Add(New CalendarDaySetting("Tirsdag", dtp.Item(3).ToString.Trim, dtp.Item(4).ToString.Trim, dtp.Item(17).ToString.Trim, dtp.Item(18).ToString.Trim))
-                            .Add(New CalendarDaySetting("Onsdag", dtp.Item(5).ToString.Trim, dtp.Item(6).ToString.Trim, dtp.Item(19).ToString.Trim, dtp.Item(20).ToString.Trim))
-                            .Add(New CalendarDaySetting("Torsdag", dtp.Item(7).ToString.Trim, dtp.Item(8).ToString.Trim, dtp.Item(21).ToString.Trim, dtp.Item(22).ToString.Trim))
-                            .Add(New CalendarDaySetting("Fredag", dtp.Item(9).ToString.Trim, dtp.Item(10).ToString.Trim, dtp.Item(23).ToString.Trim, dtp.Item(24).ToString.Trim))
-                            .Add(New CalendarDaySetting("Lørdag", dtp.Item(11).ToString.Trim, dtp.Item(12).ToString.Trim, dtp.Item(25).ToString.Trim, dtp.Item(26).ToString.Trim))
-                        ElseIf Me.CountModus = CalendarConfig.DayCountModus.MondayToSunday Then
-                            .Add(New CalendarDaySetting("Mandag", dtp.Item(1).ToString.Trim, dtp.Item(2).ToString.Trim, dtp.Item(15).ToString.Trim, dtp.Item(16).ToString.Trim))
-                            .Add(New CalendarDaySetting("Tirsdag", dtp.Item(3).ToString.Trim, dtp.Item(4).ToString.Trim, dtp.Item(17).ToString.Trim, dtp.Item(18).ToString.Trim))
-                            .Add(New CalendarDaySetting("Onsdag", dtp.Item(5).ToString.Trim, dtp.Item(6).ToString.Trim, dtp.Item(19).ToString.Trim, dtp.Item(20).ToString.Trim))
-                            .Add(New CalendarDaySetting("Torsdag", dtp.Item(7).ToString.Trim, dtp.Item(8).ToString.Trim, dtp.Item(21).ToString.Trim, dtp.Item(22).ToString.Trim))
-                            .Add(New CalendarDaySetting("Fredag", dtp.Item(9).ToString.Trim, dtp.Item(10).ToString.Trim, dtp.Item(23).ToString.Trim, dtp.Item(24).ToString.Trim))
-                            .Add(New CalendarDaySetting("Lørdag", dtp.Item(11).ToString.Trim, dtp.Item(12).ToString.Trim, dtp.Item(25).ToString.Trim, dtp.Item(26).ToString.Trim))
-                            .Add(New CalendarDaySetting("Søndag", dtp.Item(13).ToString.Trim, dtp.Item(14).ToString.Trim, dtp.Item(27).ToString.Trim, dtp.Item(28).ToString.Trim))
-                        Else
-                            ' An unrecognised code keeps the default MondayToFriday, so only five
-                            ' days are loaded.
-                            .Add(New CalendarDaySetting("Mandag", dtp.Item(1).ToString.Trim, dtp.Item(2).ToString.Trim, dtp.Item(15).ToString.Trim, dtp.Item(16).ToString.Trim))
-                            .Add(New CalendarDaySetting("Tirsdag", dtp.Item(3).ToString.Trim, dtp.Item(4).ToString.Trim, dtp.Item(17).ToString.Trim, dtp.Item(18).ToString.Trim))
-                            .Add(New CalendarDaySetting("Onsdag", dtp.Item(5).ToString.Trim, dtp.Item(6).ToString.Trim, dtp.Item(19).ToString.Trim, dtp.Item(20).ToString.Trim))
-                            .Add(New CalendarDaySetting("Torsdag", dtp.Item(7).ToString.Trim, dtp.Item(8).ToString.Trim, dtp.Item(21).ToString.Trim, dtp.Item(22).ToString.Trim))
-                            .Add(New CalendarDaySetting("Fredag", dtp.Item(9).ToString.Trim, dtp.Item(10).ToString.Trim, dtp.Item(23).ToString.Trim, dtp.Item(24).ToString.Trim))
-                        End If
-                    End With
-
-                End If
-
-                dtp.Close()
-                dtp = Nothing
+                Finally
+                    dtp.Close()
+                    dtp = Nothing
+                End Try
 
             End Using
 
