@@ -142,36 +142,39 @@ Namespace WorkShop
                 cmd.Parameters.Add(New IBM.Data.DB2.iSeries.iDB2Parameter("kategori", If(merkekode, "")))
 
                 Dim rdr As IBM.Data.DB2.iSeries.iDB2DataReader = cmd.ExecuteReader
-                While rdr.Read
+                Try
+                    While rdr.Read
 
 
-                    fastpris = New Fastpris
+                        fastpris = New Fastpris
 
-                    With fastpris
-                        ' Values are assigned straight from the reader without trimming; columns
-                        ' 4, 7 and 8 must convert to Double.
-                        .Merke = rdr.Item(0)
-                        .Kode = rdr.Item(1)
-                        .Modellkode = rdr.Item(2)
-                        .Salgskanal = rdr.Item(3)
-                        .Tid = rdr.Item(4)
-                        .Tekst = rdr.Item(5)
-                        ' HarVarer is false only when OVKDFG reads exactly "0" after trimming;
-                        ' anything else, empty included, counts as true.
-                        If (rdr.Item(6).ToString.Trim = "0") Then
-                            .HarVarer = False
-                        Else
-                            .HarVarer = True
-                        End If
-                        .Fastpris = rdr.Item(7)
-                        .Timepris = rdr.Item(8)
+                        With fastpris
+                            ' Values are assigned straight from the reader without trimming; columns
+                            ' 4, 7 and 8 must convert to Double.
+                            .Merke = rdr.Item(0)
+                            .Kode = rdr.Item(1)
+                            .Modellkode = rdr.Item(2)
+                            .Salgskanal = rdr.Item(3)
+                            .Tid = rdr.Item(4)
+                            .Tekst = rdr.Item(5)
+                            ' HarVarer is false only when OVKDFG reads exactly "0" after trimming;
+                            ' anything else, empty included, counts as true.
+                            If (rdr.Item(6).ToString.Trim = "0") Then
+                                .HarVarer = False
+                            Else
+                                .HarVarer = True
+                            End If
+                            .Fastpris = rdr.Item(7)
+                            .Timepris = rdr.Item(8)
 
-                    End With
+                        End With
 
 
-                    resultList.Add(fastpris)
-                End While
-                rdr.Close()
+                        resultList.Add(fastpris)
+                    End While
+                Finally
+                    rdr.Close()
+                End Try
                 rdr = Nothing
             End Using
 
