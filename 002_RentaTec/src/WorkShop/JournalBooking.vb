@@ -19,24 +19,27 @@ Namespace WorkShop
 
                 Dim dr As iDB2DataReader
                 dr = c.ExecuteReader
+                Try
 
-                Dim journal As JournalBooking
-                Do While dr.Read
-                    journal = New JournalBooking
-                    journal.MecId = dr.Item(0).ToString.Trim
-                    journal.JournalId = dr.Item(1).ToString.Trim
-                    ' The day comes from column 3 and the clock time from column 4. For example,
-                    ' 08:30:45 in column 4 gives that day at 08:30:00, because seconds are
-                    ' dropped.
-                    Dim d1 As Date = CDate(dr.Item(3))
-                    Dim d2 As Date = CDate(dr.Item(4))
-                    Dim d3 As New Date(d1.Year, d1.Month, d1.Day, d2.Hour, d2.Minute, 0)
-                    journal.Start = d3
-                    ' CInt throws if column 5 is null or not numeric.
-                    journal.MinuteRange = CInt(dr.Item(5))
-                    Me.Add(journal)
-                Loop
-                dr.Close()
+                    Dim journal As JournalBooking
+                    Do While dr.Read
+                        journal = New JournalBooking
+                        journal.MecId = dr.Item(0).ToString.Trim
+                        journal.JournalId = dr.Item(1).ToString.Trim
+                        ' The day comes from column 3 and the clock time from column 4. For example,
+                        ' 08:30:45 in column 4 gives that day at 08:30:00, because seconds are
+                        ' dropped.
+                        Dim d1 As Date = CDate(dr.Item(3))
+                        Dim d2 As Date = CDate(dr.Item(4))
+                        Dim d3 As New Date(d1.Year, d1.Month, d1.Day, d2.Hour, d2.Minute, 0)
+                        journal.Start = d3
+                        ' CInt throws if column 5 is null or not numeric.
+                        journal.MinuteRange = CInt(dr.Item(5))
+                        Me.Add(journal)
+                    Loop
+                Finally
+                    dr.Close()
+                End Try
                 dr = Nothing
             End Using
         End Sub
