@@ -155,12 +155,15 @@ Namespace WorkShop
             End With
             Try
                 Dim rdr = cmd.ExecuteReader
-                Do While rdr.Read = True
-                    ' Column 0 is skipped. CInt on column 4 fails if that value is null or not
-                    ' numeric.
-                    x.Add(New Order(rdr(1).ToString.Trim, rdr(2).ToString.Trim, rdr(3).ToString.Trim, CInt(rdr(4)), Me))
-                Loop
-                rdr.Close()
+                Try
+                    Do While rdr.Read = True
+                        ' Column 0 is skipped. CInt on column 4 fails if that value is null or not
+                        ' numeric.
+                        x.Add(New Order(rdr(1).ToString.Trim, rdr(2).ToString.Trim, rdr(3).ToString.Trim, CInt(rdr(4)), Me))
+                    Loop
+                Finally
+                    rdr.Close()
+                End Try
                 rdr = Nothing
             Catch ex As Exception
                 ' Rewrapping turns every failure into a plain Exception whose message holds the
@@ -250,32 +253,35 @@ Public Class Mechanics
             cmd.Connection = server.Connection
             cmd.CommandText = "call ixneRa.dtp001r"
             Dim rdr = cmd.ExecuteReader
-            Do While rdr.Read = True
-                Dim dep As String = rdr(2).ToString.Trim
-                ' Pads one- or two-digit departments to three, e.g. "5" becomes "005" and "12"
-                ' becomes "012". Longer or empty values are kept as they are.
-                If dep.Length = 1 Then
-                    dep = "00" & dep
-                End If
-                If dep.Length = 2 Then
-                    dep = "0" & dep
-                End If
-
-                If department.Trim <> "" Then
-                    ' CInt strips leading zeros, so the filter "5" matches department "005" while
-                    ' "005" matches nothing. A blank or non-numeric department throws here
-                    ' whenever a filter is given.
-                    If department.Trim <> CInt(dep).ToString Then
-                        Continue Do
+            Try
+                Do While rdr.Read = True
+                    Dim dep As String = rdr(2).ToString.Trim
+                    ' Pads one- or two-digit departments to three, e.g. "5" becomes "005" and "12"
+                    ' becomes "012". Longer or empty values are kept as they are.
+                    If dep.Length = 1 Then
+                        dep = "00" & dep
                     End If
-                End If
-                ' Column 0 is the id, 1 the name and 2 the department. Constructor arguments are
-                ' name first, then id.
-                Dim mech As New Mechanic(rdr(1).ToString.Trim, rdr(0).ToString.Trim)
-                mech.Department = dep
-                Me.Add(mech)
-            Loop
-            rdr.Close()
+                    If dep.Length = 2 Then
+                        dep = "0" & dep
+                    End If
+
+                    If department.Trim <> "" Then
+                        ' CInt strips leading zeros, so the filter "5" matches department "005" while
+                        ' "005" matches nothing. A blank or non-numeric department throws here
+                        ' whenever a filter is given.
+                        If department.Trim <> CInt(dep).ToString Then
+                            Continue Do
+                        End If
+                    End If
+                    ' Column 0 is the id, 1 the name and 2 the department. Constructor arguments are
+                    ' name first, then id.
+                    Dim mech As New Mechanic(rdr(1).ToString.Trim, rdr(0).ToString.Trim)
+                    mech.Department = dep
+                    Me.Add(mech)
+                Loop
+            Finally
+                rdr.Close()
+            End Try
             rdr = Nothing
         End Using
 
