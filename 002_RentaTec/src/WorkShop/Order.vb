@@ -117,6 +117,10 @@ Public Class Order
     ''' </summary>
     Public Function ChangeOrderTimeNy(ByVal gammelDato As String, ByVal gammelStartKl As String, ByVal gammelAntallMin As String, ByVal gammelMek As String, ByVal newMec As Mechanic, ByVal newOrderDate As Date, ByVal newOrderTime As String, ByVal newOrderMinutes As String, ByVal server As Server) As String
         Dim result As String = ""
+        Dim newMinutes As Integer = Me.MinuteRange
+        If newOrderMinutes <> "" Then
+            newMinutes = CType(newOrderMinutes, Integer)
+        End If
         Using command As New iDB2Command
             command.CommandText = "call ixneRa.dtp201cl(?,?,?,?,?,?,?)"
             command.Connection = server.Connection
@@ -181,13 +185,13 @@ Public Class Order
         If result = "00" Then
             Me.Mechanic = newMec
             Me.OrderDate = newOrderDate
-            ' An empty newOrderTime or newOrderMinutes keeps the current value. CType throws if
-            ' the minutes are not numeric.
+            ' An empty newOrderTime or newOrderMinutes keeps the current value. The minutes were
+            ' converted before the first call, so a non-numeric value throws before anything is sent.
             If newOrderTime <> "" Then
                 Me.Start = newOrderTime
             End If
             If newOrderMinutes <> "" Then
-                Me.MinuteRange = CType(newOrderMinutes, Integer)
+                Me.MinuteRange = newMinutes
             End If
 
             ' From here on the caller gets Save's result, not the code from the first call.
@@ -211,6 +215,10 @@ Public Class Order
 
         ' The old slot is sent with action "05", the same code Delete sends.
         Dim result As String = ""
+        Dim newMinutes As Integer = Me.MinuteRange
+        If newOrderMinutes <> "" Then
+            newMinutes = CType(newOrderMinutes, Integer)
+        End If
         Using command As New iDB2Command
             command.CommandText = "call ixneRa.dtp201cl(?,?,?,?,?,?,?)"
             command.Connection = server.Connection
@@ -271,16 +279,27 @@ Public Class Order
         ' run before these properties are overwritten. Reordering would send the new slot instead
         ' of the old one.
         If result = "00" Then
+            Dim oldMec As Mechanic = Me.Mechanic
+            Dim oldDate As String = Me.OrderDate
+            Dim oldStart As String = Me.Start
+            Dim oldMinutes As Integer = Me.MinuteRange
             Me.Mechanic = newMec
             Me.OrderDate = newOrderDate
             If newOrderTime <> "" Then
                 Me.Start = newOrderTime
             End If
             If newOrderMinutes <> "" Then
-                Me.MinuteRange = CType(newOrderMinutes, Integer)
+                Me.MinuteRange = newMinutes
             End If
 
             result = Me.Save(server)
+            If result.Trim <> "00" Then
+                Me.Mechanic = oldMec
+                Me.OrderDate = oldDate
+                Me.Start = oldStart
+                Me.MinuteRange = oldMinutes
+                Me.Save(server)
+            End If
         End If
 
 
@@ -621,9 +640,11 @@ Public Class Order
             End With
 
             command.ExecuteNonQuery()
-            ' The booked status is set once the call returns, whatever code the procedure left in
-            ' result. Only an exception from ExecuteNonQuery skips it.
-            VenteOrdre.SettStatusBooket(Id, server)
+            ' The booked status is set only when the procedure leaves "00" in result. An exception
+            ' from ExecuteNonQuery skips it as well.
+            If command.Parameters("result").Value.ToString.Trim = "00" Then
+                VenteOrdre.SettStatusBooket(Id, server)
+            End If
             ' Not trimmed either, unlike the delete calls.
             result = command.Parameters("result").Value
 
