@@ -194,7 +194,7 @@ Public Class OrderJournal
             Using comm As New iDB2Command()
                 comm.Connection = server.Connection
                 sqlTmp = "Update " & sql & ".DSIT001 set TTANFS=" & CType(ti.Takstnr, Long) & _
-                    ", TTABFS=" & CType(ti.Takstbelop, Double) & _
+                    ", TTABFS=" & CType(ti.Takstbelop, Double).ToString(System.Globalization.CultureInfo.InvariantCulture) & _
                     " where TDNRFS=" & JournalId
                 comm.CommandText = sqlTmp
                 comm.ExecuteNonQuery()
@@ -997,7 +997,7 @@ Public Class OrderJournal
                 ' CustomerUser is the main Customer when both numbers are equal as numbers, e.g.
                 ' "000123" and 123; otherwise the user customer is loaded on its own.
                 If CType(CustIdUser, Long) <> CType(Customer.ID, Long) Then
-                    If CustIdUser.ToString.Trim = "" Or CustIdUser.ToString.Trim = "0" Then
+                    If CustIdUser.ToString.Trim = "" Or CType(CustIdUser, Long) = 0 Then
                         CustomerUser = Customer
                     Else
                         CustomerUser = New Customer.Customer
@@ -1010,7 +1010,7 @@ Public Class OrderJournal
                 Me.CustIdPayer = ConvertTo6Digits(paraBetKundeNr.Value.ToString.Trim)
                 ' Same rule for the payer customer.
                 If CType(CustIdPayer, Long) <> CType(Customer.ID, Long) Then
-                    If CustIdPayer.ToString.Trim = "" Or CustIdPayer.ToString.Trim = "0" Then
+                    If CustIdPayer.ToString.Trim = "" Or CType(CustIdPayer, Long) = 0 Then
                         CustomerPayer = Customer
                     Else
                         CustomerPayer = New Customer.Customer
@@ -1036,11 +1036,14 @@ Public Class OrderJournal
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            If ReturnValue = True Then
+                Return False
+            End If
         End Try
 
         ' An empty JournalId here means no entry was created or known. This includes the case
-        ' where the call above raised while JournalId was still empty. This is the only path that
-        ' returns False.
+        ' where the call above raised while JournalId was still empty. Apart from an error while
+        ' updating an existing journal, this is the only path that returns False.
         If JournalId.ToString.Trim = "" Then
             Return False
         End If
@@ -1165,7 +1168,7 @@ Public Class OrderJournal
         End If
         ' PKK status is refreshed after every save when the car has a non-blank registration
         ' number.
-        If Not Me.Car Is Nothing Then
+        If Not Me.Car Is Nothing AndAlso Not Me.Car.RegNr Is Nothing Then
             If Not Me.Car.RegNr.Trim = "" Then
                 HentPkkStatus(server)
             End If
@@ -2336,63 +2339,66 @@ Public Class OrderJournal
             Dim ca As Car
             Dim read As iDB2DataReader
             read = comm.ExecuteReader
-            If read.Read = True Then
-                c = New Customer.Customer
-                With c
-                    .ID = read("KUNDENR").ToString.Trim
-                    .SearchTerm = read("SOKEBEGREP").ToString.Trim
-                    .Name = read("NAVN").ToString.Trim
-                    .Address1 = read("ADRESSE1").ToString.Trim
-                    .Address2 = read("ADRESSE2").ToString.Trim
-                    .ZipCode = read("POSTNR").ToString.Trim
-                    .City = read("POSTSTED").ToString.Trim
-                    .Countrycode = read("LAND").ToString.Trim
-                    .PhoneHome = read("TELEFONPRIVAT").ToString.Trim
-                    .PhoneWork = read("TELEFONARBEID").ToString.Trim
-                    .CellPhone = read("TELEFONMOBIL").ToString.Trim
-                    .FaxHome = read("FAXPRIV").ToString.Trim
-                    .FaxWork = read("FAXARB").ToString.Trim
-                    .BankAccount = read("BANKGIRONR").ToString.Trim
-                    .PersonNumber = read("PERSONNR").ToString.Trim
-                    .Catcode = read("KUNDEKATEGORI").ToString.Trim
-                    .SamlefakturaKode = read("SAMLEFAKTURA").ToString.Trim
-                    .Enkeltfakturakode = read("ENKELTFAKTURA").ToString.Trim
-                End With
+            Try
+                If read.Read = True Then
+                    c = New Customer.Customer
+                    With c
+                        .ID = read("KUNDENR").ToString.Trim
+                        .SearchTerm = read("SOKEBEGREP").ToString.Trim
+                        .Name = read("NAVN").ToString.Trim
+                        .Address1 = read("ADRESSE1").ToString.Trim
+                        .Address2 = read("ADRESSE2").ToString.Trim
+                        .ZipCode = read("POSTNR").ToString.Trim
+                        .City = read("POSTSTED").ToString.Trim
+                        .Countrycode = read("LAND").ToString.Trim
+                        .PhoneHome = read("TELEFONPRIVAT").ToString.Trim
+                        .PhoneWork = read("TELEFONARBEID").ToString.Trim
+                        .CellPhone = read("TELEFONMOBIL").ToString.Trim
+                        .FaxHome = read("FAXPRIV").ToString.Trim
+                        .FaxWork = read("FAXARB").ToString.Trim
+                        .BankAccount = read("BANKGIRONR").ToString.Trim
+                        .PersonNumber = read("PERSONNR").ToString.Trim
+                        .Catcode = read("KUNDEKATEGORI").ToString.Trim
+                        .SamlefakturaKode = read("SAMLEFAKTURA").ToString.Trim
+                        .Enkeltfakturakode = read("ENKELTFAKTURA").ToString.Trim
+                    End With
 
-                ca = New Car
-                With ca
-                    .RegNr = read("REGNR").ToString.Trim
-                    .Brand = read("MERKE").ToString.Trim
-                    .ModelCode = read("MODELLKOD").ToString.Trim
-                    .ModelDesc = read("MODELLBET").ToString.Trim
-                    .ColorCodeExt = read("FARGEKUTVENDIG").ToString.Trim
-                    .ColorCodeInt = read("FARGEKINNVEND").ToString.Trim
-                    .Equipment = read("UTSTYRFRAIMP").ToString.Trim
-                    .ModelYear = read("ARSMOD").ToString.Trim
-                    .Weight = read("VEKT").ToString.Trim
-                    ' Dates in the result set are day/month/year text; unparsable ones become the
-                    ' 01:01:01 sentinel.
-                    .FirstRegDate = ConvertStringDate(read("FORSTEREGD").ToString.Trim)
-                    .Km = read("KILOMETERSTAND").ToString.Trim
-                    .TechModelCode = read("TEKNISKMMODELLK").ToString.Trim
-                    .VIN = read("CHASSISNUMMER").ToString.Trim
-                    .InternalNumber = read("INTERNNUMMER").ToString.Trim
-                    .CarType = read("BILTYPE").ToString.Trim
-                    .CarCode = read("BILKODE").ToString.Trim
-                    .ClassCode = read("KLASSIFKODE").ToString.Trim
-                    .ServiceAppointementCode = read("SERVICEAVTALE").ToString.Trim
-                    .ServiceAppointementDate = ConvertStringDate(read("SERVICADATO").ToString.Trim)
-                    .TypeApproval = read("TYPEGODKJENNELSE").ToString.Trim
-                    .MotorVolum = read("MOTORVOLUM").ToString.Trim
-                    .WheelDimension = read("DEKKDIMENSJON").ToString.Trim
-                    .WheelDrive = read("DRIVHJUL").ToString.Trim
-                    .NokkelNr = read("NOKKELNUMMER")
-                End With
+                    ca = New Car
+                    With ca
+                        .RegNr = read("REGNR").ToString.Trim
+                        .Brand = read("MERKE").ToString.Trim
+                        .ModelCode = read("MODELLKOD").ToString.Trim
+                        .ModelDesc = read("MODELLBET").ToString.Trim
+                        .ColorCodeExt = read("FARGEKUTVENDIG").ToString.Trim
+                        .ColorCodeInt = read("FARGEKINNVEND").ToString.Trim
+                        .Equipment = read("UTSTYRFRAIMP").ToString.Trim
+                        .ModelYear = read("ARSMOD").ToString.Trim
+                        .Weight = read("VEKT").ToString.Trim
+                        ' Dates in the result set are day/month/year text; unparsable ones become the
+                        ' 01:01:01 sentinel.
+                        .FirstRegDate = ConvertStringDate(read("FORSTEREGD").ToString.Trim)
+                        .Km = read("KILOMETERSTAND").ToString.Trim
+                        .TechModelCode = read("TEKNISKMMODELLK").ToString.Trim
+                        .VIN = read("CHASSISNUMMER").ToString.Trim
+                        .InternalNumber = read("INTERNNUMMER").ToString.Trim
+                        .CarType = read("BILTYPE").ToString.Trim
+                        .CarCode = read("BILKODE").ToString.Trim
+                        .ClassCode = read("KLASSIFKODE").ToString.Trim
+                        .ServiceAppointementCode = read("SERVICEAVTALE").ToString.Trim
+                        .ServiceAppointementDate = ConvertStringDate(read("SERVICADATO").ToString.Trim)
+                        .TypeApproval = read("TYPEGODKJENNELSE").ToString.Trim
+                        .MotorVolum = read("MOTORVOLUM").ToString.Trim
+                        .WheelDimension = read("DEKKDIMENSJON").ToString.Trim
+                        .WheelDrive = read("DRIVHJUL").ToString.Trim
+                        .NokkelNr = read("NOKKELNUMMER")
+                    End With
 
-            End If
-            ' The reader is closed before the output parameters are read; in ADO.NET, output
-            ' values are only available once the reader is closed.
-            read.Close()
+                End If
+            Finally
+                ' The reader is closed before the output parameters are read; in ADO.NET, output
+                ' values are only available once the reader is closed.
+                read.Close()
+            End Try
             read = Nothing
 
             Utskriftkode = paraUtskriftkode.Value.ToString.Trim
@@ -2766,7 +2772,7 @@ Public Class OrderJournal
                 MaxPayment = paraMaksbelop.Value.ToString.Trim
                 CustIdUser = ConvertTo6Digits(paraBrKundeNr.Value.ToString.Trim)
                 If CType(CustIdUser, Long) <> CType(Customer.ID, Long) Then
-                    If CustIdUser.ToString.Trim = "" Or CustIdUser.ToString.Trim = "0" Then
+                    If CustIdUser.ToString.Trim = "" Or CType(CustIdUser, Long) = 0 Then
                         CustomerUser = Customer
                     Else
                         CustomerUser = New Customer.Customer
