@@ -40,81 +40,83 @@ Namespace WorkShop
                 Dim reader As iDB2DataReader
                 Dim sql As String = ""
                 reader = cmd.ExecuteReader
+                Try
 
 
-                While reader.Read = True
+                    While reader.Read = True
 
-                    Dim dep As String = ""
+                        Dim dep As String = ""
 
-                    ' A database null is not Nothing here. It converts to "", so dep is blank.
-                    If reader.Item("AVDELING") IsNot Nothing Then
-                        dep = reader.Item("AVDELING").ToString.Trim
-                    End If
-
-                    If department.Trim <> "" Then
-                        ' The comparison goes through CInt, so "007" matches "7" but a filter of
-                        ' "07" never matches. With a filter set, a blank or non-numeric AVDELING
-                        ' makes CInt throw and stops the load.
-                        If department.Trim <> CInt(dep).ToString Then
-                            Continue While
+                        ' A database null is not Nothing here. It converts to "", so dep is blank.
+                        If reader.Item("AVDELING") IsNot Nothing Then
+                            dep = reader.Item("AVDELING").ToString.Trim
                         End If
-                    End If
 
-                    Dim mecId As String
-                    mecId = reader.Item(0).ToString.Trim
+                        If department.Trim <> "" Then
+                            ' The comparison goes through CInt, so "007" matches "7" but a filter of
+                            ' "07" never matches. With a filter set, a blank AVDELING drops the row,
+                            ' and a non-numeric one makes CInt throw and stops the load.
+                            If dep = "" OrElse department.Trim <> CInt(dep).ToString Then
+                                Continue While
+                            End If
+                        End If
 
-                    Dim kortNavn As String = ""
-                    Dim mec As New Mechanic(kortNavn, mecId)
+                        Dim mecId As String
+                        mecId = reader.Item(0).ToString.Trim
 
-                    Dim ordre As Order
+                        Dim kortNavn As String = ""
+                        Dim mec As New Mechanic(kortNavn, mecId)
 
-                    mec.Id = reader.Item(0).ToString.Trim
+                        Dim ordre As Order
 
-                    Dim sperreOrdre As Boolean = False
-                    Dim fakturerbar As Boolean = False
-                    ' Trim and ToUpper let " x" match "X". Codes 1 and X mark the order billable,
-                    ' 2 marks it blocked, 3 marks it both, and any other code marks it neither.
-                    Select Case reader.Item(11).ToString.Trim.ToUpper
-                        Case "1"
-                            fakturerbar = True
-                            sperreOrdre = False
-                        Case "2"
-                            fakturerbar = False
-                            sperreOrdre = True
-                        Case "3"
-                            fakturerbar = True
-                            sperreOrdre = True
-                        Case "X"
-                            fakturerbar = True
-                            sperreOrdre = False
-                        Case Else
-                            sperreOrdre = False
-                            fakturerbar = False
+                        mec.Id = reader.Item(0).ToString.Trim
 
-                    End Select
+                        Dim sperreOrdre As Boolean = False
+                        Dim fakturerbar As Boolean = False
+                        ' Trim and ToUpper let " x" match "X". Codes 1 and X mark the order billable,
+                        ' 2 marks it blocked, 3 marks it both, and any other code marks it neither.
+                        Select Case reader.Item(11).ToString.Trim.ToUpper
+                            Case "1"
+                                fakturerbar = True
+                                sperreOrdre = False
+                            Case "2"
+                                fakturerbar = False
+                                sperreOrdre = True
+                            Case "3"
+                                fakturerbar = True
+                                sperreOrdre = True
+                            Case "X"
+                                fakturerbar = True
+                                sperreOrdre = False
+                            Case Else
+                                sperreOrdre = False
+                                fakturerbar = False
 
-                    Dim arbeidskode As String = ""
-                    Dim vareKode As String = ""
-                    arbeidskode = reader.Item(24).ToString.Trim
-                    vareKode = reader.Item(25).ToString.Trim
-                    ' Columns 4 and 9 go through CInt, so a blank value there throws. Columns 18,
-                    ' 19 and 22 are not read.
-                    ordre = New Order(reader.Item(1).ToString.Trim, reader.Item(2).ToString.Trim, reader.Item(3).ToString.Trim, CInt(reader.Item(4).ToString.Trim), mec, reader.Item(5).ToString.Trim,
-                                 reader.Item(6).ToString, reader.Item(7).ToString, reader.Item(8).ToString, CInt(reader.Item(9).ToString.Trim), reader.Item(10).ToString.Trim, fakturerbar,
-                                 reader.Item(12).ToString, reader.Item(13).ToString.Trim, reader.Item(14).ToString.Trim, reader.Item(15).ToString.Trim, reader.Item(16).ToString.Trim, reader.Item(17).ToString.Trim, _
-                                 reader.Item(20).ToString.Trim, reader.Item(21).ToString.Trim, sperreOrdre, arbeidskode, vareKode)
+                        End Select
 
-                    ' This value is not trimmed, unlike mec.Id.
-                    ordre.MekanikerId = reader.Item(0).ToString
-                    ordre.FakturaKode = reader.Item(23).ToString
-                    ' Stores the raw department text, with any leading zeros kept.
-                    ordre.Department = dep
+                        Dim arbeidskode As String = ""
+                        Dim vareKode As String = ""
+                        arbeidskode = reader.Item(24).ToString.Trim
+                        vareKode = reader.Item(25).ToString.Trim
+                        ' Columns 4 and 9 go through CInt, so a blank value there throws. Columns 18,
+                        ' 19 and 22 are not read.
+                        ordre = New Order(reader.Item(1).ToString.Trim, reader.Item(2).ToString.Trim, reader.Item(3).ToString.Trim, CInt(reader.Item(4).ToString.Trim), mec, reader.Item(5).ToString.Trim,
+                                     reader.Item(6).ToString, reader.Item(7).ToString, reader.Item(8).ToString, CInt(reader.Item(9).ToString.Trim), reader.Item(10).ToString.Trim, fakturerbar,
+                                     reader.Item(12).ToString, reader.Item(13).ToString.Trim, reader.Item(14).ToString.Trim, reader.Item(15).ToString.Trim, reader.Item(16).ToString.Trim, reader.Item(17).ToString.Trim, _
+                                     reader.Item(20).ToString.Trim, reader.Item(21).ToString.Trim, sperreOrdre, arbeidskode, vareKode)
 
-                    Me.Add(ordre)
-                End While
+                        ' This value is not trimmed, unlike mec.Id.
+                        ordre.MekanikerId = reader.Item(0).ToString
+                        ordre.FakturaKode = reader.Item(23).ToString
+                        ' Stores the raw department text, with any leading zeros kept.
+                        ordre.Department = dep
 
-                reader.Close()
-                reader = Nothing
+                        Me.Add(ordre)
+                    End While
+                Finally
+                    reader.Close()
+                    reader = Nothing
+                End Try
             End Using
         End Sub
     End Class
