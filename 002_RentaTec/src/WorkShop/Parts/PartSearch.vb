@@ -50,42 +50,45 @@ Public Class PartSearch
             End With
 
             dtst = sqlcmd.ExecuteReader
-            Dim partid As String = ""
-            Dim lastgoodpart As String = ""
+            Try
+                Dim partid As String = ""
+                Dim lastgoodpart As String = ""
 
-            While dtst.Read
-                Dim item As New PartSearchResultItem
+                While dtst.Read
+                    Dim item As New PartSearchResultItem
 
-                With item
-                    ' Columns are read by position 0 to 7, so the procedure's column order must
-                    ' stay fixed. A row that throws while being read is skipped silently, and the
-                    ' remaining rows are still read.
-                    Try
-                        .PartNr = dtst(0).ToString.Trim
-                        partid = .PartNr
-                        .PartText = dtst(1).ToString.Trim
-                        .PartPrice = dtst(2).ToString.Trim
-                        .PartBrandCode = dtst(3).ToString.Trim
-                        .PartAmount = dtst(4).ToString.Trim
-                        .PartLagernr = dtst(5).ToString.Trim
-                        ' A one-character store number is padded to two characters, so "5" becomes
-                        ' "05". Empty or longer values are kept as they are.
-                        If .PartLagernr.Length = 1 Then
-                            .PartLagernr = "0" & .PartLagernr
-                        End If
-                        .PartGroup = dtst(6).ToString.Trim
-                        .Lokalisering = dtst(7).ToString.Trim
-                        lastgoodpart = .PartNr
-                    Catch ex As Exception
-                        item = Nothing
-                    End Try
-                End With
+                    With item
+                        ' Columns are read by position 0 to 7, so the procedure's column order must
+                        ' stay fixed. A row that throws while being read is skipped silently, and the
+                        ' remaining rows are still read.
+                        Try
+                            .PartNr = dtst(0).ToString.Trim
+                            partid = .PartNr
+                            .PartText = dtst(1).ToString.Trim
+                            .PartPrice = dtst(2).ToString.Trim
+                            .PartBrandCode = dtst(3).ToString.Trim
+                            .PartAmount = dtst(4).ToString.Trim
+                            .PartLagernr = dtst(5).ToString.Trim
+                            ' A one-character store number is padded to two characters, so "5" becomes
+                            ' "05". Empty or longer values are kept as they are.
+                            If .PartLagernr.Length = 1 Then
+                                .PartLagernr = "0" & .PartLagernr
+                            End If
+                            .PartGroup = dtst(6).ToString.Trim
+                            .Lokalisering = dtst(7).ToString.Trim
+                            lastgoodpart = .PartNr
+                        Catch ex As Exception
+                            item = Nothing
+                        End Try
+                    End With
 
-                If Not item Is Nothing Then Me.Add(item)
-            End While
+                    If Not item Is Nothing Then Me.Add(item)
+                End While
 
-            dtst.Close()
-            dtst = Nothing
+            Finally
+                dtst.Close()
+                dtst = Nothing
+            End Try
         End Using
     End Sub
 
