@@ -63,19 +63,22 @@ Public Class Search
             ' Columns are read by index 0 to 5, so the procedure's result set must keep this
             ' column order.
             Dim rsIFS1 = cmdIFS.ExecuteReader
-            Do While rsIFS1.Read
-                Dim item As New JournalCreatedListItem
-                item.JournalId = rsIFS1.Item(0).ToString.Trim
-                item.CustomerId = rsIFS1.Item(1).ToString.Trim
-                item.RegNr = rsIFS1.Item(2).ToString.Trim
-                ' CDate parses the text with the current culture, and a value it cannot read
-                ' throws, so no list is returned.
-                item.CreateDate = CDate(rsIFS1.Item(3).ToString.Trim)
-                item.CreateTime = CDate(rsIFS1.Item(4).ToString.Trim)
-                item.Status = rsIFS1.Item(5).ToString.Trim
-                data.Add(item)
-            Loop
-            rsIFS1.Close()
+            Try
+                Do While rsIFS1.Read
+                    Dim item As New JournalCreatedListItem
+                    item.JournalId = rsIFS1.Item(0).ToString.Trim
+                    item.CustomerId = rsIFS1.Item(1).ToString.Trim
+                    item.RegNr = rsIFS1.Item(2).ToString.Trim
+                    ' CDate parses the text with the current culture, and a value it cannot read
+                    ' throws, so no list is returned.
+                    item.CreateDate = CDate(rsIFS1.Item(3).ToString.Trim)
+                    item.CreateTime = CDate(rsIFS1.Item(4).ToString.Trim)
+                    item.Status = rsIFS1.Item(5).ToString.Trim
+                    data.Add(item)
+                Loop
+            Finally
+                rsIFS1.Close()
+            End Try
             rsIFS1 = Nothing
         End Using
         Return data
@@ -101,21 +104,24 @@ Public Class Search
 
             Dim rsIFS1 = cmdIFS.ExecuteReader
             Dim counter = 0
-            Do While rsIFS1.Read
-                counter += 1
-                Dim item As New JournalCreatedListItem
-                item.JournalId = rsIFS1.Item(0).ToString.Trim
-                item.CustomerId = rsIFS1.Item(1).ToString.Trim
-                item.RegNr = rsIFS1.Item(2).ToString.Trim
-                item.CreateDate = CDate(rsIFS1.Item(3).ToString.Trim)
-                item.CreateTime = CDate(rsIFS1.Item(4).ToString.Trim)
-                item.Status = rsIFS1.Item(5).ToString.Trim
-                data.Add(item)
-            Loop
-            ' Zero rows gives Nothing rather than an empty list, unlike JournalCreatedList, so
-            ' callers must check for Nothing.
-            If counter = 0 Then data = Nothing
-            rsIFS1.Close()
+            Try
+                Do While rsIFS1.Read
+                    counter += 1
+                    Dim item As New JournalCreatedListItem
+                    item.JournalId = rsIFS1.Item(0).ToString.Trim
+                    item.CustomerId = rsIFS1.Item(1).ToString.Trim
+                    item.RegNr = rsIFS1.Item(2).ToString.Trim
+                    item.CreateDate = CDate(rsIFS1.Item(3).ToString.Trim)
+                    item.CreateTime = CDate(rsIFS1.Item(4).ToString.Trim)
+                    item.Status = rsIFS1.Item(5).ToString.Trim
+                    data.Add(item)
+                Loop
+                ' Zero rows gives Nothing rather than an empty list, unlike JournalCreatedList, so
+                ' callers must check for Nothing.
+                If counter = 0 Then data = Nothing
+            Finally
+                rsIFS1.Close()
+            End Try
             rsIFS1 = Nothing
         End Using
         Return data
