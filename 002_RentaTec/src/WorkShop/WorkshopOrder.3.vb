@@ -195,19 +195,21 @@ Partial Public Class WorkshopOrder
 
             Dim dr As iDB2DataReader = cmd.ExecuteReader()
 
-            While dr.Read()
-                Dim item As List(Of String) = New List(Of String)
+            Try
+                While dr.Read()
+                    Dim item As List(Of String) = New List(Of String)
 
-                item.Add(dr.Item(0))
-                item.Add(dr.Item(1))
-                item.Add(dr.Item(2))
-                item.Add(dr.Item(3))
+                    item.Add(dr.Item(0))
+                    item.Add(dr.Item(1))
+                    item.Add(dr.Item(2))
+                    item.Add(dr.Item(3))
 
-                results.Add(item)
-            End While
-
-            dr.Close()
-            dr = Nothing
+                    results.Add(item)
+                End While
+            Finally
+                dr.Close()
+                dr = Nothing
+            End Try
         End Using
 
         Return results
