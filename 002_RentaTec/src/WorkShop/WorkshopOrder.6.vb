@@ -159,7 +159,7 @@ Partial Public Class WorkshopOrder
                 .ExecuteNonQuery()
 
                 With retpart
-                    .ordercode = CType(v_ordrenr.Value, String)
+                    .ordernr = CType(v_ordrenr.Value, String)
                     .datalinenr = CType(v_datalinjenr.Value, String)
                     .sequencenr = CType(v_sekvensnr.Value, String)
                     .linetype = CType(v_linjetype.Value, String)
@@ -352,7 +352,7 @@ Partial Public Class WorkshopOrder
                 .ExecuteNonQuery()
 
                 With retpart
-                    .ordercode = CType(v_ordrenr.Value, String)
+                    .ordernr = CType(v_ordrenr.Value, String)
                     .datalinenr = CType(v_datalinjenr.Value, String)
                     .sequencenr = CType(v_sekvensnr.Value, String)
                     .linetype = CType(v_linjetype.Value, String)
