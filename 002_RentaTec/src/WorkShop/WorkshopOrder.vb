@@ -690,7 +690,7 @@ Namespace WorkShop
                     cmd.Parameters.Add(pkundenr)
                     cmd.Parameters.Add(pRegnr)
 
-                    Dim reader As iDB2DataReader = cmd.ExecuteReader
+                    Using reader As iDB2DataReader = cmd.ExecuteReader
                     While reader.Read
 
                         Dim item As New OrderSearchItem
@@ -745,6 +745,7 @@ Namespace WorkShop
 
                     End While
                     reader.Close()
+                    End Using
                 End With
             End Using
             Return retur
