@@ -268,9 +268,11 @@ Partial Public Class WorkshopOrder
             ordernrpar.Direction = ParameterDirection.InputOutput
             ordernrpar.Value = ordernr
 
-            Dim lagernrpar = New iDB2Parameter("lagernr", iDB2DbType.iDB2Char)
+            Dim lagernrpar = New iDB2Parameter("lagernr", iDB2DbType.iDB2Decimal)
             lagernrpar.Direction = ParameterDirection.InputOutput
-            lagernrpar.Value = ""
+            lagernrpar.Precision = 4
+            lagernrpar.Scale = 0
+            lagernrpar.Value = 0D
 
             Dim tilbudpar = New iDB2Parameter("tilbud", iDB2DbType.iDB2Char)
             tilbudpar.Direction = ParameterDirection.InputOutput
