@@ -33,6 +33,8 @@ Public Class RalteniaLogin
 
 			End Using
 		Catch ex As Exception
+			System.Diagnostics.Trace.TraceError("Raltenia login failed: " & ex.ToString())
+			Throw
 		End Try
 
 		Return valid
