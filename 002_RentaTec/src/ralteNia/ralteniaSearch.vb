@@ -31,6 +31,8 @@ Namespace ralteNia
                     End If
                 End If
 
+                If String.IsNullOrEmpty(Cmd.CommandText) Then Return Result
+
                 Dim rd As iDB2DataReader = Cmd.ExecuteReader()
 
                 While rd.Read
