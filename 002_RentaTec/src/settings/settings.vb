@@ -66,6 +66,7 @@ Public Class UserDefaultSettings
                 Cmd.Parameters.Add(dataPar)
                 Cmd.Parameters.Add(returnPar)
                 Cmd.ExecuteNonQuery()
+                Cmd.Parameters.Clear()
 
                 ' The reply comes back in the same fixed-length CHAR parameter, so it is trimmed
                 ' first. An all-blank reply leaves the dictionary as it was.
@@ -148,6 +149,7 @@ Public Class UserDefaultSettings
                 Cmd.Parameters.Add(returnPar)
 
                 Cmd.ExecuteNonQuery()
+                Cmd.Parameters.Clear()
             End Using
         End If
     End Sub
