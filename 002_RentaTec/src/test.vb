@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Public Class test
     Public Sub h()
-        Dim i5server As New IBM.Data.DB2.iSeries.iDB2Connection("DataSource=172.19.200.1;")
+        Using i5server As New IBM.Data.DB2.iSeries.iDB2Connection("DataSource=172.19.200.1;")
         i5server.Open()
         Dim svar As String = ""
         Using icomm As New IBM.Data.DB2.iSeries.iDB2Command
@@ -16,6 +16,7 @@ Public Class test
             svar = res.Value.ToString.Trim
         End Using
         i5server.Close()
+        End Using
 
     End Sub
 End Class
