@@ -3,7 +3,7 @@ Imports RentaTec.WorkShop
 Imports RentaTec.WorkShop.Calendar
 Imports RentaTec.WorkShop.AlertSettings
 
-''' <summary>Workshop calendar, absences, mechanics and the schedule (WJ-J1 to WJ-J15).</summary>
+''' <summary>Workshop calendar, absences, mechanics and the schedule.</summary>
 Public Class CalendarTests
 
     Private Shared ReadOnly Day As New Date(2030, 3, 15)

@@ -3,8 +3,8 @@ Imports RentaTec.Fakturering
 Imports RentaTec.Fakturering.BilfakturaSettings
 
 ''' <summary>
-''' Car-invoice settings (IN-J20 to IN-J22) in the program's own tables, made by its own code, and the
-''' invoice listing (IN-J23).
+''' Car-invoice settings in the program's own tables, made by its own code, and the
+''' invoice listing.
 ''' </summary>
 Public Class CarInvoicingSettingsTests
 

@@ -4,7 +4,7 @@ Imports RentaTec.Fakturering
 Imports RentaTec.Fakturering.BilFakturering
 
 ''' <summary>
-''' Car-sales orders and invoices (IN-J1 to IN-J19): orders made through dbp209CL and dbp212CL, invoiced
+''' Car-sales orders and invoices: orders made through dbp209CL and dbp212CL, invoiced
 ''' through dbp214cl, then read back by the order and invoice readers.
 ''' </summary>
 Public Class CarInvoicingTests
@@ -90,7 +90,7 @@ Public Class CarInvoicingTests
                      info.Klargjoringskode, info.AnsvarligSelgernr, info.Lagerdato.ToString("dd.MM.yyyy")))
         Assert.Equal(Date.MinValue, BilFakturering.HentInnbytteKjoretoyInfo("INJ2A1", "2", server).Lagerdato)
         Assert.Null(BilFakturering.HentInnbytteKjoretoyInfo("INJ2A1", "3", server))
-        ' IN-G4: the appraisal price is written back with the purchase price.
+        ' The appraisal price is written back with the purchase price.
         info.Innpris = "91000,50" : info.Takstpris = "96000,00" : info.AnsvarligSelgernr = "921" : info.Lagerdato = New Date(2024, 4, 2)
         BilFakturering.OppdaterInnbytteKjoretoyInfo(info, server)
         Assert.Equal("20240402 91000.50 96000.00 921 120000.00|0 1.00 2.00 920 3.00", Scalar(server, "select string_agg(concat_ws(' ', lidtfb, linpfb, lb02fb, laslfb, lfprfb), '|' order by lseqfb) from qs36f.""D.BLAG"" where lregfb = 'INJ2A1'"))
@@ -172,7 +172,7 @@ Public Class CarInvoicingTests
         server.Close()
     End Sub
 
-    ' IN-G1: a credit started from an invoice read by order number gets the order type its category
+    ' A credit started from an invoice read by order number gets the order type its category
     ' gives (C for a trade-in) and the invoice's internal code.
     <Fact>
     Public Sub IN_G1_AutoCreditFromOrderLookupKeepsTypeAndInternalCode()
@@ -188,7 +188,7 @@ Public Class CarInvoicingTests
         server.Close()
     End Sub
 
-    ' IN-G2: a credit order that dbp209CL refuses comes back with the reason, not an exception.
+    ' A credit order that dbp209CL refuses comes back with the reason, not an exception.
     <Fact>
     Public Sub IN_G2_RefusedCreditOrderReportsItsReason()
         Dim server = Start()
@@ -213,7 +213,7 @@ Public Class CarInvoicingTests
         Assert.Equal(BilOrdre.BilOrdreDanningReturMelding.OK_00, a.Oppdater(server))
         Assert.Equal("210000,00|919001", a.Bilpris & "|" & a.Kundenr)
         Assert.Equal("210000.00|F|2024-04-01", Scalar(server, "select concat_ws('|', pb01fb, bfbetmet, bffakdat) from qs36f.""D.BHEAD"" join lvsqldta.bilfaktinf on bfonr = ponrfb::text where ponrfb = ?", a.Bilsalgsordrenr))
-        ' Refusals map to their codes, and a refused new order writes no info row (IN-G2).
+        ' Refusals map to their codes, and a refused new order writes no info row.
         Dim feil As New BilOrdre With {.Bilsalgsordrenr = "", .Kundenr = Kunde, .Ordredato = "15.03.2024", .Registreringsnr = "INJ7C1", .Ordretype = "X"}
         Assert.Equal(BilOrdre.BilOrdreDanningReturMelding.Feil_i_ordretype_66, feil.Lagre(server))
         a.Ordredato = "2024-04-01"
@@ -249,7 +249,7 @@ Public Class CarInvoicingTests
         k.Hent(server)
         k.KansellerOrdre(server)
         Assert.Equal("INJ9A1 200000.00 0", Scalar(server, "select concat_ws(' ', trim(pregfb), pb01fb, (select count(*) from lvsqldta.bilfaktinf where bfonr = ?)) from qs36f.""D.BHEAD"" where ponrfb = ?", a.Bilsalgsordrenr, a.Bilsalgsordrenr))
-        ' IN-G5: an order number with leading zeros still removes the order's info row.
+        ' An order number with leading zeros still removes the order's info row.
         Ny(b.Bilsalgsordrenr.PadLeft(7, "0"c)).SlettOrdre(server)
         Assert.Equal(0L, Scalar(server, "select (select count(*) from qs36f.""D.BHEAD"" where ponrfb = ?) + (select count(*) from qs36f.""D.BDET"" where qonrfb = ?) + (select count(*) from lvsqldta.bilfaktinf where bfonr = ?)",
                                 b.Bilsalgsordrenr, b.Bilsalgsordrenr, b.Bilsalgsordrenr))
@@ -343,10 +343,10 @@ Public Class CarInvoicingTests
         Assert.Equal("00|255000,00|15.03.2024|F|INJ15A1|919001|Kari Kjøper|", String.Join("|", st.Returstatus, st.Belop, st.Ordredato, st.Ordretype, st.Regnr, st.BetalersKundenr, st.BetalersNavn, st.Fakturanr))
         st.Fakturadato = "20.03.2024"
         Dim r = o.Fakturer(st, server)
-        ' IN-G10: the invoice number comes with the status.
+        ' The invoice number comes with the status.
         Dim fnr = CStr(Scalar(server, "select pfnrfb::text from qs36f.""D.BHHD"" where ponrfb = ?", o.Bilsalgsordrenr))
         Assert.Equal("00|" & fnr & "|20.03.2024|255000,00", String.Join("|", r.Returstatus, r.Fakturanr, r.Fakturadato, r.Belop))
-        ' IN-J19: EHF processing of the invoice; the code reads nothing back.
+        ' EHF processing of the invoice; the code reads nothing back.
         o.StartEhfBehandlingBilfaktura(o.Bilsalgsordrenr, fnr, "F", server)
         Assert.Equal("54", o.Fakturer(st, server).Returstatus)
         Assert.Equal("54 " & fnr, o.FakturaStatus(server).Returstatus & " " & o.FakturaStatus(server).Fakturanr)

@@ -150,11 +150,11 @@ Public Class CarSalesTests
         Solgtebiler(server)
         Dim bl As New Salg.BilLager
         Dim sok = Function(fra As String, til As String) bl.SokPaaSolgte(New List(Of String) From {"ZJ25"}, "", "", "", fra, til, server).Select(Function(x) x.Regnr).ToArray
-        ' SL-G9: from and to bound the invoice date from below and from above.
+        ' From and to bound the invoice date from below and from above.
         Assert.Equal({"SLJ25N"}, sok("01.01.2098", "31.01.2098"))
         Assert.Equal({"SLJ25B"}, sok("01.03.2098", ""))
         Assert.Equal({"SLJ25N"}, sok("", "12.01.2098"))
-        ' SL-G7: each sold model carries its text; SL-G8: the buyers' names of the sold cars.
+        ' Each sold model carries its text; the buyers' names of the sold cars.
         Assert.Contains("One 1.6  (0)", bl.HentAlleSolgtModeller(server).Select(Function(m) m.ToString))
         Assert.Contains("Two 2.0", bl.HentAlleSolgtModeller(server).Select(Function(m) m.Modelltekst))
         Dim navn = bl.HentSolgtNavneliste(server)
@@ -236,7 +236,7 @@ Public Class CarSalesTests
         Rad(server, "D.BLAG", "lregfb, lseqfb, lidtfb", "SLJ29", 1, 20250102)
         NyBil(server, "SLJ29S", "bskdfb = 'S'")
         Rad(server, "D.BLAG", "lregfb, lseqfb", "SLJ29S", 1)
-        ' SL-G12: the model year is the register's BMARFB.
+        ' The model year is the register's BMARFB.
         Dim l = Bilsalg.Lager.HentLagerListe(server).Where(Function(x) x.regnr.StartsWith("SLJ29")).ToArray
         Assert.Equal({"SLJ29|ZJ29|Stasjonsvogn|2019|L|20250102|0"}, l.Select(Function(x) String.Join("|", x.regnr.Trim, x.merke.Trim, x.modell.Trim, x.aarsmodell, x.status, x.ankommetlagerdato, x.forventetlevert)))
         server.Close()
@@ -323,7 +323,7 @@ Public Class CarSalesTests
         bil.OppdaterKilometerstand("mange", server)
         Bilsalg.LagerBil.EndreBilKode("B", "SLJ33", server)
         Assert.Equal("20240205|45678|B", Scalar(server, "select bfrgfb || '|' || bkmsfb || '|' || bbkdfb from qs36f.""D.BREG"" where bregfb = 'SLJ33'").ToString)
-        ' SL-G10: the sale details of a sale sequence, read through dbp205R; an unknown sequence leaves them blank.
+        ' The sale details of a sale sequence, read through dbp205R; an unknown sequence leaves them blank.
         bil.LastInnSalgsopplysninger(server, "2")
         Dim s = bil.Salgsopplysninger
         Assert.Equal("SLJ33|2|005|20240115|INN33|20240202|F|L", String.Join("|", s.Regnr, s.Salgssekvens, s.Solgt_av_selgernr, s.Solgt_dato, s.Innbytte_regnr, s.Registrerings_dato, s.Kjoperkode, s.Betalingsmåtekode))

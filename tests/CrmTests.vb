@@ -2,7 +2,7 @@ Imports RentaTec.CRM
 Imports Ov = RentaTec.Iseries.Server.OppdateringsValg
 
 ''' <summary>
-''' CRM lists and PKK recall (CT-J31 to CT-J33). Customers 9700-9799 and vehicles CT97* are this class's own keys.
+''' CRM lists and PKK recall. Customers 9700-9799 and vehicles CT97* are this class's own keys.
 ''' </summary>
 Public Class CrmTests
 

@@ -1,7 +1,7 @@
 Imports RentaTec.Iseries
 Imports RentaTec.SQL.QUERIES
 
-''' <summary>Customer search, vehicle lookup and the marketing extract (SP-J56 to SP-J58).</summary>
+''' <summary>Customer search, vehicle lookup and the marketing extract.</summary>
 Public Class CustomerQueryTests
 
     ' Ola (916020, private, e-mail, consent asked) owns SP16A1, which Kari (916021, company) uses, and SP16A2; Per (916022)

@@ -332,7 +332,7 @@ Public Class CustomerTests
         kv = OppdaterFraWeb(web, server)
         Assert.Equal({"B", "J", "", "J", "J"}, {kv.Mediatype, kv.ReklameTillatt, kv.PKKInnkallingTillatt, kv.ServiceInnkallingTillatt, kv.ForesporSvart})
         Assert.Equal(Date.Now.ToShortDateString, kv.HentetFraWebDato)
-        ' The web fetch stamp survives a later update (CT-G8).
+        ' The web fetch stamp survives a later update.
         OppdaterSendtForesporsel(c.ID, server)
         Assert.Equal(Date.Now.ToShortDateString, HentKontaktValg(c.ID, server).HentetFraWebDato)
         server.Close()

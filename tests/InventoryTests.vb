@@ -3,7 +3,7 @@ Imports Rest = RentaTec.InventoryManager.RestRegister
 Imports Telling = RentaTec.InventoryManager.Varetelling
 
 ''' <summary>Stock operations: back orders, sold-out list, adjustment, EDOS receipt, stock count, supplier orders,
-''' packing slips and manual receipt (SP-J44 to SP-J50).</summary>
+''' packing slips and manual receipt.</summary>
 Public Class InventoryTests
 
     <Fact>

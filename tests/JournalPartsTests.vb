@@ -2,7 +2,7 @@ Imports RentaTec.Iseries
 Imports RentaTec.WorkShop
 Imports RentaTec.WorkShop.Parts
 
-''' <summary>Workshop campaigns, fixed prices, invoice printing, the report, parts and the service menu, WJ-J30 to WJ-J44.</summary>
+''' <summary>Workshop campaigns, fixed prices, invoice printing, the report, parts and the service menu.</summary>
 Public Class JournalPartsTests
 
     ' Campaign JPK<x> rows for the given regnrs (period 2030), with the campaign's text.

@@ -1,7 +1,7 @@
 Imports RentaTec.Iseries
 Imports RentaTec.WorkShop
 
-''' <summary>The order journal (dagbok), WJ-J16 to WJ-J29.</summary>
+''' <summary>The order journal (dagbok).</summary>
 Public Class JournalTests
 
     ' Customers 990042 and 990043, car JT99042, employees 905-907 (907 with code U, its order 990024 left

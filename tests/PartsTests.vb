@@ -68,7 +68,7 @@ Friend Module PartRows
 End Module
 
 ''' <summary>Parts: record, note, stock lists, sales history, barcodes, kits, references, quick lookup and
-''' alternative numbers (SP-J34 to SP-J43).</summary>
+''' alternative numbers.</summary>
 Public Class PartsTests
 
     <Fact>

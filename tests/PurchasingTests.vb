@@ -1,7 +1,7 @@
 Imports RentaTec.Iseries
 Imports RentaTec.Bestilling
 
-''' <summary>Purchasing (order batches, order suggestions, items on order) and part invoices (SP-J51 to SP-J55).</summary>
+''' <summary>Purchasing (order batches, order suggestions, items on order) and part invoices.</summary>
 Public Class PurchasingTests
 
     Private Shared Sub SetSuggestion(server As Server, merke As String, type As String, nr As String, antall As Integer)

@@ -1,7 +1,7 @@
 Imports RentaTec.CyvetraInfo
 Imports Admin = RentaTec.Biladministrasjon.Admin
 
-''' <summary>Company data and car-admin settings (SP-J21 to SP-J33).</summary>
+''' <summary>Company data and car-admin settings.</summary>
 Public Class RegisterCompanyTests
 
     <Fact>

@@ -1,6 +1,6 @@
 Imports RentaTec.Iseries
 
-''' <summary>Employees, salespeople and operation codes (SP-J15 to SP-J20).</summary>
+''' <summary>Employees, salespeople and operation codes.</summary>
 Public Class RegisterStaffTests
 
     <Fact>

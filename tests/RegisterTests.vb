@@ -1,6 +1,6 @@
 Imports RentaTec.Iseries
 
-''' <summary>Settings, access and the code registers and pick lists (SP-J1 to SP-J14).</summary>
+''' <summary>Settings, access and the code registers and pick lists.</summary>
 Public Class RegisterTests
 
     <Fact>

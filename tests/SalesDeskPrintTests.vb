@@ -3,8 +3,8 @@ Imports RentaTec.SalesDesk
 Imports S = LordeVan.Tests.SalesDeskTests
 
 ''' <summary>
-''' The sales desk's print settings, KID, batch invoicing, invoice search, statistics, price update and web-shop offer
-''' (SL-J13, SL-J17 to SL-J22), on the keys of SalesDeskTests.
+''' The sales desk's print settings, KID, batch invoicing, invoice search, statistics, price update and web-shop offer,
+''' on the keys of SalesDeskTests.
 ''' </summary>
 Public Class SalesDeskPrintTests
 
@@ -118,7 +118,7 @@ Public Class SalesDeskPrintTests
     <Fact>
     Public Sub SL_J22_WebShopOffer()
         Dim server = S.Start()
-        ' SL-G11: the offer is made out to the customer it is called with.
+        ' The offer is made out to the customer it is called with.
         Dim kunde As New Customer.Customer("Kari Nordmann", "Gata 1", "0150", "OSLO") With {.ID = "1701"}
         Dim tilbud = CType(ShopOffer.Create(server, kunde), ShopOffer)
         Assert.Equal({"1701", "Kari Nordmann", "Gata 1", "0150", "OSLO", "001", "DM"}, {tilbud.CustomerId, tilbud.CustomerName, tilbud.CustomerAddress1, tilbud.CustomerPostalcode, tilbud.CustomerCity, tilbud.SellerId, tilbud.Saleschannel})

@@ -2,7 +2,7 @@ Imports RentaTec.Iseries
 Imports RentaTec.SalesDesk
 
 ''' <summary>
-''' The parts sales desk: orders, lines, notes and invoices (SL-J1 to SL-J16). Customers 1701-1703 and parts SL17-* are this
+''' The parts sales desk: orders, lines, notes and invoices. Customers 1701-1703 and parts SL17-* are this
 ''' area's keys; the orders take their numbers from the stand-in.
 ''' </summary>
 Public Class SalesDeskTests
@@ -98,7 +98,7 @@ Public Class SalesDeskTests
                      Order.GetOrderlist(server, "1701").Select(tekst))
         Assert.Equal({o1.OrderNr, o3.OrderNr}, Order.GetOrderlist(server, regnr:="sl17001").Select(Function(l) l.ordrenr))
         Assert.Empty(Order.GetOrderlist(server, "17x1"))
-        ' SL-G4: ListOrders lists the orders with status S.
+        ' ListOrders lists the orders with status S.
         Dim liste = Order.ListOrders(New Order.OrderSearchParameters, server).Where(Function(l) l.kundenr Like "170[12]")
         Assert.Equal({$"{o1.OrderNr} 1701  20300315 800,00 S SL17001"}, liste.Select(tekst))
         server.Close()
@@ -148,13 +148,13 @@ Public Class SalesDeskTests
                      linjer.Select(Function(l) String.Join(" ", l.Ordernr, l.OrderLineNr, l.DataLineNr, l.Partnr, l.Text, l.Amount, l.Price, l.Discount, l.Linjesum, l.Taxcode, l.Varegruppe, l.Nettopris)))
         Assert.Empty(o.OrderLines("9999999", server))
         Assert.Equal({"SL17-1 Oljefilter", "Hentes fredag"}, o.OrderLinesLayout(o.OrderNr, server).Select(Function(l) l.Text))
-        ' SL-G6: the preview shows the order asked for, not the (blank) order of the object it is called on.
+        ' The preview shows the order asked for, not the (blank) order of the object it is called on.
         Assert.Equal({"1 1 ", "2 2 T", "3 9 F"}, New Order().HentOrdreLinjerPreview(o.OrderNr, server).Select(Function(l) $"{l.OrderLineNr} {l.DataLineNr} {l.LineType}"))
         Dim fnr = Fakturer(server, o)
-        ' SL-G13: the fee line keeps its fee word and a whole-krone amount.
+        ' The fee line keeps its fee word and a whole-krone amount.
         Dim alle = o.OrderAllLines(o.OrderNr, server).OrderBy(Function(l) CInt(l.OrderLineNr))
         Assert.Equal({"Oljefilter 500,00", "Hentes fredag 0,00", "Fakturagebyr 45,00"}, alle.Select(Function(l) l.Text & " " & l.Linjesum))
-        ' SL-G5: the lines of an invoice.
+        ' The lines of an invoice.
         Assert.Equal(alle.Select(Function(l) l.Text), New Order().FakturaLinjer(CInt(fnr), server).OrderBy(Function(l) CInt(l.OrderLineNr)).Select(Function(l) l.Text))
         Assert.Empty(New Order().FakturaLinjer(9999999, server))
         server.Close()
@@ -170,7 +170,7 @@ Public Class SalesDeskTests
         l2.Amount = "3"
         o.EditPartLine(server, l2)
         Assert.Equal({"002", "3,00", "00"}, {l2.OrderLineNr, l2.Amount, l2.Statuskode})
-        ' SL-G1: the delete is sent once, so its own reply is kept.
+        ' The delete is sent once, so its own reply is kept.
         o.DeletePartLine(server, l1)
         Assert.Equal("00", l1.Statuskode)
         o.EditPartLine(server, l1)
@@ -205,7 +205,7 @@ Public Class SalesDeskTests
         Dim o = NyOrdre(server, "1701")
         Del(server, o, "SL17-1", "1")
         Order.OppdaterNettoprisOgVaregruppe(o.OrderNr, "1", "199,50", "G9", server)
-        ' SL-G2: the fetch hands back the line's values.
+        ' The fetch hands back the line's values.
         Dim netto = "", gruppe = ""
         Order.HentNettoprisOgVaregruppe(o.OrderNr, "1", netto, gruppe, server)
         Assert.Equal({"199,50", "G9"}, {netto, gruppe})
@@ -300,7 +300,7 @@ Public Class SalesDeskTests
         Assert.Equal({1525.0, 1220.0, 305.0, 1525.0}, {fd.FakturaSum, fd.FakturaSumNetto, fd.FakturaSumMva, fd.FakturaSumBetales})
         Assert.Equal({$"{o1.OrderNr} False ", $"{o2.OrderNr} True Verksted AS 5003 BERGEN"},
                      fd.OrdreDataList.Select(Function(oi) $"{oi.Ordrenr} {oi.HarLeveringsadresse} {oi.Leveringsadresse_navn}{If(oi.HarLeveringsadresse, " " & oi.Leveringsadresse_postadresse, "")}"))
-        ' SL-G14: each line carries its own order's number.
+        ' Each line carries its own order's number.
         Assert.Equal({$"{o1.OrderNr} SL17-1", $"{o2.OrderNr} SL17-2"}, fd.OrdreDataList.SelectMany(Function(oi) oi.OrderLines).Select(Function(l) $"{l.Ordernr} {l.Partnr}"))
         Assert.Equal("K", New Order With {.OrderNr = o2.OrderNr}.HentFakturertInfo(server).Fakturatype)
         Assert.Null(New Order().HentFakturadata("9999999", server))

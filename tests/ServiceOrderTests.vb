@@ -1,7 +1,7 @@
 Imports RentaTec.WorkShop
 Imports RentaTec.WorkShop.ServiceOrderDataLine
 
-''' <summary>Service orders (WO-J34 to WO-J38) and an order made from an offer (WO-J33).</summary>
+''' <summary>Service orders and an order made from an offer.</summary>
 Public Class ServiceOrderTests
 
     Private Shared Function Linjefelt(s As Iseries.Server, ordrenr As Integer, dl As Integer, felt As String) As String
@@ -39,7 +39,7 @@ Public Class ServiceOrderTests
         Linje(s, 9034100, 2, "BLD", "Olje", "OL1", 4, 100)
         Exec(s, "delete from ixnera.miljoavgift where delenr = 'DK34'")
         Exec(s, "insert into ixnera.miljoavgift values ('DK34', 'MA34')")
-        ' Placed at line 20: the data line number comes back in Sequence and the place in Line, as the other calls send them (WO-G10).
+        ' Placed at line 20: the data line number comes back in Sequence and the place in Line, as the other calls send them.
         Dim p As New ServiceOrderPartLine With {.Ordernr = "9034100", .Line = "20", .Partnr = "FI34", .Text = "Oljefilter til motor og mer tekst", .Amount = "2", .Price = "150"}
         Assert.Equal("00", ServiceOrder.InsertServiceOrderPartline(p, s))
         Assert.Equal({"3", "20", "Oljefilter til motor og m", "2,00", "150,00", "BLD"}, {p.Sequence, p.Line, p.Text, p.Amount, p.Price, Linjefelt(s, 9034100, 3, "linjetype")})
@@ -156,7 +156,7 @@ Public Class ServiceOrderTests
     End Sub
 End Class
 
-''' <summary>One order line as an object (WO-J39 to WO-J41).</summary>
+''' <summary>One order line as an object.</summary>
 Public Class ServiceOrderDataLineTests
 
     Private Shared Function Felt(s As Iseries.Server, ordrenr As Integer, dl As Integer, navn As String, Optional tilbud As String = "") As String
@@ -179,7 +179,7 @@ Public Class ServiceOrderDataLineTests
         Assert.Equal({"OL1", "2,00", "100,00"}, {d.Partnr, d.Amount, d.Price})
         Assert.Equal(New Object() {LineVisibility.OnlyOnInvoice, PartStatus.NotInStock, PartPriority.Reserve, MvaOption.DontAddMva},
                      New Object() {d.LineVisible, d.StockStatus, d.PartPri, d.Mva})
-        ' Saved and read back, the line keeps who sees it (WO-G4), both for invoice only and for order only.
+        ' Saved and read back, the line keeps who sees it, both for invoice only and for order only.
         d.Amount = "3"
         d.Save(s)
         Assert.Equal({"3,00", "F"}, {d.Amount, Felt(s, 9039100, 1, "kunpaafaktura")})
@@ -206,7 +206,7 @@ Public Class ServiceOrderDataLineTests
         Assert.Equal({"1", "TXF", "Endret", "05"}, {d.DataLinenr, d.LineType, d.Text67, d.OperationCodenr})
         d.DeleteTextDataLine(s, "9040100", "2", "", ServiceOrderDataLine.TextLineType.TXTCanEditAndDelete)
         Assert.Equal("U", Felt(s, 9040100, 2, "slettet"))
-        ' An offer's line is read back from the offer (WO-G13).
+        ' An offer's line is read back from the offer.
         Exec(s, "delete from ixnera.ordrelinje where ordrenr = 904001")
         Exec(s, "delete from ixnera.tilbud where tilbudsnr = 904001")
         Exec(s, "insert into ixnera.tilbud (tilbudsnr, kundenr) values (904001, 909040)")
@@ -228,7 +228,7 @@ Public Class ServiceOrderDataLineTests
         Assert.Equal("00", d.CreatePartsDataLine(s, "9041100", "", "", part))
         Assert.Equal({"BR41", "Bremseklosser", "0,00", "0,00"}, {part.PartNumber, part.PartDescription, part.Price, part.Discount})
         Assert.Equal({"A", "F", "2.00", "BLD"}, {Felt(s, 9041100, 2, "skaffekode"), Felt(s, 9041100, 2, "kunpaafaktura"), Felt(s, 9041100, 2, "antall"), Felt(s, 9041100, 2, "linjetype")})
-        ' A loaded line is saved with a blank discount or price (WO-G2, kept as they were), and with the skaffekode chosen (WO-G3).
+        ' A loaded line is saved with a blank discount or price (kept as they were), and with the skaffekode chosen.
         d.Load(s, "9041100", "2")
         d.SkaffeKode = SkaffeKodeEnum.B_TrengsKanskje
         d.Amount = "5"

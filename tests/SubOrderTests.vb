@@ -1,6 +1,6 @@
 Imports RentaTec.WorkShop
 
-''' <summary>Sub-orders, linked orders and VAT moved between orders (WO-J42 to WO-J44).</summary>
+''' <summary>Sub-orders, linked orders and VAT moved between orders.</summary>
 Public Class SubOrderTests
 
     <Fact>
@@ -69,7 +69,7 @@ Public Class SubOrderTests
     End Sub
 End Class
 
-''' <summary>Waiting orders in DSIO001 (WO-J45 to WO-J48).</summary>
+''' <summary>Waiting orders in DSIO001.</summary>
 Public Class WaitingOrderTests
 
     Private Shared Function Ventende(s As Iseries.Server, kundenr As Integer, navn As String) As Iseries.Server

@@ -1,7 +1,7 @@
 Imports TR = RentaTec.Tidreg
 
 ''' <summary>
-''' Time registration (CT-J22 to CT-J30). Employees 9601-9699, orders 960000-969999 and journal numbers
+''' Time registration. Employees 9601-9699, orders 960000-969999 and journal numbers
 ''' 96000-96999 are this class's own keys.
 ''' </summary>
 Public Class TidregTests
@@ -115,7 +115,7 @@ Public Class TidregTests
         server.Close()
     End Sub
 
-    ' CT-G1: the running clocking holds the employee, so clocking it out names him; CT-G2: a blank number goes as 0.
+    ' The running clocking holds the employee, so clocking it out names him; a blank number goes as 0.
     <Fact>
     Public Sub CT_J26_EmployeesClockingsAndTheRunningOne()
         Dim server = Start(9601)

@@ -1,6 +1,6 @@
 Imports RentaTec.Biladministrasjon
 
-''' <summary>Vehicles part 2: costs, invoices and history (VH-J23 to VH-J27).</summary>
+''' <summary>Vehicles part 2: costs, invoices and history.</summary>
 Public Class VehicleHistoryTests
 
     ''' <summary>History lines (BHST) of a regnr: type, yyyymmdd, reference, amount, stock sequence (0 none), payer, record.</summary>
@@ -26,7 +26,7 @@ Public Class VehicleHistoryTests
         Assert.Equal(New Date(2024, 2, 10), Car.Bilhistorikk("VHJ23A1", server)(1).Dato)
         Assert.Equal("99000,00", New Car With {.RegNr = "VHJ23A1"}.ShowHistory(server)(2).Sum)
         Dim f = Function(l As List(Of Bil.FakturaListInfo)) String.Join(" ", l.Select(Function(x) x.Fakturatype & x.Fakturanr))
-        ' The blank-sequence row no longer ends the list (VH-G7).
+        ' The blank-sequence row no longer ends the list.
         Assert.Equal("VIF1001 VEF1002", f(Bil.HentBilhistorikkFraSekvens("VHJ23A1", "01", server)))
         Assert.Equal("VIF1001 VEF1002", f(Bil.HentFakturaerFraSekvens("VHJ23A1", "1", server)))
         Assert.Equal("", f(Bil.HentFakturaerFraSekvens("VHJ23A1", "2", server)))
@@ -50,7 +50,7 @@ Public Class VehicleHistoryTests
         FirmaOpplysninger.SlettInternkunde("924001", server)
         FirmaOpplysninger.LeggTilInternkunde("924001", server)
         Dim koder As New List(Of Admin.PaaKostSetting) From {New Admin.PaaKostSetting With {.Kode = "XK", .Belopbehandling = "-"}}
-        ' A chosen code counts only in the stock period asked for (VH-G6): 1000 + 500 - 100.
+        ' A chosen code counts only in the stock period asked for: 1000 + 500 - 100.
         Assert.Equal("1400,00", Bil.HentKostSumRegnr("VHJ24A1", "1", server, koder))
         Dim kj As New Bil
         kj.Opplysninger.Regnr = "VHJ24A1"

@@ -1,7 +1,7 @@
 Imports RentaTec.Biladministrasjon
 Imports RentaTec.CarSettings
 
-''' <summary>Vehicles part 2: master data in both models (VH-J28 to VH-J37), other services (VH-J38 to VH-J43), pick lists (VH-J44 to VH-J46).</summary>
+''' <summary>Vehicles part 2: master data in both models, other services, pick lists.</summary>
 Public Class VehicleMasterTests
 
     ''' <summary>A registered vehicle with owner 928001 (Kari Eier), colour R01 (Rød), model code, gear AUT, stock period 1
@@ -31,7 +31,7 @@ Public Class VehicleMasterTests
         Register(server, "VHJ28A1", sold:=False)
         Register(server, "VHJ28B1")
         Dim kj As New Bil
-        kj.HentOpplysninger("VHJ28A1", server) ' no sale row (VH-G1)
+        kj.HentOpplysninger("VHJ28A1", server) ' no sale row
         Dim o = kj.Opplysninger
         Assert.Equal("True|VOLVO|V70 2.4|928001 Kari Eier|Rød|AUT|2019|20190615||", String.Join("|", o.Finnes, o.Bilmerke.Trim, o.Modellkodetekst.Trim,
             o.Kundenr_eier & " " & o.Kundenavn_eier.Trim, o.Utv_farge_tekstFraKode.Trim, o.Geartype.Trim, o.Aarsmodell, o.Forste_regdato, o.Siste_regdato, o.Serviceavtale_til_dato))
@@ -103,7 +103,7 @@ Public Class VehicleMasterTests
         Assert.Equal("VHJ30X9 51", ukjent.RegNr & " " & ukjent.Status)
         Dim x As New Car
         x.loadx("VHJ30A1", server)
-        Assert.Equal("VOLVO 2019 R01 Kari Eier", String.Join(" ", x.Brand, x.ModelYear, x.ColorExt, x.Customer.Name)) ' model year by BMARFB (VH-G8)
+        Assert.Equal("VOLVO 2019 R01 Kari Eier", String.Join(" ", x.Brand, x.ModelYear, x.ColorExt, x.Customer.Name)) ' model year by BMARFB
         server.Close()
     End Sub
 

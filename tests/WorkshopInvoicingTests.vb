@@ -1,6 +1,6 @@
 Imports RentaTec.Faktura
 
-''' <summary>Workshop invoicing, IN-J24 to IN-J31: invoice log, sales channel check, payer, invoice details, invoices.</summary>
+''' <summary>Workshop invoicing: invoice log, sales channel check, payer, invoice details, invoices.</summary>
 Public Class WorkshopInvoicingTests
 
     ' A customer's orders 92nnn00 with the stand-in's keeping for them cleared; lines: a text, a part, a work line.
@@ -202,7 +202,7 @@ Public Class WorkshopInvoicingTests
         Ordre(s, 9203203, 920032, "IN12347", "")
         Linjer(s, 9203203)
         Dagbok(s, 9203204, 9203203, 920032)
-        ' IN-J30/J31: EHF processing and the EHF document of the invoiced order; the code reads nothing back.
+        ' EHF processing and the EHF document of the invoiced order; the code reads nothing back.
         VerkstedRutiner.StartEhfBehandling("9203200", s)
         VerkstedRutiner.LagEhfFaktura("9203200", s)
         VerkstedRutiner.OverstyrBetalerOrdre2("9203200", "Firma AS", "Gate 1", "", "0150", "OSLO", "NO", "", s)

@@ -5,7 +5,7 @@ Imports RentaTec.WorkShop
 Imports RentaTec.WorkShop.WorkshopOrder
 Imports RentaTec.Faktura
 
-''' <summary>Workshop lists and printouts, IN-J32 to IN-J39.</summary>
+''' <summary>Workshop lists and printouts.</summary>
 Public Class WorkshopListTests
 
     ' Parts sales of May 1999: an invoiced and an open workshop order (GHHD/GHDT, GHEAD/GDET) and an invoiced and an

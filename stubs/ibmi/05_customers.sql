@@ -1,4 +1,4 @@
--- Stand-in for the IBM i's customer register (RESK, RESKT) and the programs behind customers, settings sets, e-mail addresses, consent, customer journals and the message queue (issue 5).
+-- Stand-in for the IBM i's customer register (RESK, RESKT) and the programs behind customers, settings sets, e-mail addresses, consent, customer journals and the message queue.
 set client_min_messages = warning;
 
 -- Host tables.

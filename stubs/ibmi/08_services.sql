@@ -1,4 +1,4 @@
--- Stand-in for the IBM i's tables and programs behind the services area (issue 8): dealer-service links, remarks, the consent key, code lists, the dealer login and part search, the tyre hotel, BKOD codes and postcodes.
+-- Stand-in for the IBM i's tables and programs behind the services area: dealer-service links, remarks, the consent key, code lists, the dealer login and part search, the tyre hotel, BKOD codes and postcodes.
 set client_min_messages = warning;
 
 -- Dealer-service (OAuth) link per user.

@@ -1,4 +1,4 @@
--- Stand-in for the IBM i side of workshop campaigns, invoice printing, the unsettled-orders report and parts (WJ-J30 to WJ-J43).
+-- Stand-in for the IBM i side of workshop campaigns, invoice printing, the unsettled-orders report and parts.
 -- Host tables the code names are declared additively; ixnera.kampanje, fakturautskrift, rapportvalg, henvisning,
 -- leverandorlager and reservasjon are this stand-in's own keeping for what the programs store.
 -- Dates in host files are yyyymmdd numbers; values come as text (ixnera.dtp_dato and dtp_nr of 11_journal.sql read them).

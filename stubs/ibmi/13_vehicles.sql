@@ -1,4 +1,4 @@
--- Stand-in for the IBM i's vehicle files (BKOD, BREG, BREGAU, BSLG, BLAG, BHHD, BHDT, AUTSYS*) and programs (VH-J1 to VH-J22).
+-- Stand-in for the IBM i's vehicle files (BKOD, BREG, BREGAU, BSLG, BLAG, BHHD, BHDT, AUTSYS*) and programs.
 set client_min_messages = warning;
 \o /dev/null
 -- Adds the columns named in cols (space separated) of one type to a table, each NOT NULL with a blank/zero default.

@@ -1,4 +1,4 @@
--- Stand-in for the IBM i's vehicle register, history, notes and the vehicle programs of VH-J23 to VH-J46 (extends 13_vehicles.sql).
+-- Stand-in for the IBM i's vehicle register, history, notes and the vehicle programs (extends 13_vehicles.sql).
 set client_min_messages = warning;
 \o /dev/null
 

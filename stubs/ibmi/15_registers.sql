@@ -1,4 +1,4 @@
--- Stand-in for the IBM i's code registers, employees, operation codes, company data and car-admin settings (issue 15, SP-J1 to SP-J33): tables and programs.
+-- Stand-in for the IBM i's code registers, employees, operation codes, company data and car-admin settings: tables and programs.
 set client_min_messages = warning;
 
 -- DB2 for i turns a number into text where LIKE takes one, and compares a number with text as numbers.
@@ -109,7 +109,7 @@ alter table qs36f."D.RESK" add column if not exists rnvnfr char(30) not null def
 create or replace function ixnera.reg_nr(s text) returns numeric language sql immutable as
   $$select coalesce(nullif(trim(coalesce(s, '')), ''), '0')::numeric$$;
 
--- Pick lists (SP-J10): code and text, in code order.
+-- Pick lists: code and text, in code order.
 create or replace function ixnera.dtp014r() returns table (kode char(10), tekst char(30)) language sql as
   $$select xkeyft, xtxtft from tidrdta.dtix001 where xtypft = '02' order by xkeyft$$;
 create or replace function ixnera.dtp013r() returns table (kode char(2), tekst char(30)) language sql as
@@ -143,7 +143,7 @@ create or replace function ixnera.dtp044r() returns table (p numeric, v numeric,
 create or replace function ixnera.dtp069r() returns table (p numeric, v numeric, l numeric, a numeric, t numeric, r numeric)
   language sql as $$select p, v, l, a, t, r from ixnera.timepris where liste = 'I'$$;
 
--- Employees (SP-J15): dtp0011r lists id, name, department, code and sort key in sort order.
+-- Employees: dtp0011r lists id, name, department, code and sort key in sort order.
 create or replace function ixnera.dtp0011r() returns table (id text, navn text, avdeling text, kode text, sortering text)
 language sql as $$
   select trim(a.aansft::text), a.anvnft::text, a.aavdft::text, a.akodft::text, coalesce(s.sortering::text, '')

@@ -1,4 +1,4 @@
--- Stand-in for the IBM i side of parts, stock operations, purchasing, part invoices and the customer and vehicle queries (issue 16, SP-J34 to SP-J58).
+-- Stand-in for the IBM i side of parts, stock operations, purchasing, part invoices and the customer and vehicle queries.
 \o /dev/null
 -- Host tables the code names are declared additively. ixnera.delefelt, deleinfo, lagerbevegelse, lagerinngang, edoslinje,
 -- pakkseddel, bestforslag and kreditnota are this stand-in's own keeping for what the programs store. Numbers go back as

@@ -1,4 +1,4 @@
--- Stand-in for the IBM i side of the parts sales desk (SL-J1 to SL-J22): part orders, their lines, notes and invoices, and the programs.
+-- Stand-in for the IBM i side of the parts sales desk: part orders, their lines, notes and invoices, and the programs.
 -- Open orders live in DHEAD/DDET; invoicing moves them to DHHD/DHDT and writes the invoice's totals to DFTOT (dates: yyyymmdd
 -- numbers). ixnera.sd_ordre (the 34 header fields as the programs take them), sd_notat (order notes), sd_oppsett (stored print
 -- settings, the KID code) and sd_lagerinngang (stock intake by part) are this stand-in's own keeping.

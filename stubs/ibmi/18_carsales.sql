@@ -1,4 +1,4 @@
--- Stand-in for the IBM i's car-sales stock and sold-car files, the sold-car statistics library, the supplier register and the programs dbp201R and dtp018R (SL-J23 to SL-J36).
+-- Stand-in for the IBM i's car-sales stock and sold-car files, the sold-car statistics library, the supplier register and the programs dbp201R and dtp018R.
 set client_min_messages = warning;
 \o /dev/null
 

@@ -1,4 +1,4 @@
--- Stand-in for the IBM i's car-sales orders (BHEAD, BDET) and invoices (BHHD, BHDT) and the programs dbp209CL, dbp210CL, dbp212CL, dbp213CL, dbp214cl, dbp218r and dbp222R (IN-J1 to IN-J23).
+-- Stand-in for the IBM i's car-sales orders (BHEAD, BDET) and invoices (BHHD, BHDT) and the programs dbp209CL, dbp210CL, dbp212CL, dbp213CL, dbp214cl, dbp218r and dbp222R.
 set client_min_messages = warning;
 \o /dev/null
 -- Adds the columns named in cols (space separated) of one type to a table, each NOT NULL with a blank/zero default.

@@ -1,4 +1,4 @@
--- Stand-in for the IBM i programs and tables of workshop invoicing, workshop lists and printouts (issue 20, IN-J24 to IN-J39).
+-- Stand-in for the IBM i programs and tables of workshop invoicing, workshop lists and printouts.
 -- Builds on the workshop orders of 09_workshop_orders.sql (GHEAD/GHHD and GDET/GHDT as ixnera.ordre and ordrelinje,
 -- wo_* helpers, dtp292r's sums).
 -- ixnera.betaler_overstyrt, fakturalogg, mvaflytting and rapportvalg are this stand-in's own keeping.
