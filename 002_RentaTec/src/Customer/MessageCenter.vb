@@ -174,7 +174,7 @@ Public Class MessageCenter
             Catch ex As Exception
 
             Finally
-                If reader IsNot Nothing AndAlso Not reader.IsClosed Then reader.Close()
+                If reader IsNot Nothing Then reader.Close()
             End Try
         End Using
 

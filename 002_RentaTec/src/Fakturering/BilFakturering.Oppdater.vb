@@ -354,7 +354,6 @@ Partial Public Class BilFakturering
                 cmd2.CommandText = "update " + unikSelect + " set bffnr=? where bfonr=?"
                 LeggTilVerdi(cmd2, "bffnr", fakturanr)
                 LeggTilVerdi(cmd2, "bfonr", CStr(CInt(Bilsalgsordrenr)))
-                ' Any database error is passed on to the caller.
                 cmd2.ExecuteNonQuery()
 
             End Using
