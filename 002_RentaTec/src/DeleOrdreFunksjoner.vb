@@ -10,24 +10,24 @@ Public Class DeleOrdreFunksjoner
         Dim fakturanr As String = ""
 
         Using cmd As New iDB2Command()
-        cmd.Connection = server.Connection
+            cmd.Connection = server.Connection
 
-        With cmd
-            .CommandText = "select PFNRFV from " & SystemSettings.Sql_Read_Lib & ".""" & SystemSettings.Sql_Read_Lib_Prefix & _
-                ".DHHD"" where PONRFV=?"
-            .Parameters.AddWithValue("ordrenr", ordrenr)
-        End With
+            With cmd
+                .CommandText = "select PFNRFV from " & SystemSettings.Sql_Read_Lib & ".""" & SystemSettings.Sql_Read_Lib_Prefix & _
+                    ".DHHD"" where PONRFV=?"
+                .Parameters.AddWithValue("ordrenr", ordrenr)
+            End With
 
-        Dim rdr As iDB2DataReader = cmd.ExecuteReader
+            Dim rdr As iDB2DataReader = cmd.ExecuteReader
 
-        Try
-            If rdr.Read Then
-                fakturanr = rdr.Item("PFNRFV").ToString.Trim
-            End If
-        Finally
-            rdr.Close()
-        End Try
-        rdr = Nothing
+            Try
+                If rdr.Read Then
+                    fakturanr = rdr.Item("PFNRFV").ToString.Trim
+                End If
+            Finally
+                rdr.Close()
+            End Try
+            rdr = Nothing
         End Using
 
         Return fakturanr

@@ -691,60 +691,60 @@ Namespace WorkShop
                     cmd.Parameters.Add(pRegnr)
 
                     Using reader As iDB2DataReader = cmd.ExecuteReader
-                    While reader.Read
+                        While reader.Read
 
-                        Dim item As New OrderSearchItem
-                        With item
-                            .ordernr = reader(0).ToString.Trim
-                            .regnr = reader(1).ToString.Trim
-                            .inndato = reader(2).ToString.Trim
-                            .innkl = reader(3).ToString.Trim
-                            .status = reader(4).ToString.Trim
-                            .kundenr = reader(5).ToString.Trim
-                            .delestatus = reader(6).ToString.Trim
-                            .anmstatus = reader(7).ToString.Trim
-                            .anmstatusUser = reader(8).ToString.Trim
-                            .ankstatus = reader(9).ToString.Trim
-                            .ordredato = reader(10).ToString.Trim
-                            .merke = reader(11).ToString.Trim
-                            .modkode = reader(12).ToString.Trim
-                            .modbet = reader(13).ToString.Trim
-                            .aarsmod = reader(14).ToString.Trim
-                            .navn = reader(15).ToString.Trim
-                            ' Column 16 here is leiebilregnr, while the closed-order list reads
-                            ' fakturanr from the same index. The two programs return different
-                            ' layouts past column 15.
-                            .leiebilregnr = reader(16).ToString.Trim
-                            ' A blank sum becomes "0", so ordresum is never empty for later
-                            ' numeric parsing.
-                            If reader(17).ToString.Trim = "" Then
-                                .ordresum = "0"
-                            Else
-                                .ordresum = reader(17).ToString.Trim
-                            End If
-                            .BetalerKundernr = reader(18).ToString.Trim
-                            .Fakturatype = reader(19).ToString.Trim
-                            .Selgernr = reader(20).ToString.Trim
-                            .Selgernavn = reader(21).ToString.Trim
-                            .Salgskanal = reader(22).ToString.Trim
-                            ' BookingTid takes the date part of column 23 and the time part of
-                            ' column 24. For example, a column 23 value on the 5th at 00:00:00 and
-                            ' a column 24 value at 14:07:09 give the 5th at 14:07:09. Milliseconds
-                            ' are dropped.
-                            Dim aapent As Date
-                            Dim klokkeslett As Date
-                            ' CDate throws InvalidCastException on DBNull, so both columns must be
-                            ' non-null in every row, or the whole list fails.
-                            aapent = CDate(reader(23))
-                            klokkeslett = CDate(reader(24))
-                            Dim kombinert As New DateTime(aapent.Year, aapent.Month, aapent.Day, klokkeslett.Hour, klokkeslett.Minute, klokkeslett.Second)
-                            .BookingTid = kombinert
-                            .EpostBetaler = reader(25).ToString.Trim
-                        End With
-                        retur.Add(item)
+                            Dim item As New OrderSearchItem
+                            With item
+                                .ordernr = reader(0).ToString.Trim
+                                .regnr = reader(1).ToString.Trim
+                                .inndato = reader(2).ToString.Trim
+                                .innkl = reader(3).ToString.Trim
+                                .status = reader(4).ToString.Trim
+                                .kundenr = reader(5).ToString.Trim
+                                .delestatus = reader(6).ToString.Trim
+                                .anmstatus = reader(7).ToString.Trim
+                                .anmstatusUser = reader(8).ToString.Trim
+                                .ankstatus = reader(9).ToString.Trim
+                                .ordredato = reader(10).ToString.Trim
+                                .merke = reader(11).ToString.Trim
+                                .modkode = reader(12).ToString.Trim
+                                .modbet = reader(13).ToString.Trim
+                                .aarsmod = reader(14).ToString.Trim
+                                .navn = reader(15).ToString.Trim
+                                ' Column 16 here is leiebilregnr, while the closed-order list reads
+                                ' fakturanr from the same index. The two programs return different
+                                ' layouts past column 15.
+                                .leiebilregnr = reader(16).ToString.Trim
+                                ' A blank sum becomes "0", so ordresum is never empty for later
+                                ' numeric parsing.
+                                If reader(17).ToString.Trim = "" Then
+                                    .ordresum = "0"
+                                Else
+                                    .ordresum = reader(17).ToString.Trim
+                                End If
+                                .BetalerKundernr = reader(18).ToString.Trim
+                                .Fakturatype = reader(19).ToString.Trim
+                                .Selgernr = reader(20).ToString.Trim
+                                .Selgernavn = reader(21).ToString.Trim
+                                .Salgskanal = reader(22).ToString.Trim
+                                ' BookingTid takes the date part of column 23 and the time part of
+                                ' column 24. For example, a column 23 value on the 5th at 00:00:00 and
+                                ' a column 24 value at 14:07:09 give the 5th at 14:07:09. Milliseconds
+                                ' are dropped.
+                                Dim aapent As Date
+                                Dim klokkeslett As Date
+                                ' CDate throws InvalidCastException on DBNull, so both columns must be
+                                ' non-null in every row, or the whole list fails.
+                                aapent = CDate(reader(23))
+                                klokkeslett = CDate(reader(24))
+                                Dim kombinert As New DateTime(aapent.Year, aapent.Month, aapent.Day, klokkeslett.Hour, klokkeslett.Minute, klokkeslett.Second)
+                                .BookingTid = kombinert
+                                .EpostBetaler = reader(25).ToString.Trim
+                            End With
+                            retur.Add(item)
 
-                    End While
-                    reader.Close()
+                        End While
+                        reader.Close()
                     End Using
                 End With
             End Using
