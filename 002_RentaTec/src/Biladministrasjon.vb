@@ -149,15 +149,15 @@ Partial Public Class Biladministrasjon
 
                 Do
                     eksisterendeModell = False
-                comm.CommandText = "select * from " & libKode & " where xkeyfb='" & modellkode & "' and xtypfb='A'"
-                Dim r As iDB2.iDB2DataReader = comm.ExecuteReader
+                    comm.CommandText = "select * from " & libKode & " where xkeyfb='" & modellkode & "' and xtypfb='A'"
+                    Dim r As iDB2.iDB2DataReader = comm.ExecuteReader
 
-                If r.Read = True Then
-                    eksisterendeModell = True
-                End If
+                    If r.Read = True Then
+                        eksisterendeModell = True
+                    End If
 
-                r.Close()
-                r = Nothing
+                    r.Close()
+                    r = Nothing
                     If eksisterendeModell = True Then
                         System.Threading.Thread.Sleep(1000)
                         modellkode = OpprettTilfeldigModellkode()
