@@ -89,6 +89,15 @@ Public Class VehicleMasterTests
                         car.ArrivedDate.ToShortDateString, car.ReservedAgentDate.ToShortDateString, car.ExpectedPrice, car.Transmission.AppCode, car.CarCode, car.CarType,
                         car.CustomerId, car.NokkelNr, car.Km))
         Assert.Equal("", car.Status)
+        ' The reservation date is read as dd/mm/yyyy like the other dates, whatever the culture.
+        Dim kultur = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            car.load("VHJ30A1", server)
+            Assert.Equal(New Date(2024, 1, 20), car.ReservedAgentDate)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = kultur
+        End Try
         Dim eldre = SystemSettings.i5_wg_version
         Try
             SystemSettings.i5_wg_version = "01600"
@@ -119,6 +128,7 @@ Public Class VehicleMasterTests
         car.Location = "L2"
         car.LastRegDate = New Date(2024, 4, 2)
         car.Kmdate = New Date(2024, 3, 28)
+        car.CarCode = "D"
         car.Save(server)
         Dim kj As New Bil
         kj.HentOpplysninger("VHJ31A1", server)
@@ -127,6 +137,7 @@ Public Class VehicleMasterTests
         Dim again As New Car
         again.load("VHJ31A1", server, True)
         Assert.Equal(New Date(2024, 3, 28), again.Kmdate)
+        Assert.Equal("D P", Field(server, "VHJ31A1", "bbkdfb") & " " & Field(server, "VHJ31A1", "bbtpfb"))
         Assert.Equal("20190615 20240120", Field(server, "VHJ31A1", "bfrgfb") & " " & Scalar(server, "select lrtdfb::text from qs36f.""D.BLAG"" where lregfb = 'VHJ31A1'").ToString)
         server.Close()
     End Sub

@@ -1256,13 +1256,16 @@ Public Class Car
 
             Dim bregLibrary As String = SystemSettings.Sql_Read_Lib & ".""" & SystemSettings.Sql_Read_Lib_Prefix & ".BREG"""
             Dim reskLibrary As String = SystemSettings.Sql_Read_Lib & ".""" & SystemSettings.Sql_Read_Lib_Prefix & ".RESK"""
-            ' This is a LEFT JOIN, so a vehicle with no matching RESK row still loads. In that
-            ' case the R* columns come back as DBNull, and ToString turns them into empty
-            ' strings.
+            Dim bslgLibrary As String = SystemSettings.Sql_Read_Lib & ".""" & SystemSettings.Sql_Read_Lib_Prefix & ".BSLG"""
+            ' These are LEFT JOINs, so a vehicle with no matching RESK row, or no current sale
+            ' row in BSLG, still loads. In that case those columns come back as DBNull, and
+            ' ToString turns them into empty strings.
             cmd.CommandText _
                     = "select * from " & bregLibrary & "  " _
                     & "LEFT JOIN " & reskLibrary & " " _
                     & "on " & bregLibrary & ".BENRFB=" & reskLibrary & ".RKTOFR " _
+                    & "LEFT JOIN " & bslgLibrary & " " _
+                    & "on " & bslgLibrary & ".SREGFB=" & bregLibrary & ".BREGFB and " & bslgLibrary & ".SSEQFB=" & bregLibrary & ".BSSSFB " _
                     & "WHERE " & bregLibrary & ".BREGFB=?"
 
             Dim paramRegnr As New iDB2.iSeries.iDB2Parameter("bregfb", iDB2.iSeries.iDB2DbType.iDB2Char)
@@ -1297,10 +1300,10 @@ Public Class Car
                 Else
                     Me.FirstRegDate = Formats.DateFormats.GetDate(reader("BFRGFB").ToString.Trim)
                 End If
-                If reader("BFRGFB").ToString.Trim = "" Then
+                If reader("SRGDFB").ToString.Trim = "" Then
                     Me.LastRegDate = DateTime.MinValue
                 Else
-                    Me.LastRegDate = Formats.DateFormats.GetDate(reader("BFRGFB").ToString.Trim)
+                    Me.LastRegDate = Formats.DateFormats.GetDate(reader("SRGDFB").ToString.Trim)
                 End If
                 ' These fields are not read from BREG, so they are reset to empty, zero or
                 ' MinValue. Values from an earlier load do not survive.
@@ -1643,11 +1646,7 @@ Public Class Car
                 If param17reservertdato.Value.ToString.Trim = "" Then
                     Me.ReservedAgentDate = DateTime.MinValue
                 Else
-                    ' The reservation date is parsed with CDate, not with
-                    ' Formats.DateFormats.GetDate. This means it follows the current culture's
-                    ' date format, and text that cannot be parsed throws InvalidCastException
-                    ' out of load.
-                    Me.ReservedAgentDate = CDate(param17reservertdato.Value.ToString.Trim)
+                    Me.ReservedAgentDate = Formats.DateFormats.GetDate(param17reservertdato.Value.ToString.Trim)
                 End If
                 intParse = 0
                 Integer.TryParse(param18kmstand.Value.ToString.Trim, intParse)
@@ -1668,12 +1667,8 @@ Public Class Car
                 Else
                     Me.ProductionDate = Formats.DateFormats.GetDate(param24produksjonsdato.Value.ToString.Trim)
                 End If
-                ' The names cross here. biltype (param26) fills CarCode and bilkode (param25)
-                ' fills CarType. Save crosses them the same way, so a load followed by a Save
-                ' writes each value back to the parameter it came from. Changing one side and
-                ' not the other would swap the two codes on the next save.
-                Me.CarCode = param26biltype.Value.ToString.Trim
-                Me.CarType = param25bilkode.Value.ToString.Trim
+                Me.CarCode = param25bilkode.Value.ToString.Trim
+                Me.CarType = param26biltype.Value.ToString.Trim
                 Me.ClassCode = param27klasskode.Value.ToString.Trim
                 intParse = 0
                 Integer.TryParse(param28beregnetkm.Value.ToString.Trim, intParse)
@@ -2158,14 +2153,12 @@ Public Class Car
                 Dim param25bilkode As New iDB2.iSeries.iDB2Parameter("bilkode", "")
                 param25bilkode.iDB2DbType = iDB2.iSeries.iDB2DbType.iDB2Char
                 param25bilkode.Direction = ParameterDirection.InputOutput
-                ' bilkode is sent from CarType and biltype from CarCode, which mirrors the
-                ' crossed reads in load. Keep both places in step.
-                param25bilkode.Value = CarType
+                param25bilkode.Value = CarCode
 
                 Dim param26biltype As New iDB2.iSeries.iDB2Parameter("biltype", "")
                 param26biltype.iDB2DbType = iDB2.iSeries.iDB2DbType.iDB2Char
                 param26biltype.Direction = ParameterDirection.InputOutput
-                param26biltype.Value = CarCode
+                param26biltype.Value = CarType
 
                 Dim param27klasskode As New iDB2.iSeries.iDB2Parameter("klasskode", "")
                 param27klasskode.iDB2DbType = iDB2.iSeries.iDB2DbType.iDB2Char

@@ -115,7 +115,7 @@ begin
     select b.bmrkfb, b.bmkdfb, b.bmbtfb, b.bfkufb, coalesce(u.xtxtfb, ''), b.bfkifb, coalesce(i.xtxtfb, ''), b.befifb, b.bmarfb,
       b.bvktfb, ixnera.vh_dmy(b.bfrgfb), ixnera.vh_dmy(coalesce(s.srgdfb, 0)), coalesce(l.llstfb, ''), ixnera.vh_dmy(coalesce(l.lidtfb, 0)),
       coalesce(l.lrasfb, ''), ixnera.vh_dmy(coalesce(l.lrtdfb, 0)), b.bkmsfb, ixnera.vh_dmy(coalesce(k.dato, 0)), coalesce(trunc(l.lfprfb)::text, ''), b.bmk2fb,
-      b.bchnfb, b.binrfb, ixnera.vh_dmy(coalesce(l.lpdtfb, 0)), b.bbtpfb, b.bbkdfb, b.bklkfb, b.bbkmfb, b.bsakfb,
+      b.bchnfb, b.binrfb, ixnera.vh_dmy(coalesce(l.lpdtfb, 0)), b.bbkdfb, b.bbtpfb, b.bklkfb, b.bbkmfb, b.bsakfb,
       ixnera.vh_dmy(b.bavufb), b.btgkfb, b.bvolfb, b.bgumfb, b.bgarfb, b.bathfb, b.benrfb, b.bnnrfb, '00'
     into merke, modellkode, modelltekst, fargekodeutv, fargeutv, fargekodeinv, fargeinnv, utstyr, aarsmodell, vekt, fregdato,
       sregdato, lagersted, ankommetdato, reservertselger, reservertdato, kmstand, kmdato, forventetpris, teknmodellkode, chassisnr,
@@ -131,8 +131,8 @@ begin
   elsif returkode = '21' then
     update qs36f."D.BREG" set bmrkfb = merke, bmkdfb = modellkode, bmbtfb = modelltekst, bfkufb = fargekodeutv, bfkifb = fargekodeinv,
       befifb = utstyr, bmarfb = ixnera.vh_num(aarsmodell), bvktfb = ixnera.vh_num(vekt), bfrgfb = ixnera.vh_ymd(fregdato),
-      bkmsfb = ixnera.vh_num(kmstand), bmk2fb = teknmodellkode, bchnfb = chassisnr, binrfb = interntnr, bbtpfb = bilkode,
-      bbkdfb = biltype, bklkfb = klassekode, bbkmfb = ixnera.vh_num(beregnetkm), bsakfb = servavtalekode,
+      bkmsfb = ixnera.vh_num(kmstand), bmk2fb = teknmodellkode, bchnfb = chassisnr, binrfb = interntnr, bbkdfb = bilkode,
+      bbtpfb = biltype, bklkfb = klassekode, bbkmfb = ixnera.vh_num(beregnetkm), bsakfb = servavtalekode,
       bavufb = ixnera.vh_ymd(servavtaledato), btgkfb = typegodkjennelse, bvolfb = ixnera.vh_num(motorvolum), bgumfb = dekkdimensjon,
       bgarfb = trim(girkasse), bathfb = trim(drivhjul), benrfb = ixnera.vh_num(eierskundenr), bnnrfb = coalesce(nokkelnr, bnnrfb)
     where bregfb = rtrim(dtp207cl.regnr);
