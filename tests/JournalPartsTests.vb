@@ -99,9 +99,10 @@ Public Class JournalPartsTests
         Dim service = Kampanje.HentKampanjeBilerService(k, server).OrderBy(Function(c) c.Regnr).ToList
         Assert.Equal({"JP12021 991221 0150 OSLO R 2020", "JP12022 991222 5003 BERGEN  2019"},
                      service.Select(Function(c) String.Join(" ", c.Regnr, c.Kundenr, c.Postadresse, c.Reservasjonskode, c.FregDatoAar)))
-        ' Only the car in the PKK register comes with the PKK join, its deadline as dd/mm/yyyy.
-        Dim pkk = Kampanje.HentKampanjeBilerPkk(k, server).Single
-        Assert.Equal({"JP12021", "15/06/2030", "20290301", "0150 OSLO"}, {pkk.Regnr, pkk.PkkDate, pkk.SistVerkstedBesok, pkk.Postadr})
+        ' Each car with its PKK deadline as dd/mm/yyyy; a car not in the PKK register gets 01/01/1901.
+        Dim pkk = Kampanje.HentKampanjeBilerPkk(k, server).OrderBy(Function(c) c.Regnr).ToList
+        Assert.Equal({"JP12021", "15/06/2030", "20290301", "0150 OSLO"}, {pkk(0).Regnr, pkk(0).PkkDate, pkk(0).SistVerkstedBesok, pkk(0).Postadr})
+        Assert.Equal({"JP12022", "01/01/1901"}, {pkk(1).Regnr, pkk(1).PkkDate})
         ' dtp0521r: one class, or all; no workshop visit ("0") gives a blank date.
         Dim pb = Kampanje.PKK_kampanje("PB", k, server).Single
         Assert.Equal({"JP12021", "15/06/2030", "01/03/2029", "0150", "R"}, {pb.Regnr.Trim, pb.PkkDate, pb.SistVerkstedBesok, pb.Postnr.Trim, pb.Reservasjonskode})

@@ -490,7 +490,7 @@ Public Class Kampanje
             & "rrrsfr reservert, bmrkfb merke, bmkdfb modell, bmarfb aarsmodell, bfrgfb fregdato," _
             & " bklkfb klass, substr(SFTXWG, 39, 8) datestr from " _
             & kmpreg & " right join " & beg & " on bregfb=jregfg and bkodfb = '' right join " _
-            & reskontro & " on rktofr=bbnrfb and rkodfr = '' right join " _
+            & reskontro & " on rktofr=bbnrfb and rkodfr = '' left join " _
             & [lib] & " on sregfg=jregfg" _
             & " where jkkdfg = ?"
 
