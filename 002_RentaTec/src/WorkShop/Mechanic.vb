@@ -197,14 +197,14 @@ Namespace WorkShop
             Dim EndTime2 As DateTime = StartTime2.AddMinutes(ob.MinuteRange)
 
 
-            ' These four tests reject any overlap, including touching ends: a new 08:00–09:00 job
-            ' against a booked 09:00–10:00 job fails because EndTime equals StartTime2. With no
-            ' booked orders in the range the result stays True.
+            ' These four tests reject any overlap. Touching ends are no clash: a new 08:00–09:00
+            ' job fits before a booked 09:00–10:00 job. With no booked orders in the range the
+            ' result stays True.
             If StartTime >= StartTime2 AndAlso StartTime < EndTime2 Then
                 DoBook = False
             End If
 
-            If EndTime >= StartTime2 AndAlso EndTime < EndTime2 Then
+            If EndTime > StartTime2 AndAlso EndTime < EndTime2 Then
                 DoBook = False
             End If
 
@@ -212,7 +212,7 @@ Namespace WorkShop
                 DoBook = False
             End If
 
-            If EndTime2 >= StartTime AndAlso EndTime2 < EndTime Then
+            If EndTime2 > StartTime AndAlso EndTime2 < EndTime Then
                 DoBook = False
             End If
         Next
