@@ -134,14 +134,15 @@ Public Class ServicesTests
             line("OLJESKIFT_A", "Oljeskift med filter (bensin)", "1.20", "0.00"),
             "",
             line("LV_OLJEFILTER#01", "Oljefilter, diesel", "0.00", "189.50"),
+            line("BREMSESJEKK", "Bremsekontroll", "0.50", "").TrimEnd,
             "MENU PRICINGS",
             "Slutt på eksporten: 2 linjer, ingen feil"}), Text.Encoding.Default)
         Dim items = New LorvitraMenuPricing().ImportMenuPricing(file, "menu pricings")
-        Assert.Equal({"OLJESKIFT_A", "LVOLJEFILTER01"}, items.Select(Function(i) i.ItemCode.Trim))
-        Assert.Equal({"Oljeskift med filter bensin", "Oljefilter, diesel"}, items.Select(Function(i) i.ItemDesc))
-        Assert.Equal({"1,20", "0,00"}, items.Select(Function(i) i.ItemTimeValue.Trim))
-        Assert.Equal({"0,00", "189,50"}, items.Select(Function(i) i.ItemAmount.Trim))
-        Assert.Equal({"Work", "Part"}, items.Select(Function(i) i.ItemType.ToString))
+        Assert.Equal({"OLJESKIFT_A", "LVOLJEFILTER01", "BREMSESJEKK"}, items.Select(Function(i) i.ItemCode.Trim))
+        Assert.Equal({"Oljeskift med filter bensin", "Oljefilter, diesel", "Bremsekontroll"}, items.Select(Function(i) i.ItemDesc))
+        Assert.Equal({"1,20", "0,00", "0,50"}, items.Select(Function(i) i.ItemTimeValue.Trim))
+        Assert.Equal({"0,00", "189,50", ""}, items.Select(Function(i) i.ItemAmount.Trim))
+        Assert.Equal({"Work", "Part", "Part"}, items.Select(Function(i) i.ItemType.ToString))
         IO.File.Delete(file)
     End Sub
 

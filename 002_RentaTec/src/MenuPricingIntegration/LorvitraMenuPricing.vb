@@ -38,12 +38,12 @@ Public Class LorvitraMenuPricing
             If lines(i).Trim.Length < 22 Then Continue For
 
             If counterStarted Then
-                Dim lineString As String = lines(i)
+                Dim lineString As String = lines(i).PadRight(136)
                 If lineString.Trim = "" Then Continue For
                 Dim item As New MenuPriceItem
                 ' The columns are the code from position 1 for 24 characters, the description at
-                ' 24 for 82, the time at 106 for 10 and the amount at 116 for 20. A line therefore
-                ' needs at least 136 characters.
+                ' 24 for 82, the time at 106 for 10 and the amount at 116 for 20. A shorter line is
+                ' padded with blanks, so its missing columns come out blank.
                 item.ItemCode = lineString.Substring(1, 24)
                 item.ItemDesc = StringFormats.RensUgyldigKarakter(lineString.Substring(24, 82).Trim)
                 item.ItemTimeValue = lineString.Substring(106, 10)
