@@ -101,6 +101,9 @@ Public Class CrmTests
         Assert.Equal({$"CT97001 9701 {freg1.AddYears(4):dd\/MM\/yyyy} {besok1:dd\/MM\/yyyy} Kari Nordmann", $"CT97002 9702 {eu2.AddYears(2):dd\/MM\/yyyy}  Per Hansen"},
                      recall.GetPkkList("P1", server).Where(Function(r) r.Regnr Like "CT97*").Select(Function(r) String.Join(" ", r.Regnr, r.Custnr, r.PkkDate, r.SistVerkstedBesok, r.Name)))
         Assert.Equal({"CT97005"}, recall.GetPkkList("P2", server).Where(Function(r) r.Regnr Like "CT97*").Select(Function(r) r.Regnr))
+        ' A badly formed row (a short last-visit date) reaches the caller instead of cutting the list short.
+        Exec(server, "update ixnera.crm_pkk set sist_verkstedbesok = '2024' where regnr = 'CT97005'")
+        Assert.ThrowsAny(Of ArgumentException)(Function() recall.GetPkkList("P2", server))
         server.Close()
     End Sub
 End Class

@@ -435,10 +435,8 @@ Public Class PKK
     End Sub
 
     ''' <summary>
-    ''' Lists the vehicles for one classification code, with owner details. Any exception inside the
-    ''' Try, whether from the call itself or from a badly formed row, ends reading without a
-    ''' message. The caller then gets the rows read so far, or an empty list, and the two cases look
-    ''' the same.
+    ''' Lists the vehicles for one classification code, with owner details. An exception from the
+    ''' call itself or from a badly formed row reaches the caller; the reader is closed first.
     ''' </summary>
     Public Function GetPkkList(ByVal classcode As String, ByVal server As Server) As List(Of PKK_Regnr)
         Dim pkkrl As New List(Of PKK_Regnr)
@@ -491,8 +489,7 @@ Public Class PKK
                             End If
 
                             ' Columns 15 to 17 are read whatever the version is. So the result set
-                            ' must always reach column 17, or the row throws and the list ends
-                            ' here.
+                            ' must always reach column 17, or the row throws.
                             .Samtykke = re(15).ToString.Trim
                             .Reservasjonskode = re(16).ToString.Trim
                             Dim temp As String = re(17).ToString.Trim
@@ -503,8 +500,7 @@ Public Class PKK
                             Else
                                 Dim r As String = temp
                                 ' Any other value is taken as YYYYMMDD and shown as DD/MM/YYYY. A
-                                ' value shorter than 8 characters throws in Substring, which ends
-                                ' the whole list at this row.
+                                ' value shorter than 8 characters throws in Substring.
                                 Dim aar As String = r.Substring(0, 4)
                                 Dim mnd As String = r.Substring(4, 2)
                                 Dim dag As String = r.Substring(6, 2)
@@ -515,8 +511,6 @@ Public Class PKK
                     Loop
                     re.Close()
                     re = Nothing
-                Catch ex As Exception
-
                 Finally
                     If re IsNot Nothing Then re.Close()
                 End Try
