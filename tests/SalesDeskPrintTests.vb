@@ -126,7 +126,7 @@ Public Class SalesDeskPrintTests
         Dim anonymt = CType(ShopOffer.Create(server), ShopOffer)
         Assert.NotEqual("", anonymt.OfferId)
         Exec(server, "delete from qs36f.""D.DHEAD"" where ponrfv = ?", anonymt.OfferId)
-        Assert.Equal("", CType(ShopOffer.Create(server, New Customer.Customer("Ukjent") With {.ID = "1799"}), ShopOffer).OfferId)
+        Assert.Equal("Feilkode 62 oppstod. Tilbud ble ikke opprettet.", Assert.Throws(Of Exception)(Function() ShopOffer.Create(server, New Customer.Customer("Ukjent") With {.ID = "1799"})).Message)
         Dim pris = ShopOffer.GetPriceInfo("1701", "sl17-1", server)
         Assert.Equal({"1701  ", "sl17-1".PadRight(20), "250,00".PadRight(11), "Oljefilter".PadRight(30), "01"}, {pris.CustomerId, pris.Partnumber, pris.Price, pris.Text, pris.Storenr})
         Assert.Equal("".PadRight(11), ShopOffer.GetPriceInfo("1701", "SL17-9", server).Price)

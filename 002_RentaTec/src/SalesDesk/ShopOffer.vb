@@ -10,7 +10,8 @@ Namespace SalesDesk
         ''' <summary>
         ''' Starts a new offer on the server and reads back the header the procedure fills in.
         ''' server.Connection must already be open, since nothing here opens it. If the call fails,
-        ''' the exception reaches the caller and no offer is returned.
+        ''' or the procedure refuses the offer, the exception reaches the caller and no offer is
+        ''' returned.
         ''' </summary>
         Public Shared Function Create(ByVal server As Iseries.Server, Optional customer As Customer.Customer = Nothing) As Object
             ' kaller prosedyre
@@ -228,6 +229,8 @@ Namespace SalesDesk
 
                 ' All values are read after this call returns, never before.
                 cmd.ExecuteNonQuery()
+                ' behkode comes back "00" when the offer is made; otherwise the procedure refused it.
+                If behkode.Value.ToString.Trim <> "00" Then Throw New Exception("Feilkode " & retirkode.Value.ToString.Trim & " oppstod. Tilbud ble ikke opprettet.")
 
                 With offer
                     ' ToString then Trim strips surrounding blanks from each returned value. A
