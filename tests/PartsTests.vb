@@ -137,10 +137,14 @@ Public Class PartsTests
         Dim fast = Part.HentBeholdningsliste(server).Where(Function(l) l.Varenr.StartsWith("SP16-12")).ToList
         Assert.Equal({"SP16-120 1 12 59 30 B-01", "SP16-121 1 2,5 129 70 B-07"},
                      fast.Select(Function(l) String.Join(" ", l.Varenr, l.Lagernr, l.Beholdning, l.Salgspris, l.Kostpris, l.Lagerplass)).OrderBy(Function(s) s))
-        ' Brand, store range either way round, location range and a minimum stock.
+        ' Brand, store range either way round, location range (its upper bound taking in C-01) and a minimum stock.
         Dim valg As New Part.BeholdningslisteValg With {.Merke = "VOL", .Lagernr = "2", .LagernrTil = "1", .LokaliseringFra = "b-00", .LokaliseringTil = "C", .MinBeh = 2.5D}
         Dim filtrert = Part.HentBeholdningsliste(server, valg).Where(Function(l) l.Varenr.StartsWith("SP16-12")).ToList
-        Assert.Equal({"SP16-120/1"}, filtrert.Select(Function(l) l.Varenr & "/" & l.Lagernr))
+        Assert.Equal({"SP16-120/1", "SP16-120/2"}, filtrert.Select(Function(l) l.Varenr & "/" & l.Lagernr).OrderBy(Function(s) s))
+        ' Bought or sold before a day: the stock moved since then drops out.
+        Exec(server, "update qs36f.""D.LAGER"" set lsbdfv = 20240215 where lvnrfv = 'SP16-120' and llnrfv = 1")
+        valg.KjopSolgtFor = New Date(2024, 3, 1)
+        Assert.Equal({"SP16-120/1"}, Part.HentBeholdningsliste(server, valg).Where(Function(l) l.Varenr.StartsWith("SP16-12")).Select(Function(l) l.Varenr & "/" & l.Lagernr))
         server.Close()
     End Sub
 

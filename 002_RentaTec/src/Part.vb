@@ -864,17 +864,24 @@ Public Class Part
                 If lokaliseringFra <> "" And lokaliseringTil <> "" Then
                     ' The markers are positional, so the values below are added in the order the
                     ' markers appear in the text: from and to for the first BETWEEN, then to and
-                    ' from for the reversed one. Reordering either the SQL or the AddWithValue
+                    ' from for the reversed one, then the LIKE that takes in every location that
+                    ' begins with the to value. Reordering either the SQL or the AddWithValue
                     ' calls pairs the wrong bounds without any error. The Merke parameter, when
                     ' present, is added earlier because its marker comes earlier in the text.
-                    cmdText &= "and ((UPPER(llplfv) between ? and ?) or (UPPER(llplfv) between ? and ?)) "
+                    cmdText &= "and ((UPPER(llplfv) between ? and ?) or (UPPER(llplfv) between ? and ?) or UPPER(llplfv) like ?) "
                     CMD.Parameters.AddWithValue("lokfra1", lokaliseringFra.ToUpper)
-                    CMD.Parameters.AddWithValue("loktil1", lokaliseringTil.ToUpper & "%")
-                    CMD.Parameters.AddWithValue("loktil2", lokaliseringTil.ToUpper & "%")
+                    CMD.Parameters.AddWithValue("loktil1", lokaliseringTil.ToUpper)
+                    CMD.Parameters.AddWithValue("loktil2", lokaliseringTil.ToUpper)
                     CMD.Parameters.AddWithValue("lokfra2", lokaliseringFra.ToUpper)
+                    CMD.Parameters.AddWithValue("loktil3", lokaliseringTil.ToUpper & "%")
                 ElseIf lokaliseringFra <> "" And lokaliseringTil = "" Then
                     cmdText &= "and UPPER(llplfv) = ? "
                     CMD.Parameters.AddWithValue("lokfra", lokaliseringFra.ToUpper)
+                End If
+                ' A set KjopSolgtFor keeps the rows last bought or sold before that day.
+                If valg.KjopSolgtFor > Date.MinValue Then
+                    cmdText &= "and lsbdfv < ? "
+                    CMD.Parameters.AddWithValue("kjopdato", kjopdato)
                 End If
                 cmdText &= "and lkodfv <> 'U' order by vmrkff"
             End If
