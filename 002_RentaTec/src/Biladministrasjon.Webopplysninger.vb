@@ -106,9 +106,9 @@ Partial Public Class Biladministrasjon
             ' An empty response leaves HarData at its default and skips the database write.
             If jsonstring <> "" Then
                 Dim jObj As JObject = JObject.Parse(jsonstring)
-                ' Only the first vehicle in kjoretoydataListe is used. A missing inspection block
-                ' gives HarData = False, and nothing is written.
-                If jObj.Count = 0 OrElse jObj("kjoretoydataListe")(0)("periodiskKjoretoyKontroll") Is Nothing Then
+                ' Only the first vehicle in kjoretoydataListe is used. A missing or empty list, or a
+                ' missing inspection block, gives HarData = False, and nothing is written.
+                If jObj.Count = 0 OrElse jObj("kjoretoydataListe") Is Nothing OrElse Not jObj("kjoretoydataListe").HasValues OrElse jObj("kjoretoydataListe")(0)("periodiskKjoretoyKontroll") Is Nothing Then
                     result.HarData = False
                 Else
                     ' A missing date becomes "" rather than Nothing.
