@@ -41,6 +41,7 @@ Namespace RestAPI
 
             dataStream = request.GetRequestStream()
             dataStream.Write(byteArray, 0, byteArray.Length)
+            dataStream.Close()
 
             ' GetResponse throws a WebException on non-success status codes. Here that exception
             ' reaches the caller.
