@@ -146,9 +146,7 @@ Public Class VehicleTests
         Assert.False(RentaTec.AutoSys.IxneRays.HentAutoSysData("VHJ12X9", server).Funnet)
         Assert.Equal("", Bil.HentEkstraAutosysData("VHJ12X9", server).Motorytelse)
 
-        ' The second form signs on at its own fixed address as AUTOSYS; the provider's setting maps that address here.
-        Dim map = Environment.GetEnvironmentVariable("IBMI_HOST_MAP")
-        If map Is Nothing OrElse Not map.Contains("172.19.200.1=") Then Environment.SetEnvironmentVariable("IBMI_HOST_MAP", If(map Is Nothing, "", map & ",") & "172.19.200.1=127.0.0.1")
+        ' The second form signs on as AUTOSYS with the connection string of its appSetting.
         ekstra = Bil.HentEkstraInfo("VHJ12A1")
         Assert.Equal("110 1968 Diesel 1395 J 5", String.Join(" ", ekstra.Motorytelse, ekstra.Slagvolum, ekstra.Drivstoff, ekstra.Egenvekt, ekstra.Bruktimportert, ekstra.Sitteplasser))
         Assert.Equal("", Bil.HentEkstraInfo("VHJ12X9").Motorytelse)

@@ -635,11 +635,11 @@ Partial Public Class Biladministrasjon
         Public Shared Function HentEkstraInfo(ByVal regnr As String) As Ekstrainfo
             Dim ekstrainfo As New Ekstrainfo
 
-            ' Opens its own connection instead of one from Iseries.Server. The one-second connect
-            ' timeout keeps an unreachable host from stalling the caller. A failed Open returns an
+            ' Opens its own connection instead of one from Iseries.Server, with the connection
+            ' string of the appSetting autosysconnstr. A failed Open, or no such setting, returns an
             ' empty Ekstrainfo, the same as a regnr with no row. Errors after Open are not caught.
             Using connection As New iDB2Connection()
-                connection.ConnectionString = "Data Source=172.19.200.1;User Id=AUTOSYS;Password=PASSWORD_PLACEHOLDER;Connection Timeout=1;"
+                connection.ConnectionString = If(Configuration.ConfigurationManager.AppSettings("autosysconnstr"), "")
 
                 Try
                     connection.Open()
