@@ -112,7 +112,7 @@ Public Class VehicleMasterTests
         Assert.Equal("VHJ30X9 51", ukjent.RegNr & " " & ukjent.Status)
         Dim x As New Car
         x.loadx("VHJ30A1", server)
-        Assert.Equal("VOLVO 2019 R01 Kari Eier", String.Join(" ", x.Brand, x.ModelYear, x.ColorExt, x.Customer.Name)) ' model year by BMARFB
+        Assert.Equal("VOLVO 2019 R01 Kari Eier 15.06.2019 05.03.2024", String.Join(" ", x.Brand, x.ModelYear, x.ColorExt, x.Customer.Name, x.FirstRegDate.ToShortDateString, x.LastRegDate.ToShortDateString)) ' model year by BMARFB
         server.Close()
     End Sub
 

@@ -1295,15 +1295,16 @@ Public Class Car
                 Me.ModelYear = intParse
                 Integer.TryParse(reader("BVKTFB").ToString.Trim, intParse)
                 Me.Weight = intParse
+                ' The two dates are yyyymmdd numbers; 0, like a missing sale row, gives MinValue.
                 If reader("BFRGFB").ToString.Trim = "" Then
                     Me.FirstRegDate = DateTime.MinValue
                 Else
-                    Me.FirstRegDate = Formats.DateFormats.GetDate(reader("BFRGFB").ToString.Trim)
+                    Date.TryParseExact(reader("BFRGFB").ToString.Trim, "yyyyMMdd", Nothing, Globalization.DateTimeStyles.None, Me.FirstRegDate)
                 End If
                 If reader("SRGDFB").ToString.Trim = "" Then
                     Me.LastRegDate = DateTime.MinValue
                 Else
-                    Me.LastRegDate = Formats.DateFormats.GetDate(reader("SRGDFB").ToString.Trim)
+                    Date.TryParseExact(reader("SRGDFB").ToString.Trim, "yyyyMMdd", Nothing, Globalization.DateTimeStyles.None, Me.LastRegDate)
                 End If
                 ' These fields are not read from BREG, so they are reset to empty, zero or
                 ' MinValue. Values from an earlier load do not survive.
