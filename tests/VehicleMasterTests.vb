@@ -110,9 +110,10 @@ Public Class VehicleMasterTests
         Dim ukjent As New Car
         ukjent.load("VHJ30X9", server)
         Assert.Equal("VHJ30X9 51", ukjent.RegNr & " " & ukjent.Status)
+        Exec(server, "update qs36f.""D.BREG"" set bavufb = 20250901 where bregfb = 'VHJ30A1'")
         Dim x As New Car
         x.loadx("VHJ30A1", server)
-        Assert.Equal("VOLVO 2019 R01 Kari Eier 15.06.2019 05.03.2024", String.Join(" ", x.Brand, x.ModelYear, x.ColorExt, x.Customer.Name, x.FirstRegDate.ToShortDateString, x.LastRegDate.ToShortDateString)) ' model year by BMARFB
+        Assert.Equal("VOLVO 2019 R01 Kari Eier 15.06.2019 05.03.2024 01.09.2025", String.Join(" ", x.Brand, x.ModelYear, x.ColorExt, x.Customer.Name, x.FirstRegDate.ToShortDateString, x.LastRegDate.ToShortDateString, x.ServiceAppointementDate.ToShortDateString)) ' model year by BMARFB
         server.Close()
     End Sub
 

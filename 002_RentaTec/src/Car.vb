@@ -1295,7 +1295,7 @@ Public Class Car
                 Me.ModelYear = intParse
                 Integer.TryParse(reader("BVKTFB").ToString.Trim, intParse)
                 Me.Weight = intParse
-                ' The two dates are yyyymmdd numbers; 0, like a missing sale row, gives MinValue.
+                ' The dates are yyyymmdd numbers; 0, like a missing sale row, gives MinValue.
                 If reader("BFRGFB").ToString.Trim = "" Then
                     Me.FirstRegDate = DateTime.MinValue
                 Else
@@ -1332,7 +1332,7 @@ Public Class Car
                 If reader("BAVUFB").ToString.Trim = "" Then
                     Me.ServiceAppointementDate = DateTime.MinValue
                 Else
-                    Me.ServiceAppointementDate = Formats.DateFormats.GetDate(reader("BAVUFB").ToString.Trim)
+                    Date.TryParseExact(reader("BAVUFB").ToString.Trim, "yyyyMMdd", Nothing, Globalization.DateTimeStyles.None, Me.ServiceAppointementDate)
                 End If
                 Me.TypeApproval = reader("BTGKFB").ToString.Trim
                 intParse = 0
