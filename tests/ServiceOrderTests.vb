@@ -240,6 +240,13 @@ Public Class ServiceOrderDataLineTests
         d.Amount = "6"
         Assert.Equal("00", d.SavePartsDataLine(s))
         Assert.Equal({"6.00", "320.00"}, {Felt(s, 9041100, 2, "antall"), Felt(s, 9041100, 2, "pris")})
+        ' A line loaded afresh keeps its skaffekode and VAT code through a save.
+        Exec(s, "update ixnera.ordrelinje set mvakode = '1' where ordrenr = 9041100 and datalinjenr = 2")
+        Dim e As New ServiceOrderDataLine
+        e.Load(s, "9041100", "2")
+        e.Amount = "7"
+        Assert.Equal("00", e.SavePartsDataLine(s))
+        Assert.Equal({"B", "1", "7.00"}, {Felt(s, 9041100, 2, "skaffekode"), Felt(s, 9041100, 2, "mvakode"), Felt(s, 9041100, 2, "antall")})
         Assert.Equal("51", d.CreatePartsDataLine(s, "9041999", "", "", New PartsOrderLine With {.PartNumber = "BR41", .Amount = 1}))
         s.Close()
     End Sub

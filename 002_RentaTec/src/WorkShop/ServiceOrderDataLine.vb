@@ -375,6 +375,13 @@ Public Class ServiceOrderDataLine
             Case "S" : StockStatus = PartStatus.NotInStock
             Case Else : StockStatus = PartStatus.NotInStock
         End Select
+        ' The same code as SavePartsDataLine sends it back, so a loaded line keeps it.
+        Select Case params(7).Value.ToString.Trim
+            Case "S" : SkaffeKode = SkaffeKodeEnum.S_Skaffe
+            Case "A" : SkaffeKode = SkaffeKodeEnum.A_Reserver
+            Case "B" : SkaffeKode = SkaffeKodeEnum.B_TrengsKanskje
+            Case Else : SkaffeKode = SkaffeKodeEnum._Ingen
+        End Select
         Partnr = params(8).Value
         ' Reading back gives Ingen for both a blank and any unrecognised code. Only "A" and "B"
         ' are told apart.
@@ -410,6 +417,7 @@ Public Class ServiceOrderDataLine
             Case "2" : Mva = MvaOption.AllreadyWithMva
             Case Else : Mva = MvaOption.AddMva
         End Select
+        MvaCode = params(15).Value.ToString.Trim
         Unit = params(16).Value
         Storenr = params(17).Value
         Text40 = params(18).Value
