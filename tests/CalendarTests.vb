@@ -206,6 +206,8 @@ Public Class CalendarTests
         ' A job that starts as the booked one ends, or ends as it starts, fits.
         Assert.True(mec.CheckAvailability(server, New Order("991102", "15.03.2030", "09:00:00", 30), "15/03/2030", "16/03/2030"))
         Assert.True(mec.CheckAvailability(server, New Order("991102", "15.03.2030", "07:30:00", 30), "15/03/2030", "16/03/2030"))
+        ' A start without seconds, as ChangeOrderTime sets it.
+        Assert.False(mec.CheckAvailability(server, New Order("991102", "15.03.2030", "08:45", 30), "15/03/2030", "16/03/2030"))
         Assert.True(mec.CheckAvailability(server, New Order("991102", "15.03.2030", "09:15:00", 30), "15/03/2030", "16/03/2030"))
         Assert.True(New Mechanic("", "902").CheckAvailability(server, New Order("991102", "15.03.2030", "08:30:00", 30), "15/03/2030", "16/03/2030"))
         server.Close()

@@ -182,11 +182,11 @@ Namespace WorkShop
     Public Function CheckAvailability(server As Server, order As Order, fromdate As String, todate As String)
         Dim DoBook As Boolean = True
         Dim x As List(Of Order) = GetOrderList(server, fromdate, todate)
-        Dim arrListStr() As String = order.Start.Replace(" ", ":").Split(New Char() {":"c})
+        Dim arrListStr() As String = CDate(order.Start).ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture).Split(New Char() {":"c})
         Dim dateValue As Date = CDate(order.OrderDate)
-        ' Start is split on spaces and colons, and only the third- and second-to-last parts are
-        ' read as hour and minute, so "08:30:00" gives 08:30 and seconds are dropped. The day
-        ' comes from OrderDate.
+        ' The order's Start is read as a time, "10:00" or "08:30:00", and written as HH:mm:ss;
+        ' a booked order's Start is split on spaces and colons. Only the third- and second-to-last
+        ' parts are read as hour and minute, so seconds are dropped. The day comes from OrderDate.
         Dim StartTime As New DateTime(dateValue.Year, dateValue.Month, dateValue.Day, CInt(arrListStr(arrListStr.Length - 3)), CInt(arrListStr(arrListStr.Length - 2)), 0)
         Dim EndTime As DateTime = StartTime.AddMinutes(order.MinuteRange)
 
