@@ -181,8 +181,13 @@ Public Class Order
         End Using
 
         ' Only a "00" from the procedure changes this object and calls Save. Any other code is
-        ' returned as it came, and the object keeps its old values.
+        ' returned as it came, and the object keeps its old values. When Save refuses the new
+        ' slot, the old values are saved again, so the order keeps a slot.
         If result = "00" Then
+            Dim oldMec As Mechanic = Me.Mechanic
+            Dim oldDate As String = Me.OrderDate
+            Dim oldStart As String = Me.Start
+            Dim oldMinutes As Integer = Me.MinuteRange
             Me.Mechanic = newMec
             Me.OrderDate = newOrderDate
             ' An empty newOrderTime or newOrderMinutes keeps the current value. The minutes were
@@ -196,6 +201,13 @@ Public Class Order
 
             ' From here on the caller gets Save's result, not the code from the first call.
             result = Me.Save(server)
+            If result.Trim <> "00" Then
+                Me.Mechanic = oldMec
+                Me.OrderDate = oldDate
+                Me.Start = oldStart
+                Me.MinuteRange = oldMinutes
+                Me.Save(server)
+            End If
         End If
 
 
