@@ -129,7 +129,7 @@ Public Class SalesDeskPrintTests
         Assert.Equal("Feilkode 62 oppstod. Tilbud ble ikke opprettet.", Assert.Throws(Of Exception)(Function() ShopOffer.Create(server, New Customer.Customer("Ukjent") With {.ID = "1799"})).Message)
         Dim pris = ShopOffer.GetPriceInfo("1701", "sl17-1", server)
         Assert.Equal({"1701  ", "sl17-1".PadRight(20), "250,00".PadRight(11), "Oljefilter".PadRight(30), "01"}, {pris.CustomerId, pris.Partnumber, pris.Price, pris.Text, pris.Storenr})
-        Assert.Equal("".PadRight(11), ShopOffer.GetPriceInfo("1701", "SL17-9", server).Price)
+        Assert.Equal("Feilkode 51 oppstod. Prisen ble ikke funnet.", Assert.Throws(Of Exception)(Function() ShopOffer.GetPriceInfo("1701", "SL17-9", server)).Message)
         server.Close()
     End Sub
 End Class

@@ -297,7 +297,7 @@ Namespace SalesDesk
         ''' <summary>
         ''' Looks up price, discount, part text, unit and store for a customer and a part number
         ''' through a server procedure. server.Connection must already be open. Exceptions from the
-        ''' call reach the caller.
+        ''' call reach the caller, and a returkode other than "00" throws.
         ''' </summary>
         Public Shared Function GetPriceInfo(customerid As String, partnr As String, server As Iseries.Server) As PartPriceInfo
             Dim result As New PartPriceInfo
@@ -357,8 +357,8 @@ Namespace SalesDesk
 
                 Dim pretur As New iDB2Parameter("returkode", CType(7, iDB2DbType))
                 pretur.Direction = ParameterDirection.InputOutput
-                ' Input code sent with a fixed value. Its returned value is not copied into the
-                ' result.
+                ' Input code sent with a fixed value. Its returned value is checked, not copied
+                ' into the result.
                 pretur.Value = "00"
 
                 ' The order must match the procedure's parameter order, as in Create.
@@ -380,6 +380,7 @@ Namespace SalesDesk
 
                 ' The output fields are read only after this call returns.
                 cmd.ExecuteNonQuery()
+                If pretur.Value.ToString.Trim <> "00" Then Throw New Exception("Feilkode " & pretur.Value.ToString.Trim & " oppstod. Prisen ble ikke funnet.")
 
                 With result
                     ' Unlike Create, values are assigned as returned, without ToString or Trim, so
