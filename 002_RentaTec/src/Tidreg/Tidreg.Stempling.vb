@@ -1711,8 +1711,8 @@ Namespace Tidreg
 
 
         ''' <summary>
-        ''' Searches dtp024R by date, employee and order ranges. Any exception is swallowed, and the
-        ''' rows read before it are returned.
+        ''' Searches dtp024R by date, employee and order ranges. An exception, such as CStr on a null
+        ''' column, reaches the caller.
         ''' </summary>
         Public Function SokStemplinger(ByVal fraDato As Date, ByVal tilDato As Date, ByVal server As Iseries.Server, Optional ByVal fraAnsattNr As String = "", Optional ByVal tilAnsattNr As String = "", Optional ByVal fraOrdreNr As String = "", Optional ByVal tilOrdreNr As String = "") As List(Of StemplingSokResultat)
             Dim resultat As New List(Of StemplingSokResultat)
@@ -1758,59 +1758,52 @@ Namespace Tidreg
             Dim p5 As New iDB2Parameter("fraDato", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = fraDtStr}
             Dim p6 As New iDB2Parameter("tilDato", iDB2DbType.iDB2Char) With {.Direction = ParameterDirection.InputOutput, .Value = tilDtStr}
 
-            ' The empty Catch returns whatever was added to resultat before the failure, possibly
-            ' an empty list.
-            Try
-                Using cmd As New iDB2Command()
+            Using cmd As New iDB2Command()
 
-                    cmd.Connection = server.Connection
-                    cmd.CommandText = strSql
+                cmd.Connection = server.Connection
+                cmd.CommandText = strSql
 
-                    With cmd.Parameters
-                        .Add(p1)
-                        .Add(p2)
-                        .Add(p3)
-                        .Add(p4)
-                        .Add(p5)
-                        .Add(p6)
-                    End With
-                    Dim rdr As iDB2DataReader = cmd.ExecuteReader()
-                    While rdr.Read
+                With cmd.Parameters
+                    .Add(p1)
+                    .Add(p2)
+                    .Add(p3)
+                    .Add(p4)
+                    .Add(p5)
+                    .Add(p6)
+                End With
+                Dim rdr As iDB2DataReader = cmd.ExecuteReader()
+                While rdr.Read
 
-                        Dim isNote As Boolean
-                        Dim isImportert As Boolean
+                    Dim isNote As Boolean
+                    Dim isImportert As Boolean
 
-                        If rdr("ANMERKNING").ToString.Trim = "" Then
-                            isNote = False
+                    If rdr("ANMERKNING").ToString.Trim = "" Then
+                        isNote = False
 
-                        ElseIf rdr("ANMERKNING").ToString.Trim = "0" Then
-                            isNote = False
+                    ElseIf rdr("ANMERKNING").ToString.Trim = "0" Then
+                        isNote = False
 
-                        ElseIf rdr("ANMERKNING").ToString.Trim = "1" Then
-                            isNote = True
-                        End If
+                    ElseIf rdr("ANMERKNING").ToString.Trim = "1" Then
+                        isNote = True
+                    End If
 
-                        isImportert = False
+                    isImportert = False
 
-                        If rdr("IMPORTKODE").ToString = "I" Then
-                            isImportert = True
+                    If rdr("IMPORTKODE").ToString = "I" Then
+                        isImportert = True
 
-                        End If
+                    End If
 
-                        ' Columns are read by name here, while VisStemplingsHistorikk reads the
-                        ' same program's rows by position. Both the column names and their order
-                        ' must stay stable. CStr throws on a null column.
-                        Dim res As New StemplingSokResultat(CStr(rdr("ANSATTNR")), rdr("INN_DATO").ToString, rdr("INN_KLOKKEN").ToString, rdr("UT_DATO").ToString, rdr("UT_KLOKKEN").ToString, CStr(rdr("ANTALL_MINUTTER")), CStr(rdr("AVDELING")), CStr(rdr("SKIFT_KODE")), CStr(rdr("JOBB_TYPE")), CStr(rdr("FAKT_KODE")), CStr(rdr("PRIS_KODE")), CStr(rdr("ORDRENR_VERKSTED")), CStr(rdr("LINJENR")), isNote, isImportert)
-                        resultat.Add(res)
-                    End While
+                    ' Columns are read by name here, while VisStemplingsHistorikk reads the
+                    ' same program's rows by position. Both the column names and their order
+                    ' must stay stable. CStr throws on a null column.
+                    Dim res As New StemplingSokResultat(CStr(rdr("ANSATTNR")), rdr("INN_DATO").ToString, rdr("INN_KLOKKEN").ToString, rdr("UT_DATO").ToString, rdr("UT_KLOKKEN").ToString, CStr(rdr("ANTALL_MINUTTER")), CStr(rdr("AVDELING")), CStr(rdr("SKIFT_KODE")), CStr(rdr("JOBB_TYPE")), CStr(rdr("FAKT_KODE")), CStr(rdr("PRIS_KODE")), CStr(rdr("ORDRENR_VERKSTED")), CStr(rdr("LINJENR")), isNote, isImportert)
+                    resultat.Add(res)
+                End While
 
-                    rdr.Close()
-                    rdr = Nothing
-                End Using
-
-            Catch ex As Exception
-
-            End Try
+                rdr.Close()
+                rdr = Nothing
+            End Using
 
             Return resultat
         End Function
