@@ -27,6 +27,7 @@ Public Class ServiceOrderTests
         Assert.Equal("Vindusvisker", Linjefelt(s, CInt(oj.OrderId), 1, "tekst"))
         ' Made into an order before: the same order's journal comes back.
         Assert.Equal(oj.OrderId, WorkshopOrder.CreateOrderFromOffer("903303", s).OrderId)
+        Assert.Equal("Feilkode 51 oppstod. Ordre ble ikke opprettet.", Assert.Throws(Of Exception)(Function() WorkshopOrder.CreateOrderFromOffer("903399", s)).Message)
         s.Close()
     End Sub
 

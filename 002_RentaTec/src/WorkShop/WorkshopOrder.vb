@@ -521,7 +521,7 @@ Namespace WorkShop
 
         ''' <summary>
         ''' Converts an offer into an order through the program, then loads the resulting order's
-        ''' journal. Only the order number output is read.
+        ''' journal. When the program gives no order number, it throws with the program's code.
         ''' </summary>
         Public Shared Function CreateOrderFromOffer(ByVal offernr As String, ByVal server As Iseries.Server) As OrderJournal
             Dim retur As New OrderJournal
@@ -542,9 +542,8 @@ Namespace WorkShop
                 cmd.Parameters.Add(ordrenrP)
                 cmd.Parameters.Add(returP)
                 cmd.ExecuteNonQuery()
-                ' If the program sets no order number, newOrderNr is "", and that value still goes
-                ' on to GetJournalId.
                 newOrderNr = ordrenrP.Value.ToString.Trim()
+                If newOrderNr = "" Then Throw New Exception("Feilkode " & returP.Value.ToString.Trim & " oppstod. Ordre ble ikke opprettet.")
 
             End Using
             ' The journal is looked up in a second call after the command is disposed, so the new
