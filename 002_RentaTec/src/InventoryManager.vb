@@ -915,11 +915,10 @@ Public Class InventoryManager
                         ' padding the server returns stays in Endr_beholdning and Endr_lagerplass.
                         Endr_beholdning = pny_beholdning.Value
                         Endr_lagerplass = pny_lagerplass.Value
-                        ' A blank date or "0" leaves Endret_dato unchanged. Any other text is
-                        ' converted to Date implicitly, which follows the current culture and
-                        ' throws if the text cannot be parsed.
+                        ' A blank date or "0" leaves Endret_dato unchanged. Any other text is read
+                        ' as yyyymmdd, the form dlp023R gives the same date in.
                         If pendret_dato.Value.ToString.Trim <> "0" AndAlso pendret_dato.Value.ToString.Trim <> "" Then
-                            Endret_dato = pendret_dato.Value
+                            Endret_dato = Date.ParseExact(pendret_dato.Value.ToString.Trim, "yyyyMMdd", Nothing)
                         End If
                     End If
 

@@ -448,7 +448,7 @@ end $$;
 -- Stock count. dlp252CL "06": lays out a new count list (LTEL) of the stock rows between two locations (blank: all) with
 -- at least the minimum stock, 50 lines a page; "00", or "51" when no row matches. dlp022R: the lists (number, date, lines).
 -- dlp023R: a list's lines (sort "2": by part number). dlp253R "21": records a line's count (new location, blank: as it
--- was, and stock) and sets the part's stock to it; "00" with the line's values (dates dd.mm.yyyy), or "51".
+-- was, and stock) and sets the part's stock to it; "00" with the line's values (dates yyyymmdd), or "51".
 -- dlp401R: the list's stock change and the stock of all its parts, valued at cost, as text lines.
 create or replace procedure ixnera.dlp252cl(inout fra text, inout til text, inout minbeh text, inout skriv text,
   inout skriver text, inout formular text, inout kode text) language plpgsql as $$
@@ -481,7 +481,7 @@ begin
   insert into ixnera.lagerbevegelse (delenr, lagernr, type, antall) values (nr, r.tlnrfv, 'T', r.tnbhfv - r.tbehfv);
   return array[a[1], nr, coalesce((select trim(v.vtxtff) from qs36f."D.VARE" v where v.vvnrff = nr), ''), trim(r.tlplfv),
     ixnera.sp_tall(r.tbehfv), trim(r.tnlpfv), ixnera.sp_tall(r.tnbhfv), lpad(r.tlnrfv::text, 2, '0'),
-    to_char(to_date(r.tdtofv::text, 'YYYYMMDD'), 'DD.MM.YYYY'), to_char(current_date, 'DD.MM.YYYY'), '00'];
+    r.tdtofv::text, r.tdtefv::text, '00'];
 end $$;
 select pg_temp.sp_program('dlp253r', 11, 'ixnera.sp_telling(a)');
 create or replace function ixnera.dlp401r(liste text, listetype text, kode text) returns table (linje text) language sql as $$
