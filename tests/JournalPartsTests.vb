@@ -65,7 +65,12 @@ Public Class JournalPartsTests
         Assert.Equal({"JPKB 20300201 20300630"}, codes(Kampanje.HentKampanjekoder(20300501, server)))
         Assert.Equal({"JPKB 20300201 20300630", "JPKA 20300101 20300331"}, codes(Kampanje.SokKampenjekode("jpk", server)))
         Assert.Empty(Kampanje.SokKampenjekode("JPKZZ", server))
-        Assert.InRange(Kampanje.SokSistBrukteKampanjer(server).Count, 1, 10)
+        ' Eleven later campaigns: the ten latest come back, the latest first.
+        For i = 1 To 11
+            Campaign(server, "JPS" & i.ToString("00"), 20310100 + i, 20311231, "JP12031")
+        Next
+        Assert.Equal(Enumerable.Range(2, 10).Reverse.Select(Function(i) "JPS" & i.ToString("00")), Kampanje.SokSistBrukteKampanjer(server).Select(Function(k) k.KampanjeKode))
+        Exec(server, "delete from qs36f.""D.GKMP"" where jkkdfg like 'JPS%'")
     End Sub
 
     <Fact>

@@ -609,8 +609,8 @@ Public Class Kampanje
         Dim kmpreg As String = SystemSettings.LibPath & ".GKMP"""
         Dim list As New List(Of Kampanje)
         ' DISTINCT covers all three columns, so one code can appear more than once with different
-        ' dates. The query has no ORDER BY, so which ten rows come back is up to the database.
-        Dim sql As String = "select distinct(JKKDFG),jkfdfg,jktdfg from " & kmpreg & " fetch first 10 rows only"
+        ' dates. The ten with the latest from-dates come back, the latest first.
+        Dim sql As String = "select distinct(JKKDFG),jkfdfg,jktdfg from " & kmpreg & " order by jkfdfg desc fetch first 10 rows only"
         Using cmd As New DB2.iSeries.iDB2Command
             cmd.CommandText = sql
             cmd.Connection = server.Connection
