@@ -249,6 +249,12 @@ Public Class CarInvoicingTests
         k.Hent(server)
         k.KansellerOrdre(server)
         Assert.Equal("INJ9A1 200000.00 0", Scalar(server, "select concat_ws(' ', trim(pregfb), pb01fb, (select count(*) from lvsqldta.bilfaktinf where bfonr = ?)) from qs36f.""D.BHEAD"" where ponrfb = ?", a.Bilsalgsordrenr, a.Bilsalgsordrenr))
+        ' A finished order is refused, and its info row stays.
+        Exec(server, "update qs36f.""D.BHEAD"" set pstsfb = 'S' where ponrfb = ?", b.Bilsalgsordrenr)
+        Dim f = Ny(b.Bilsalgsordrenr)
+        f.Hent(server)
+        Assert.Equal("Feilkode 53 oppstod. Ordren ble ikke kansellert.", Assert.Throws(Of Exception)(Sub() f.KansellerOrdre(server)).Message)
+        Assert.Equal(1L, Scalar(server, "select count(*) from lvsqldta.bilfaktinf where bfonr = ?", b.Bilsalgsordrenr))
         ' An order number with leading zeros still removes the order's info row.
         Ny(b.Bilsalgsordrenr.PadLeft(7, "0"c)).SlettOrdre(server)
         Assert.Equal(0L, Scalar(server, "select (select count(*) from qs36f.""D.BHEAD"" where ponrfb = ?) + (select count(*) from qs36f.""D.BDET"" where qonrfb = ?) + (select count(*) from lvsqldta.bilfaktinf where bfonr = ?)",

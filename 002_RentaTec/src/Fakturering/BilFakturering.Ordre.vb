@@ -342,7 +342,8 @@ Namespace Fakturering
             ''' <summary>
             ''' Sends the order back through dbp209CL with "21" in the return code position, then
             ''' deletes its BILFAKTINF rows. Most inputs come from this object's properties, so the
-            ''' program receives whatever Hent or the caller left in them.
+            ''' program receives whatever Hent or the caller left in them. Any other code back throws,
+            ''' and the rows stay.
             ''' </summary>
             Sub KansellerOrdre(ByVal server As Iseries.Server)
                 Dim returmelding_ As BilOrdreDanningReturMelding
@@ -468,7 +469,7 @@ Namespace Fakturering
 
                     Dim p_returkode As New iDB2.iDB2Parameter("returkode", iDB2.iDB2DbType.iDB2VarChar)
                     p_returkode.Direction = ParameterDirection.InputOutput
-                    ' Hent sends "01" in this position. The code that comes back is not read here.
+                    ' Hent sends "01" in this position. "21" back means OK, as in Oppdater.
                     p_returkode.Value = "21"
 
                     With Kommando.Parameters
@@ -501,8 +502,7 @@ Namespace Fakturering
                         .Add(p_returkode)
                     End With
                     Kommando.ExecuteNonQuery()
-                    ' This delete runs whenever the call returns without an exception, whatever
-                    ' return code was set.
+                    If p_returkode.Value.ToString.Trim <> "21" Then Throw New Exception("Feilkode " & p_returkode.Value.ToString.Trim & " oppstod. Ordren ble ikke kansellert.")
                     Dim belopfakta As String = SystemSettings.Sql_Write_Lib & ".BILFAKTINF"
                     ' CInt drops leading zeros as in Hent and throws InvalidCastException for a
                     ' non-numeric order number. In that case the program call above has already
