@@ -168,6 +168,11 @@ Public Class PartsTests
         Assert.Equal(2, liste.SkrivUt())
         Assert.True(liste.Viser("Selekterte/utskrevede varers verdi etter kostpris:" & vbTab & "2025,00" & vbTab & "Ekskl. mva.", 50))
         Assert.True(liste.Viser("Selekterte/utskrevede varers verdi etter utsalgspris:" & vbTab & "3600,00" & vbTab & "Ekskl. mva.", 80))
+        ' At most 3 in stock: the part with 4 drops out.
+        liste.MaksBeholdning = "3"
+        Assert.Equal(2, liste.SkrivUt())
+        Assert.True(liste.Viser("Selekterte/utskrevede varers verdi etter kostpris:" & vbTab & "1225,00" & vbTab & "Ekskl. mva.", 50))
+        liste.MaksBeholdning = ""
         ' Exactly one full page of rows: the totals page still follows.
         liste.Merke = "SPY"
         Assert.Equal(2, liste.SkrivUt())

@@ -89,8 +89,8 @@ Public Class BeholdningslisteVarer
                            + "lkstfv kostpris,vsprff utsalgspris,lprgfv progkode,lsodfv sisttelledato from " + lagerLib + " right join " + vareLib _
                            + " on vvnrff=lvnrfv and "
 
-            ' The brand filter is part of the join condition, not the WHERE clause. Its ? is the only
-            ' placeholder in the statement.
+            ' The brand filter is part of the join condition, not the WHERE clause. Its ? comes
+            ' before the maximum stock's.
             If Me.Merke <> "" Then
                 sql += "vmrkff = ? and "
             End If
@@ -102,6 +102,10 @@ Public Class BeholdningslisteVarer
             If MinBeholdning <> "" AndAlso MinBeholdning > 0 Then
                 sql += "(lbehfv > " & CType(MinBeholdning, Decimal) & " or lbehfv = " & CType(MinBeholdning, Decimal) & ") and "
             End If
+            ' Keeps rows with stock at or below MaksBeholdning.
+            If MaksBeholdning <> "" Then
+                sql += "lbehfv <= ? and "
+            End If
             sql += "lkodfv <> 'U' "
             sql += "order by vsorff asc"
 
@@ -109,10 +113,13 @@ Public Class BeholdningslisteVarer
             cmd = New iDB2Command
             cmd.Connection = server
             cmd.CommandText = sql
-            ' Must match the condition that added "vmrkff = ?" above, so the number of parameters
-            ' equals the number of placeholders.
+            ' Each must match the condition that added "vmrkff = ?" or "lbehfv <= ?" above, so the
+            ' number of parameters equals the number of placeholders.
             If Me.Merke <> "" Then
                 cmd.Parameters.AddWithValue("merke", Merke)
+            End If
+            If MaksBeholdning <> "" Then
+                cmd.Parameters.AddWithValue("maksbeholdning", CType(MaksBeholdning, Decimal))
             End If
             rdr = cmd.ExecuteReader()
         Catch
